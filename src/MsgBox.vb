@@ -1,6 +1,7 @@
 Imports System.Drawing
 Imports System.Windows.Forms
 
+Namespace _Forms
 Public Class MsgBox
     Public Enum EnumMsgBox
         Information = 0
@@ -157,3 +158,4 @@ Public Class MsgBox
         bRet = DialogResult.None
     End Function
 End Class
+End Namespace

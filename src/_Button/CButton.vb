@@ -354,7 +354,8 @@ Public Class CButton
 
     Public Overrides Property Text() As String
         Get
-            Return stPrivate.Text
+            ' Never Nothing: Mono's window creation takes the caption from Text.
+            Return If(stPrivate.Text, "")
         End Get
         Set(ByVal value As String)
             ' String.Compare treats Nothing as less than any string, so replacing text with
@@ -477,7 +478,10 @@ Public Class CButton
             ' GetAsyncKeyState is nonzero when Enter is down or was pressed since the last query,
             ' which marks a click made from the keyboard. Refresh paints the pressed look at once,
             ' and it is held for 100 ms by blocking the UI thread.
-            If GetAsyncKeyState(Keys.Return) <> 0 Then
+            ' user32 is missing outside Windows: the click is then taken as a mouse click.
+            Dim bEnter As Boolean
+            Try : bEnter = GetAsyncKeyState(Keys.Return) <> 0 : Catch : End Try
+            If bEnter Then
                 vOperations(CInt(EnumOperations.MouseDown)) = True
                 Me.Refresh()
                 Threading.Thread.Sleep(100)
