@@ -96,12 +96,12 @@ Public Class MaskedTextBox_InputTime
     <System.ComponentModel.Description("Impostazione stringa completa")> _
     Public Property _Text As String
         Get
-            ' TextMaskFormat IncludePrompt leaves literals such as the sign and the separator out
-            ' of Text but keeps unfilled '0' prompts, so the sign has to be added back here.
+            ' The text with prompts and without literals, as TextMaskFormat IncludePrompt gives it
+            ' (Mono's Text shows prompts as blanks), leaves the sign out, so it is added back here.
             If Me._AllowMinus AndAlso MyBase.Mask.StartsWith("-") Then
-                Return "-" & MyBase.Text
+                Return "-" & MyBase.MaskedTextProvider.ToString(True, False)
             Else
-                Return MyBase.Text
+                Return MyBase.MaskedTextProvider.ToString(True, False)
             End If
         End Get
         Set(ByVal value As String)
@@ -175,7 +175,7 @@ Public Class MaskedTextBox_InputTime
                                 ' With a wider selection the text is not saved, so the tick does
                                 ' not restore it.
                                 If .SelectionLength <= 1 Then
-                                    stPrivate.sMaskText = .Text
+                                    stPrivate.sMaskText = MyBase.MaskedTextProvider.ToString(True, False)
                                 End If
                                 nSelStart = .SelectionStart
                                 nSelLenght = .SelectionLength
@@ -195,7 +195,7 @@ Public Class MaskedTextBox_InputTime
                         ' rather than a digit.
                         If .SelectionStart = 1 Then
                             If .Mask.StartsWith("-") Then
-                                stPrivate.sMaskText = .Text
+                                stPrivate.sMaskText = MyBase.MaskedTextProvider.ToString(True, False)
                                 nSelStart = .SelectionStart
                                 nSelLenght = .SelectionLength
                                 .Mask = stPrivate.sMaskHour
@@ -209,7 +209,7 @@ Public Class MaskedTextBox_InputTime
                     Case Keys.Subtract, Keys.OemMinus
                         If .SelectionStart = 0 Then
                             If Not .Mask.StartsWith("-") Then
-                                stPrivate.sMaskText = "-" & .Text
+                                stPrivate.sMaskText = "-" & MyBase.MaskedTextProvider.ToString(True, False)
                                 .Mask = "-" & stPrivate.sMaskHour
                                 e.Handled = True
                                 stPrivate.nOp = EnumOperation.KeyUp

@@ -18,6 +18,18 @@ Public Class CButtonTests
     End Sub
 
     <Fact>
+    Public Sub Draws_ColoursAndHover()
+        Dim oButton As New CButton With {.Width = 80, .Height = 30, ._Color1 = Color.Red, ._Color2 = Color.Red, ._ColorMouseOver1 = Color.Blue, ._ColorMouseOver2 = Color.Blue, ._RoundedCorner = 6}
+        Using oForm = Host(oButton)
+            Assert.Equal(Color.Red.ToArgb(), Render(oButton).GetPixel(10, 15).ToArgb())
+            Fire(oButton, "OnMouseMove", New MouseEventArgs(MouseButtons.None, 0, 10, 10, 0))
+            Assert.Equal(Color.Blue.ToArgb(), Render(oButton).GetPixel(10, 15).ToArgb())
+            Fire(oButton, "OnMouseLeave", EventArgs.Empty)
+            Assert.Equal(Color.Red.ToArgb(), Render(oButton).GetPixel(10, 15).ToArgb())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub TextNothing_CreatesWindow()
         Dim oButton As New CButton With {.Text = Nothing, ._ImageDefault = CButton.EnumImageDefault.Arrow_Left}
         Using oForm = Host(oButton)

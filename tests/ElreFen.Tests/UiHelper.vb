@@ -47,4 +47,39 @@ Public Module UiHelper
         Next
         Return Nothing
     End Function
+    ''' <summary>
+    ''' Calls a control's protected On... method, as the framework does for the matching window message.
+    ''' </summary>
+    Public Sub Fire(oControl As Control, sMethod As String, oArgs As EventArgs)
+        oControl.GetType().GetMethod(sMethod, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public, Nothing, {oArgs.GetType()}, Nothing).Invoke(oControl, {oArgs})
+    End Sub
+
+    Public Sub ClickOn(oControl As Control)
+        Fire(oControl, "OnClick", EventArgs.Empty)
+        Pump()
+    End Sub
+
+    ''' <summary>
+    ''' A non-public field or property of the library, such as a form's designer control.
+    ''' </summary>
+    Public Function Member(oObject As Object, sName As String) As Object
+        Const F = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public
+        Dim oProp = oObject.GetType().GetProperty(sName, F)
+        If oProp IsNot Nothing Then Return oProp.GetValue(oObject)
+        Return oObject.GetType().GetField(sName, F).GetValue(oObject)
+    End Function
+
+    Public Function Render(oControl As Control) As Bitmap
+        Dim oBmp As New Bitmap(oControl.Width, oControl.Height)
+        oControl.DrawToBitmap(oBmp, New Rectangle(0, 0, oControl.Width, oControl.Height))
+        Return oBmp
+    End Function
+
+    Public Function Solid(oColor As Color, Optional iSize As Integer = 16) As Bitmap
+        Dim oBmp As New Bitmap(iSize, iSize)
+        Using g = Graphics.FromImage(oBmp)
+            g.Clear(oColor)
+        End Using
+        Return oBmp
+    End Function
 End Module
