@@ -121,6 +121,19 @@ Public Class ControlsTests
             Assert.Equal(sFile, sBefore)
             Assert.Equal(sFile, sAfter)
             Assert.Equal(sFile, oBox.Text)
+            ' The Save style opens the save dialog; the After handler may change the path.
+            oBox._Style = TextBox_File.EnumStyleTextBox.Save
+            oBox._Title = "Save as"
+            oBox.Text = sFile & ".new"
+            AddHandler oBox._evButtonClickAfter, Sub(ByRef s As String) s &= ".bak"
+            OnDialog(Sub(f)
+                         sTitle = f.Text
+                         f.AcceptButton.PerformClick()
+                     End Sub)
+            oButton.PerformClick()
+            Pump()
+            Assert.Equal("Save as", sTitle)
+            Assert.Equal(sFile & ".new.bak", oBox.Text)
         End Using
     End Sub
 
