@@ -29,7 +29,7 @@ Public Class UC_WindowsExplorer
 #Region "type de variables"
     ''' <summary>
     ''' Order matters: Folder (0) compares below File (1), which is what groups folders before files
-    ''' in an ascending sort.
+    ''' in either sort direction.
     ''' </summary>
     Private Enum Enum_FileOrFolder
         Folder
@@ -316,9 +316,9 @@ Public Class UC_WindowsExplorer
             Dim vListTemp1 As S_ListData = CType(objItem1, S_ListData)
             Dim vListTemp2 As S_ListData = CType(objItem2, S_ListData)
 
-            ' The folder/file grouping flips with the direction too. Ascending puts folders first
-            ' (0 vs 1 gives -1); descending puts files first (+1).
-            iIntergerCompare = vListTemp1.iFolderOrFile.CompareTo(vListTemp2.iFolderOrFile) * ascDesc
+            ' The folder/file grouping does not follow the direction: folders always come first
+            ' (0 vs 1 gives -1).
+            iIntergerCompare = vListTemp1.iFolderOrFile.CompareTo(vListTemp2.iFolderOrFile)
             If iIntergerCompare = 0 Then
                 ' The column Tag picks the field. Any other Tag, such as "fileorfolder", sorts by
                 ' the grouping alone. Name and Type use culture-sensitive String.Compare.
@@ -575,7 +575,7 @@ Public Class UC_WindowsExplorer
             ' Two steps: the default value of the extension key names a class key, and that key's
             ' default value is the display type name.
             Using rkey As Microsoft.Win32.RegistryKey = _
-                        Microsoft.Win32.Registry.ClassesRoot.OpenSubKey("\" & extension)
+                        Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(extension)
                 If rkey IsNot Nothing Then
                     sKey = rkey.GetValue("", "").ToString
                     rkey.Close()
@@ -583,7 +583,7 @@ Public Class UC_WindowsExplorer
             End Using
 
             Using rkey As Microsoft.Win32.RegistryKey = _
-                        Microsoft.Win32.Registry.ClassesRoot.OpenSubKey("\" & sKey)
+                        Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(sKey)
                 If rkey IsNot Nothing Then
                     sKeysValue = rkey.GetValue("", "").ToString
                     rkey.Close()
