@@ -24,11 +24,14 @@ Public Class frmExample
     Private txtFile As New TextBox_File With {.Left = 10, .Top = 80, .Width = 360}
     Private pnlInfo As New CPanel With {.Left = 10, .Top = 120, .Width = 360, .Height = 60, ._RoundedCorner = 10, ._BorderSize = 1}
     Private tabMain As New CTabControl With {.Left = 10, .Top = 190, .Width = 760, .Height = 360}
+    Private expFiles As New UC_WindowsExplorer With {.Dock = DockStyle.Fill, .FolderInitial = Environment.GetFolderPath(Environment.SpecialFolder.UserProfile)}
 
     Public Sub New()
         Me.Text = "ElreFen example"
         Me.Size = New Size(800, 600)
         tabMain.TabPages.Add("Controls")
+        tabMain.TabPages.Add("Explorer")
+        tabMain.TabPages(1).Controls.Add(expFiles)
         Me.Controls.AddRange(New Control() {btnMessage, btnDescription, chkImage, txtNumber, txtTime, txtFile, pnlInfo, tabMain})
     End Sub
 
