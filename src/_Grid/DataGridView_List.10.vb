@@ -373,7 +373,8 @@ Namespace _Grid
                     Catch ex As Exception
                     End Try
                     Try
-                        If stNested.bGrid = False Then stNested.bGridContainer = _NestedRowControl.GetType Is GetType(DataGridView_ListButton)
+                        ' The button bar is matched by its full name, as it is not yet in the build.
+                        If stNested.bGrid = False Then stNested.bGridContainer = _NestedRowControl.GetType.FullName = "ElreFen.DataGridView_ListButton"
                     Catch ex As Exception
                     End Try
 
@@ -456,7 +457,7 @@ Namespace _Grid
 
                         If c = False Then
                             Try
-                                d = _NestedRowControl.GetType Is GetType(DataGridView_ListButton)
+                                d = _NestedRowControl.GetType.FullName = "ElreFen.DataGridView_ListButton"
                             Catch ex As Exception
                             End Try
                         End If

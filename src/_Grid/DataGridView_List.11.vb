@@ -32,6 +32,10 @@ Partial Public Class DataGridView_List
     CheckBox
     Image
     [Date]
+    Year
+    YearMonth
+    YearMonthDay
+    YearWeek
   End Enum
 
   ''' <summary>

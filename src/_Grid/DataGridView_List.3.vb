@@ -15,20 +15,6 @@ Namespace _Grid
         Private vImageLoadedColumn As New List(Of String)
         Private vGridRowNotShow As New List(Of Integer)
         Private mouseClickCellIndexReference As Integer = -1
-
-        Private AfterSortingReferenceCol As String = "ID"
-
-        Private _Activate As Boolean = False
-
-        Private _ViewFolder As String = _Folder.modFolder._Name(_Folder.modFolder.EnumFolder.Preferences)
-        Private _EnableFromKeyboard As Boolean = False
-        Private _ExternalTimer As Boolean = False
-
-        ''' <summary>Abilita funzionalità di ricerca sulla griglia attraverso l'utilizzo della tastiera</summary>
-        Private _SearchEnable As Boolean = True
-        Private _AllowDrag As Boolean = False
-        ''' <summary>Determina attraverso un ritardo dopo l'ultimo click sinistro del Mouse qundo deve essere eseguito il comando di Drag dell'elemento</summary>
-        Private _DragWait As Long = 200
 #End Region
 
 #Region "Constructor - Destructor"

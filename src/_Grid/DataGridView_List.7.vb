@@ -11,11 +11,6 @@ Namespace _Grid
         Implements IDisposable
 
         ''' <summary>
-        ''' While False, both cell formatting and the sweep do nothing.
-        ''' </summary>
-        Public Property _Activate As Boolean
-
-        ''' <summary>
         ''' Formats cells the grid asks about. Three kinds of column are handled: coded columns
         ''' (those with value items) become a description or an image, time and length columns
         ''' become clock text, and other columns use the column's format string. Anything not

@@ -342,9 +342,13 @@ Partial Public Class DataGridView_List
 			End If
 
 			Dim rowColl As IEnumerable(Of DataGridViewRow) = New UnsafeSharedRowAccessEnumerable(Rows)
+			Dim iRefCol As Integer = Columns(AfterSortingReferenceCol).Index
 			' First throws when no row holds the saved reference; the catch then leaves the
 			' selection unchanged.
-			Dim targetRow As Integer = rowColl.SelectWhere(Function(r) rowReference.Equals(GetValueCallback(r))).First()
+			Dim targetRow As Integer = rowColl.SelectWhere(Function(r As DataGridViewRow, i As Integer, ByRef iRow As Integer)
+															   iRow = i
+															   Return rowReference.Equals(GetValueCallback(r.Cells(iRefCol), i))
+														   End Function).First()
 			SelectRowCell(targetRow, currCellIndex, updateView:=True)
 
 		Catch

@@ -51,7 +51,7 @@ Partial Public Class DataGridView_List
     End Sub
 
     ' Protected implementation of Dispose pattern. 
-    Private Overloads Sub Dispose(ByVal disposing As Boolean)
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         ' Repeated calls do nothing; only the first one releases anything.
         If disposed Then Exit Sub
 
@@ -68,7 +68,7 @@ Partial Public Class DataGridView_List
 
         ' Exceptions from the base Dispose are swallowed, so disposing never throws to the caller.
         Try
-            MyBase.Dispose()
+            MyBase.Dispose(disposing)
         Catch ex As Exception
         End Try
     End Sub
@@ -79,7 +79,7 @@ Partial Public Class DataGridView_List
 
     <Browsable(True)> _
     <Description("Indica la colonna da usare per mantenere selezionata la riga corretta dopo un operazione di sort")> _
-    Public Property AfterSortingReferenceCol As String
+    Public Property AfterSortingReferenceCol As String = "ID"
 
     <Browsable(False)> _
      <Description("Attiva classe")> _
@@ -87,7 +87,7 @@ Partial Public Class DataGridView_List
 
     <Browsable(False)> _
        <Description("Percorso delle viste")> _
-   Public Property _ViewFolder() As String
+   Public Property _ViewFolder() As String = _Folder.modFolder._Name(_Folder.modFolder.EnumFolder.Preferences)
 
     <Browsable(False)> _
    <Description("Abilita operazioni da tastiera")> _
@@ -248,7 +248,7 @@ Partial Public Class DataGridView_List
 
     <Description("Attiva/Disattiva ricerca")> _
     <DefaultValue(True)> _
-    Public Property _SearchEnable() As Boolean
+    Public Property _SearchEnable() As Boolean = True
 
     <Description("Informazioni da visualizzare in base al contenuto della cella")> _
     Default Public ReadOnly Property _ValueItems(ByVal iColumn As Integer) As List(Of WelsaLio_GP._Misc.CItem)
@@ -379,7 +379,7 @@ Partial Public Class DataGridView_List
 
     <Description("Millisecondi di attesa prima di scatenare evento Drag")> _
      <DefaultValue(False)> _
-     Public Property _DragWait As Long
+     Public Property _DragWait As Long = 200
 
     '------------------MODIFICA TESTI GRIGLIA--------------------------
 

@@ -20,6 +20,23 @@ Namespace _Misc
         End Function
 
         ''' <summary>
+        ''' An image read from a file, held in memory so the file stays free; Nothing when the file is
+        ''' missing or is no image.
+        ''' </summary>
+        Public Function _Image_Load(ByVal sFile As String) As Image
+            Try
+                If String.IsNullOrEmpty(sFile) OrElse Not IO.File.Exists(sFile) Then Return Nothing
+                Using oStream As New IO.MemoryStream(IO.File.ReadAllBytes(sFile))
+                    Using oImage As Image = Image.FromStream(oStream)
+                        Return New Bitmap(oImage)
+                    End Using
+                End Using
+            Catch
+                Return Nothing
+            End Try
+        End Function
+
+        ''' <summary>
         ''' Makes room for oControl's TabIndex in oParent: the other controls at or past it move one on.
         ''' </summary>
         Public Sub _Control_ModifyTabIndexValue(ByVal oParent As Control, ByVal oControl As Control)
