@@ -500,6 +500,12 @@ Namespace _Grid
             End Try
         End Sub
 
+        Protected Overrides Function ProcessDataGridViewKey(e As KeyEventArgs) As Boolean
+            ' A key a KeyDown handler took stays taken: Mono's grid would go on to move or edit.
+            If e.Handled Then Return True
+            Return MyBase.ProcessDataGridViewKey(e)
+        End Function
+
         Protected Overrides Sub OnKeyPress(e As KeyPressEventArgs)
             Try
                 MyBase.OnKeyPress(e)

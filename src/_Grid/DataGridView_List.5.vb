@@ -879,6 +879,9 @@ Partial Public Class DataGridView_List
             ' EndEdit commits the new row to the underlying table. Until then it is only pending
             ' in the view.
             oRowView.EndEdit()
+            ' Mono's DataView tells the grid of the new row at AddNew and again at EndEdit: the
+            ' grid is laid on the view again so that it holds each row once.
+            If Rows.Count > _DataSource.Count Then CType(BindingContext(_DataSource), CurrencyManager).Refresh()
 
             _RowAdd = oRowView.Row
         Catch ex As Exception

@@ -566,7 +566,9 @@ Namespace _Grid
                                 Try
                                     For iImageColumnIndex = 0 To vImageLoadedColumn.Count - 1
                                         Try
-                                            iColumnIndex = Me.Columns(vImageLoadedColumn(iImageColumnIndex)).Index
+                                            ' The names are compared in upper case here, as a lookup by name may
+                                            ' match case (it does under Mono).
+                                            iColumnIndex = Me.Columns.Cast(Of DataGridViewColumn).First(Function(c) c.Name.ToUpper = vImageLoadedColumn(iImageColumnIndex)).Index
                                             If Not Me.Columns(iColumnIndex).Visible Then
                                                 iColumnIndex = -1
                                             End If

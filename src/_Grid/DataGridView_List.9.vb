@@ -300,7 +300,19 @@ Partial Public Class DataGridView_List
 				If VirtualMode = False Then
 					' The primary sort key's glyph chooses the direction; with no key the grid
 					' sorts ascending on column 0; in virtual mode nothing is sorted.
-					Sort(Columns(stPrivate.oSort.oColumnIndex(0)), sC)
+					' Sort(column, direction) raises no SortCompare under Mono: the order is taken
+					' from SortCompare over the row indexes first, then given to the rows.
+					Dim oCol As DataGridViewColumn = Columns(stPrivate.oSort.oColumnIndex(0))
+					Dim vRank(Rows.Count - 1) As Integer, iPos As Integer = 0
+					For Each iRow As Integer In Enumerable.Range(0, Rows.Count).OrderBy(Function(i) i, Comparer(Of Integer).Create(
+						Function(i1, i2)
+							Dim e As New DataGridViewSortCompareEventArgs(oCol, Rows(i1).Cells(oCol.Index).Value, Rows(i2).Cells(oCol.Index).Value, i1, i2)
+							OnSortCompare(e)
+							Return If(e.Handled, e.SortResult, Comparer.Default.Compare(e.CellValue1, e.CellValue2)) * If(sC = ListSortDirection.Descending, -1, 1)
+						End Function))
+						vRank(iRow) = iPos : iPos += 1
+					Next
+					Sort(Comparer(Of DataGridViewRow).Create(Function(r1, r2) vRank(r1.Index).CompareTo(vRank(r2.Index))))
 				End If
 			Else
 				If VirtualMode = False Then
@@ -430,6 +442,9 @@ Partial Public Class DataGridView_List
 						Case Else
 							sD = 1
 					End Select
+					' That reversal also falls on the later keys, so under a descending primary
+					' key they are compared the other way round to keep their own direction.
+					If iOrd > 0 AndAlso Columns(stPrivate.oSort.oColumnIndex(0)).HeaderCell.SortGlyphDirection = SortOrder.Descending Then sD = -sD
 					sR = Rows(e.RowIndex1).Cells(iKey).Value
 					' Cell values are compared late-bound, so both cells must hold comparable
 					' types; equal keys leave SortResult at 0 and fall through to the next key.

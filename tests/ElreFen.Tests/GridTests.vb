@@ -215,29 +215,33 @@ Public Class GridTests
         Dim oGrid = NewGrid(oTable.DefaultView)
         oGrid._AllowDrag = True
         oGrid._AllowDrop = True
-        Dim iDragRow = -1, iDropRow = -1, iMoves = 0, bEnd = False
+        Dim iDragRow = -1, iDropRow = -1, iMoveRow = -1, bEnd = False
         AddHandler oGrid._evDrag, Sub(sender, e, iRow, iCol, ByRef bStarted)
                                       iDragRow = iRow
                                       bStarted = True
                                   End Sub
-        AddHandler oGrid._evDropMouseMove, Sub(sender, x, y, iRow, iCol) iMoves += 1
+        AddHandler oGrid._evDropMouseMove, Sub(sender, x, y, iRow, iCol) iMoveRow = iRow
         AddHandler oGrid._evDragDrop, Sub(sender, iRow, iCol, bFirst) iDropRow = iRow
         AddHandler oGrid._evDropEnd, Sub() bEnd = True
         Using oForm = Host(oGrid)
+            ' The pointer stands where the drag goes before the button is down, as the X server
+            ' tells its moves to the grid without the button held.
             Dim oFrom = CellPoint(oGrid, "Name", 1)
+            Cursor.Position = oGrid.PointToScreen(CellPoint(oGrid, "Name", 3))
+            Wait(100)
             MouseDown(oGrid, oFrom)
             MouseMove(oGrid, New Point(oFrom.X + 20, oFrom.Y))
             Assert.Equal(1, iDragRow)
-            Cursor.Position = oGrid.PointToScreen(CellPoint(oGrid, "Name", 3))
             Wait(500)
-            Assert.True(iMoves > 0)
+            Assert.Equal(3, iMoveRow)
             MouseUp(oGrid, CellPoint(oGrid, "Name", 3))
             Assert.Equal(3, iDropRow)
             Assert.True(bEnd)
 
+            Cursor.Position = oGrid.PointToScreen(New Point(oFrom.X, oGrid.Height - 5))
+            Wait(100)
             MouseDown(oGrid, oFrom)
             MouseMove(oGrid, New Point(oFrom.X + 20, oFrom.Y))
-            Cursor.Position = oGrid.PointToScreen(New Point(oFrom.X, oGrid.Height - 5))
             Wait(700)
             Assert.True(oGrid.FirstDisplayedScrollingRowIndex > 0)
             MouseUp(oGrid, New Point(oFrom.X, oGrid.Height - 5))
@@ -307,7 +311,7 @@ Public Class GridTests
         oVirtual._ColumnAdd("ID", "ID", 40)
         oVirtual._ColumnAdd("Name", "Name", 100)
         oVirtual._Activate = True
-        oVirtual._MemoryDS(oTable.DefaultView)
+        oVirtual._MemoryDS(New DataView(oTable))
         Using oForm = Host(oVirtual)
             Assert.True(oVirtual.VirtualMode)
             Assert.Equal(5, oVirtual.RowCount)
