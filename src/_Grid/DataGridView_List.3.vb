@@ -500,6 +500,18 @@ Namespace _Grid
             End Try
         End Sub
 
+        Protected Overrides Sub OnColumnHeaderMouseClick(e As DataGridViewCellMouseEventArgs)
+            Dim oColumn As DataGridViewColumn = Columns(e.ColumnIndex)
+            ' Mono's grid sorts on a header click of any button, while the right button only adds
+            ' the column to the sort: the column is kept from sorting during that click.
+            If e.Button = MouseButtons.Right AndAlso oColumn.SortMode = DataGridViewColumnSortMode.Automatic Then
+                Dim eGlyph As SortOrder = oColumn.HeaderCell.SortGlyphDirection
+                oColumn.SortMode = DataGridViewColumnSortMode.Programmatic
+                oColumn.HeaderCell.SortGlyphDirection = eGlyph
+            End If
+            MyBase.OnColumnHeaderMouseClick(e)
+        End Sub
+
         Protected Overrides Function ProcessDataGridViewKey(e As KeyEventArgs) As Boolean
             ' A key a KeyDown handler took stays taken: Mono's grid would go on to move or edit.
             If e.Handled Then Return True

@@ -12,6 +12,7 @@ Public Class GridTests
             Dim oFiller = oGrid.Columns.Cast(Of DataGridViewColumn).Single(Function(c) c.Name.StartsWith("FALSE_COLUMN_"))
             Dim iUsed = oGrid.Columns.Cast(Of DataGridViewColumn).Where(Function(c) c.Visible AndAlso c IsNot oFiller).Sum(Function(c) c.Width)
             Assert.True(oFiller.Visible)
+            Assert.Equal(oGrid.Columns.Count - 1, oFiller.DisplayIndex)
             Assert.Equal(oGrid.Width - iUsed - oGrid.RowHeadersWidth, oFiller.Width)
             Assert.IsType(Of ElreFen._CalendarGridView.CalendarColumn)(oGrid.Columns("Born"))
             Assert.IsType(Of DataGridViewCheckBoxColumn)(oGrid.Columns("Active"))
@@ -138,8 +139,8 @@ Public Class GridTests
             Assert.Equal("Dario", oGrid.CurrentRow.Cells("Name").Value)
             Assert.Equal(SortOrder.Ascending, oGrid.Columns("Name").HeaderCell.SortGlyphDirection)
 
-            MouseClick(oGrid, CellPoint(oGrid, "Kind", -1), MouseButtons.Right)
-            Assert.Equal("Name,Kind", oGrid._Sort)
+            MouseClick(oGrid, CellPoint(oGrid, "ID", -1), MouseButtons.Right)
+            Assert.Equal("Name,ID", oGrid._Sort)
             Assert.Equal("Dario", oGrid.CurrentRow.Cells("Name").Value)
 
             oGrid._Sort = "Kind DESC, Name"
