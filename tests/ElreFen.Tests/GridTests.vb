@@ -322,7 +322,7 @@ Public Class GridTests
     End Sub
 
     <Fact>
-    Public Sub Dispose_FromForm_StopsTimerAndClearsCache()
+    Public Sub Dispose_FromForm_RunsTheGridsOwnRelease()
         Dim oGrid = NewGrid(NewTable().DefaultView)
         Dim oForm = Host(oGrid)
         oForm.Dispose()
