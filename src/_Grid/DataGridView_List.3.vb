@@ -15,20 +15,6 @@ Namespace _Grid
         Private vImageLoadedColumn As New List(Of String)
         Private vGridRowNotShow As New List(Of Integer)
         Private mouseClickCellIndexReference As Integer = -1
-
-        Private AfterSortingReferenceCol As String = "ID"
-
-        Private _Activate As Boolean = False
-
-        Private _ViewFolder As String = _Folder.modFolder._Name(_Folder.modFolder.EnumFolder.Preferences)
-        Private _EnableFromKeyboard As Boolean = False
-        Private _ExternalTimer As Boolean = False
-
-        ''' <summary>Abilita funzionalità di ricerca sulla griglia attraverso l'utilizzo della tastiera</summary>
-        Private _SearchEnable As Boolean = True
-        Private _AllowDrag As Boolean = False
-        ''' <summary>Determina attraverso un ritardo dopo l'ultimo click sinistro del Mouse qundo deve essere eseguito il comando di Drag dell'elemento</summary>
-        Private _DragWait As Long = 200
 #End Region
 
 #Region "Constructor - Destructor"
@@ -513,6 +499,24 @@ Namespace _Grid
             Catch ex As Exception
             End Try
         End Sub
+
+        Protected Overrides Sub OnColumnHeaderMouseClick(e As DataGridViewCellMouseEventArgs)
+            Dim oColumn As DataGridViewColumn = Columns(e.ColumnIndex)
+            ' Mono's grid sorts on a header click of any button, while the right button only adds
+            ' the column to the sort: the column is kept from sorting during that click.
+            If e.Button = MouseButtons.Right AndAlso oColumn.SortMode = DataGridViewColumnSortMode.Automatic Then
+                Dim eGlyph As SortOrder = oColumn.HeaderCell.SortGlyphDirection
+                oColumn.SortMode = DataGridViewColumnSortMode.Programmatic
+                oColumn.HeaderCell.SortGlyphDirection = eGlyph
+            End If
+            MyBase.OnColumnHeaderMouseClick(e)
+        End Sub
+
+        Protected Overrides Function ProcessDataGridViewKey(e As KeyEventArgs) As Boolean
+            ' A key a KeyDown handler took stays taken: Mono's grid would go on to move or edit.
+            If e.Handled Then Return True
+            Return MyBase.ProcessDataGridViewKey(e)
+        End Function
 
         Protected Overrides Sub OnKeyPress(e As KeyPressEventArgs)
             Try

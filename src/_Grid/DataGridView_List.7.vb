@@ -11,11 +11,6 @@ Namespace _Grid
         Implements IDisposable
 
         ''' <summary>
-        ''' While False, both cell formatting and the sweep do nothing.
-        ''' </summary>
-        Public Property _Activate As Boolean
-
-        ''' <summary>
         ''' Formats cells the grid asks about. Three kinds of column are handled: coded columns
         ''' (those with value items) become a description or an image, time and length columns
         ''' become clock text, and other columns use the column's format string. Anything not
@@ -571,7 +566,9 @@ Namespace _Grid
                                 Try
                                     For iImageColumnIndex = 0 To vImageLoadedColumn.Count - 1
                                         Try
-                                            iColumnIndex = Me.Columns(vImageLoadedColumn(iImageColumnIndex)).Index
+                                            ' The names are compared in upper case here, as a lookup by name may
+                                            ' match case (it does under Mono).
+                                            iColumnIndex = Me.Columns.Cast(Of DataGridViewColumn).First(Function(c) c.Name.ToUpper = vImageLoadedColumn(iImageColumnIndex)).Index
                                             If Not Me.Columns(iColumnIndex).Visible Then
                                                 iColumnIndex = -1
                                             End If

@@ -300,7 +300,19 @@ Partial Public Class DataGridView_List
 				If VirtualMode = False Then
 					' The primary sort key's glyph chooses the direction; with no key the grid
 					' sorts ascending on column 0; in virtual mode nothing is sorted.
-					Sort(Columns(stPrivate.oSort.oColumnIndex(0)), sC)
+					' Sort(column, direction) raises no SortCompare under Mono: the order is taken
+					' from SortCompare over the row indexes first, then given to the rows.
+					Dim oCol As DataGridViewColumn = Columns(stPrivate.oSort.oColumnIndex(0))
+					Dim vRank(Rows.Count - 1) As Integer, iPos As Integer = 0
+					For Each iRow As Integer In Enumerable.Range(0, Rows.Count).OrderBy(Function(i) i, Comparer(Of Integer).Create(
+						Function(i1, i2)
+							Dim e As New DataGridViewSortCompareEventArgs(oCol, Rows(i1).Cells(oCol.Index).Value, Rows(i2).Cells(oCol.Index).Value, i1, i2)
+							OnSortCompare(e)
+							Return If(e.Handled, e.SortResult, Comparer.Default.Compare(e.CellValue1, e.CellValue2)) * If(sC = ListSortDirection.Descending, -1, 1)
+						End Function))
+						vRank(iRow) = iPos : iPos += 1
+					Next
+					Sort(Comparer(Of DataGridViewRow).Create(Function(r1, r2) vRank(r1.Index).CompareTo(vRank(r2.Index))))
 				End If
 			Else
 				If VirtualMode = False Then
@@ -342,9 +354,13 @@ Partial Public Class DataGridView_List
 			End If
 
 			Dim rowColl As IEnumerable(Of DataGridViewRow) = New UnsafeSharedRowAccessEnumerable(Rows)
+			Dim iRefCol As Integer = Columns(AfterSortingReferenceCol).Index
 			' First throws when no row holds the saved reference; the catch then leaves the
 			' selection unchanged.
-			Dim targetRow As Integer = rowColl.SelectWhere(Function(r) rowReference.Equals(GetValueCallback(r))).First()
+			Dim targetRow As Integer = rowColl.SelectWhere(Function(r As DataGridViewRow, i As Integer, ByRef iRow As Integer)
+															   iRow = i
+															   Return rowReference.Equals(GetValueCallback(r.Cells(iRefCol), i))
+														   End Function).First()
 			SelectRowCell(targetRow, currCellIndex, updateView:=True)
 
 		Catch
@@ -426,6 +442,9 @@ Partial Public Class DataGridView_List
 						Case Else
 							sD = 1
 					End Select
+					' That reversal also falls on the later keys, so under a descending primary
+					' key they are compared the other way round to keep their own direction.
+					If iOrd > 0 AndAlso Columns(stPrivate.oSort.oColumnIndex(0)).HeaderCell.SortGlyphDirection = SortOrder.Descending Then sD = -sD
 					sR = Rows(e.RowIndex1).Cells(iKey).Value
 					' Cell values are compared late-bound, so both cells must hold comparable
 					' types; equal keys leave SortResult at 0 and fall through to the next key.
@@ -538,6 +557,9 @@ Partial Public Class DataGridView_List
 							For rep As Integer = 0 To dispIndex.Count - 1
 								Columns(rep).DisplayIndex = dispIndex(rep)
 							Next
+							' Mono shifts no other column on a new DisplayIndex and puts the lower column
+							' first on a tie, so there the filler only goes last past the last index.
+							If Columns(indexFalse).DisplayIndex < Columns.Count - 1 Then Columns(indexFalse).DisplayIndex = Columns.Count
 						End If
 					Catch ex As Exception
 						' A failed reorder is treated as having no filler column, which also
