@@ -103,7 +103,8 @@ Public Class ControlsTests
 
     <Fact>
     Public Sub TextBox_File_BrowseOpensDialogAndSetsPath()
-        Dim sFile = IO.Path.Combine(IO.Path.GetTempPath(), "elrefen_browse.txt")
+        ' A folder of its own: Mono's file dialog can hang on closing while it makes thumbnails of images.
+        Dim sFile = IO.Path.Combine(IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "elrefen_" & Guid.NewGuid().ToString("N"))).FullName, "browse.txt")
         IO.File.WriteAllText(sFile, "x")
         Dim oBox As New TextBox_File With {.Width = 200, .Text = sFile}
         Dim sBefore As String = Nothing, sAfter As String = Nothing
