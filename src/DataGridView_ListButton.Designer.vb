@@ -6,6 +6,7 @@ Partial Class DataGridView_ListButton
     <System.Diagnostics.DebuggerNonUserCode()> _
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         Try
+            Me.Local_Finalize()
             If disposing AndAlso components IsNot Nothing Then
                 components.Dispose()
             End If

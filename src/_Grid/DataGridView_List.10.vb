@@ -310,7 +310,7 @@ Namespace _Grid
                                     End If
 
                                     If .Location.X <> oPoint.X OrElse .Location.Y <> iTop Then
-                                        .Location = oPoint
+                                        .Location = New Point(oPoint.X, iTop)
                                     End If
                                 Else
                                     If .Location.Equals(oPoint) = False Then .Location = oPoint
@@ -373,8 +373,7 @@ Namespace _Grid
                     Catch ex As Exception
                     End Try
                     Try
-                        ' The button bar is matched by its full name, as it is not yet in the build.
-                        If stNested.bGrid = False Then stNested.bGridContainer = _NestedRowControl.GetType.FullName = "ElreFen.DataGridView_ListButton"
+                        If stNested.bGrid = False Then stNested.bGridContainer = _NestedRowControl.GetType Is GetType(DataGridView_ListButton)
                     Catch ex As Exception
                     End Try
 
@@ -449,7 +448,7 @@ Namespace _Grid
                 Try
                     ' Any nested row open inside the nested control is closed first, so hiding
                     ' closes every level beneath this one.
-                    If _NestedRowControl._NestedRowControl IsNot Nothing Then
+                    If If(stNested.bGridContainer, _NestedRowControl.oGrid, _NestedRowControl)._NestedRowControl IsNot Nothing Then
                         Try
                             c = _NestedRowControl.GetType Is GetType(DataGridView_List)
                         Catch ex As Exception
@@ -457,7 +456,7 @@ Namespace _Grid
 
                         If c = False Then
                             Try
-                                d = _NestedRowControl.GetType.FullName = "ElreFen.DataGridView_ListButton"
+                                d = _NestedRowControl.GetType Is GetType(DataGridView_ListButton)
                             Catch ex As Exception
                             End Try
                         End If

@@ -466,7 +466,7 @@ Namespace _Grid
                     If String.IsNullOrEmpty(sViewFile) Then
                         sFile = stPrivate.oView.DefaultFile
 
-                        If WelsaLio_GP._File.modFile._Exist(sFile) Then
+                        If WelsaLio_GP._File.modFile._Exist(sFile & ".xml") Then
                             sView = sFile
                         Else
                             bDefault = True

@@ -19,14 +19,14 @@ Public Class DataGridView_ListBase
     Dispose(True)
     GC.SuppressFinalize(Me)
   End Sub
-  Private Overloads Sub Dispose(ByVal disposing As Boolean)
+  Protected Overrides Sub Dispose(ByVal disposing As Boolean)
     If Not Me.disposed Then
       If disposing Then
       End If
       Me.disposed = True
       Local_Finalize()
       Try
-        MyBase.Dispose()
+        MyBase.Dispose(disposing)
       Catch ex As Exception
       End Try
     End If
