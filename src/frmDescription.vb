@@ -43,7 +43,8 @@ Friend Class frmDescription
     ''' closes and disposes the form.
     ''' </summary>
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
-        Me.Hide()
+        ' A DialogResult ends ShowDialog and hides the form; Hide() under Mono leaves the other forms disabled.
+        Me.DialogResult = DialogResult.Cancel
     End Sub
 
 End Class

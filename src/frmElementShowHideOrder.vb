@@ -122,14 +122,15 @@ Friend Class frmElementShowHideOrder
         ' Hide instead of Close so the caller can still read _SaveIsPressed and call
         ' _FormToStructure after the dialog returns.
         Me._SaveIsPressed = True
-        Me.Hide()
+        ' A DialogResult ends ShowDialog and hides the form; Hide() under Mono leaves the other forms disabled.
+        Me.DialogResult = DialogResult.OK
     End Sub
 
     ''' <summary>
     ''' _SaveIsPressed stays False, so the caller leaves its element list unchanged.
     ''' </summary>
     Private Sub btnCancel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnCancel.Click
-        Me.Hide()
+        Me.DialogResult = DialogResult.Cancel
     End Sub
 
     Private Sub btnMoveToShow_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnMoveToShow.Click

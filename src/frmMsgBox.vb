@@ -336,7 +336,8 @@ Friend Class frmMsgBox
 
         End Try
 
-        Me.Hide()
+        ' A DialogResult ends ShowDialog and hides the form; Hide() under Mono leaves the other forms disabled.
+        Me.DialogResult = DialogResult.Cancel
     End Sub
 
     Private Sub frmMsgBox_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
