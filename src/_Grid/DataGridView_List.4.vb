@@ -251,7 +251,7 @@ Namespace _Grid
                                         If iIndex >= 0 Then
                                             With Me.Columns.Item(iIndex)
                                                 .Visible = aELement(i).bVisible
-                                                .DisplayIndex = aELement(i).DisplayIndex
+                                                _DisplayIndexSet(Me.Columns.Item(iIndex), aELement(i).DisplayIndex)
                                             End With
                                         End If
                                 End Select
@@ -267,13 +267,13 @@ Namespace _Grid
                                     iIndex = _ColumnIndexFromFieldname(aELement(i).ColumnName)
                                     With Me.Columns.Item(iIndex)
                                         .Visible = aELement(i).bVisible
-                                        .DisplayIndex = Me.Columns.Count - 1
+                                        _DisplayIndexSet(Me.Columns.Item(iIndex), Me.Columns.Count - 1)
                                     End With
                                 Case EnumGridColumnType.Nested
                                     iIndex = _ColumnIndexFromFieldname(aELement(i).ColumnName)
                                     With Me.Columns.Item(iIndex)
                                         .Visible = aELement(i).bVisible
-                                        .DisplayIndex = 0
+                                        _DisplayIndexSet(Me.Columns.Item(iIndex), 0)
                                     End With
                             End Select
                         Next i
@@ -437,6 +437,22 @@ Namespace _Grid
                 End If
             Catch
             End Try
+        End Sub
+
+        ''' <summary>
+        ''' Sets a column's DisplayIndex moving the others aside. Mono only sorts the columns by the
+        ''' new value, so a tie with the column already there can leave it one place off: then the
+        ''' columns from there on are sent past the last one, one by one, in the wanted order.
+        ''' </summary>
+        Friend Shared Sub _DisplayIndexSet(ByVal oColumn As DataGridViewColumn, ByVal iIndex As Integer)
+            oColumn.DisplayIndex = iIndex
+            If oColumn.DisplayIndex <> iIndex Then
+                Dim oOrder As List(Of DataGridViewColumn) = oColumn.DataGridView.Columns.Cast(Of DataGridViewColumn).Where(Function(c) c IsNot oColumn).OrderBy(Function(c) c.DisplayIndex).ToList()
+                oOrder.Insert(iIndex, oColumn)
+                For Each oAfter As DataGridViewColumn In oOrder.Skip(Math.Max(0, iIndex - 1))
+                    oAfter.DisplayIndex = oOrder.Count
+                Next
+            End If
         End Sub
 
     End Class

@@ -668,9 +668,9 @@ Namespace _Grid
                                 ' DisplayIndex must stay below Columns.Count or the grid throws,
                                 ' so a saved index that is too large moves the column to the end.
                                 If ColumnOrder(i).DisplayIndex < Me.Columns.Count Then
-                                    Me.Columns.Item(iPosColum).DisplayIndex = ColumnOrder(i).DisplayIndex
+                                    _DisplayIndexSet(Me.Columns.Item(iPosColum), ColumnOrder(i).DisplayIndex)
                                 Else
-                                    Me.Columns.Item(iPosColum).DisplayIndex = Me.Columns.Count - 1
+                                    _DisplayIndexSet(Me.Columns.Item(iPosColum), Me.Columns.Count - 1)
                                 End If
 
                                 Me.Columns.Item(iPosColum).Visible = If(ColumnOrder(i).Visible = 0, False, True)

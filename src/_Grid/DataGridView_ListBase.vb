@@ -1211,9 +1211,9 @@ Public Class DataGridView_ListBase
           Me.Columns(iSortIndex).Width = aSorter(iColumnIndex).Width
           ' A saved index beyond the current column count is clamped to the last position.
           If aSorter(iColumnIndex).DisplayIndex >= Me.Columns.Count Then
-            Me.Columns(iSortIndex).DisplayIndex = Me.Columns.Count - 1
+            DataGridView_List._DisplayIndexSet(Me.Columns(iSortIndex), Me.Columns.Count - 1)
           Else
-            Me.Columns(iSortIndex).DisplayIndex = aSorter(iColumnIndex).DisplayIndex
+            DataGridView_List._DisplayIndexSet(Me.Columns(iSortIndex), aSorter(iColumnIndex).DisplayIndex)
           End If
           ' Visible is held as an Integer, where a converted True becomes -1. Any non-zero value
           ' therefore means visible.

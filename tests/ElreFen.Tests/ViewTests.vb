@@ -103,4 +103,97 @@ Public Class ViewTests
             Assert.Equal("", oGrid._ViewUsed)
         End Using
     End Sub
+    <Fact>
+    Public Sub Views_ByName_DefaultFileAtStart_LastFileAfterUserChanges()
+        Dim sFolder = NewFolder()
+        Dim sDefault = IO.Path.Combine(sFolder, "narrow"), sLast = IO.Path.Combine(sFolder, "last")
+        Dim oGrid = NewGrid(NewTable().DefaultView)
+        oGrid._ViewFolder = sFolder
+        Using oForm = Host(oGrid)
+            oGrid.Columns("Name").Width = 140
+            oGrid._Perform_ViewSave("narrow")
+            oGrid.Columns("Name").Width = 100
+            oGrid._Perform_ViewLoad(sDefault, False)
+            Assert.Equal(140, oGrid.Columns("Name").Width)
+        End Using
+
+        ' The default view loads at start; a sort and a resize by the user go to the last file.
+        Dim iId As Integer
+        oGrid = NewGrid(NewTable().DefaultView)
+        Using oForm = Host(oGrid)
+            oGrid._ViewDefaultFile = sDefault
+            Assert.Equal(140, oGrid.Columns("Name").Width)
+            oGrid._ViewLastFile = sLast
+            XInput.Click(oGrid, CellPoint(oGrid, "Born", -1))
+            Assert.True(IO.File.Exists(sLast & ".xml"))
+            Dim oRect = oGrid.GetCellDisplayRectangle(oGrid.Columns("ID").Index, -1, False)
+            XInput.Drag(oGrid, New Point(oRect.Right - 1, oRect.Y + oRect.Height \ 2), oGrid, New Point(oRect.Right + 30, oRect.Y + oRect.Height \ 2))
+            iId = oGrid.Columns("ID").Width
+            Assert.InRange(iId, 60, 90)
+        End Using
+
+        ' The last file comes before the default one.
+        oGrid = NewGrid(NewTable().DefaultView)
+        Using oForm = Host(oGrid)
+            oGrid._ViewLastFile = sLast
+            oGrid._ViewDefaultFile = sDefault
+            Assert.Equal("Born", oGrid._Sort)
+            Assert.Equal(iId, oGrid.Columns("ID").Width)
+            Assert.Equal(140, oGrid.Columns("Name").Width)
+        End Using
+    End Sub
+    <Fact>
+    Public Sub ColumnLayout_DialogHidesAndOrdersColumns()
+        Dim oGrid = NewGrid(NewTable().DefaultView)
+        Using oForm = Host(NewBar(oGrid))
+            Dim oBar = DirectCast(oGrid.Parent, DataGridView_ListButton)
+            WaitVisible(oBar.btnColumnLayout)
+            Dim vShown As String() = Nothing, sHide As String = Nothing
+            OnDialog(Sub(f)
+                         Dim lstShow = DirectCast(f.Controls.Find("lstToShow", True)(0), ListBox)
+                         vShown = lstShow.Items.Cast(Of Object).Select(Function(o) o.ToString()).ToArray()
+                         sHide = f.Controls.Find("lblToHide", True)(0).Text
+                         lstShow.SetSelected(Array.IndexOf(vShown, "Kind"), True)
+                         DirectCast(f.Controls.Find("btnMoveToHide", True)(0), Button).PerformClick()
+                         Dim rBorn = lstShow.GetItemRectangle(3), rLength = lstShow.GetItemRectangle(2)
+                         XInput.Drag(lstShow, New Point(10, rBorn.Y + 3), lstShow, New Point(10, rLength.Y + 3))
+                         Find(Of CButton)(f, "Save").PerformClick()
+                     End Sub)
+            oBar.btnColumnLayout.PerformClick()
+            Assert.Equal({"ID", "Name", "Length", "Born", "Active", "Kind"}, vShown)
+            Assert.Equal("Hide", sHide)
+            Assert.False(oGrid.Columns("Kind").Visible)
+            Assert.Equal({"ID", "Name", "Born", "Length", "Active"}, oGrid.Columns.Cast(Of DataGridViewColumn).Where(Function(c) c.Visible AndAlso c.HeaderText <> "").OrderBy(Function(c) c.DisplayIndex).Select(Function(c) c.Name))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Texts_CaptionsOfDialogsAndTooltipsOfTheBar()
+        Dim oGrid = NewGrid(NewTable().DefaultView)
+        Using oForm = Host(NewBar(oGrid))
+            Dim oBar = DirectCast(oGrid.Parent, DataGridView_ListButton)
+            oBar(DataGridView_List.EnumGridText.View_Save) = "Salva vista"
+            oBar(DataGridView_List.EnumGridText.Filter) = "Filtro"
+            oBar(DataGridView_List.EnumGridText.View_Button_Save) = "Salva"
+            oBar(DataGridView_List.EnumGridText.View_Button_Cancel) = "Annulla"
+            oGrid._Text(DataGridView_List.EnumGridText.View) = "Vista"
+            oGrid._Text(DataGridView_List.EnumGridText.Column_Hide) = "Nascondi"
+            Assert.Equal("Salva vista", oBar.oToolTip.GetToolTip(oBar.btnViewSave))
+            Assert.Equal("Filtro", oBar.oToolTip.GetToolTip(oBar.btnFilter))
+            WaitVisible(oBar.btnViewSave)
+
+            Dim vCaption As New List(Of String)
+            OnDialog(Sub(f)
+                         vCaption.AddRange({f.Text, f.Controls.Find("lblToHide", True)(0).Text, f.Controls.Find("lblToShow", True)(0).Text})
+                         Find(Of CButton)(f, "Annulla").PerformClick()
+                     End Sub)
+            oBar.btnColumnLayout.PerformClick()
+            OnDialog(Sub(f)
+                         vCaption.Add(f.Text)
+                         Find(Of CButton)(f, "Annulla").PerformClick()
+                     End Sub)
+            oBar.btnViewSave.PerformClick()
+            Assert.Equal({"Vista ", "Nascondi", "Show", "Vista"}, vCaption)
+        End Using
+    End Sub
 End Class
