@@ -334,6 +334,9 @@ Public Class DataGridView_ListBase
       Next
       '--- Conferma riga aggiunta
       dViewRow.EndEdit()
+      ' Mono's DataView tells the grid of the new row at AddNew and again at EndEdit: the grid is
+      ' laid on the view again so that it holds each row once.
+      If Rows.Count > DataSource.Count Then CType(BindingContext(DataSource), CurrencyManager).Refresh()
 
       '--- Restituisce la riga creata
       dRow = dViewRow.Row
@@ -867,6 +870,11 @@ Public Class DataGridView_ListBase
       End Select
     End If
   End Sub
+  Protected Overrides Function ProcessDataGridViewKey(ByVal e As KeyEventArgs) As Boolean
+    ' A key a KeyDown handler took stays taken: Mono's grid would go on to move or edit.
+    If e.Handled Then Return True
+    Return MyBase.ProcessDataGridViewKey(e)
+  End Function
   ''' <summary>
   ''' Losing focus ends any drag or drop in progress. _evDropEnd is raised only if one was active.
   ''' </summary>

@@ -76,20 +76,18 @@ Public Module GridHelper
     End Function
 
     ''' <summary>
-    ''' Sends a key down to the focused grid the way the message loop does: first the command and
-    ''' dialog keys, then the window procedure.
+    ''' Sends a key down to the focused grid the way the message loop does: command keys, then
+    ''' dialog keys unless the control takes the key as input, then the key events.
     ''' </summary>
     Public Sub PressKey(oGrid As Control, eKey As Keys)
         oGrid.Focus()
-        Dim bControl = (eKey And Keys.Control) = Keys.Control
-        Dim bShift = (eKey And Keys.Shift) = Keys.Shift
-        Dim e As New KeyEventArgs(eKey)
-        Dim oProcess = GetType(Control).GetMethod("ProcessCmdKey", BindingFlags.NonPublic Or BindingFlags.Instance)
-        Dim oDialog = GetType(Control).GetMethod("ProcessDialogKey", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Dim oFlags = BindingFlags.NonPublic Or BindingFlags.Instance
         Dim oMsg = Message.Create(oGrid.Handle, &H100, New IntPtr(eKey And Keys.KeyCode), IntPtr.Zero)
-        If CBool(oProcess.Invoke(oGrid, New Object() {oMsg, eKey})) Then Pump() : Exit Sub
-        If CBool(oDialog.Invoke(oGrid, New Object() {eKey})) Then Pump() : Exit Sub
-        CallProtected(oGrid, "OnKeyDown", e)
+        Dim oArgs = New Object() {oMsg, eKey}
+        If CBool(oGrid.GetType().GetMethod("ProcessCmdKey", oFlags).Invoke(oGrid, oArgs)) Then Pump() : Exit Sub
+        If Not CBool(oGrid.GetType().GetMethod("IsInputKey", oFlags).Invoke(oGrid, New Object() {eKey})) AndAlso
+            CBool(oGrid.GetType().GetMethod("ProcessDialogKey", oFlags).Invoke(oGrid, New Object() {eKey})) Then Pump() : Exit Sub
+        CallProtected(oGrid, "OnKeyDown", New KeyEventArgs(eKey))
         Pump()
     End Sub
 
