@@ -19,14 +19,14 @@ Public Class DataGridView_ListBase
     Dispose(True)
     GC.SuppressFinalize(Me)
   End Sub
-  Private Overloads Sub Dispose(ByVal disposing As Boolean)
+  Protected Overrides Sub Dispose(ByVal disposing As Boolean)
     If Not Me.disposed Then
       If disposing Then
       End If
       Me.disposed = True
       Local_Finalize()
       Try
-        MyBase.Dispose()
+        MyBase.Dispose(disposing)
       Catch ex As Exception
       End Try
     End If
@@ -334,6 +334,9 @@ Public Class DataGridView_ListBase
       Next
       '--- Conferma riga aggiunta
       dViewRow.EndEdit()
+      ' Mono's DataView tells the grid of the new row at AddNew and again at EndEdit: the grid is
+      ' laid on the view again so that it holds each row once.
+      If Rows.Count > DataSource.Count Then CType(BindingContext(DataSource), CurrencyManager).Refresh()
 
       '--- Restituisce la riga creata
       dRow = dViewRow.Row
@@ -867,6 +870,11 @@ Public Class DataGridView_ListBase
       End Select
     End If
   End Sub
+  Protected Overrides Function ProcessDataGridViewKey(ByVal e As KeyEventArgs) As Boolean
+    ' A key a KeyDown handler took stays taken: Mono's grid would go on to move or edit.
+    If e.Handled Then Return True
+    Return MyBase.ProcessDataGridViewKey(e)
+  End Function
   ''' <summary>
   ''' Losing focus ends any drag or drop in progress. _evDropEnd is raised only if one was active.
   ''' </summary>
@@ -1211,9 +1219,9 @@ Public Class DataGridView_ListBase
           Me.Columns(iSortIndex).Width = aSorter(iColumnIndex).Width
           ' A saved index beyond the current column count is clamped to the last position.
           If aSorter(iColumnIndex).DisplayIndex >= Me.Columns.Count Then
-            Me.Columns(iSortIndex).DisplayIndex = Me.Columns.Count - 1
+            DataGridView_List._DisplayIndexSet(Me.Columns(iSortIndex), Me.Columns.Count - 1)
           Else
-            Me.Columns(iSortIndex).DisplayIndex = aSorter(iColumnIndex).DisplayIndex
+            DataGridView_List._DisplayIndexSet(Me.Columns(iSortIndex), aSorter(iColumnIndex).DisplayIndex)
           End If
           ' Visible is held as an Integer, where a converted True becomes -1. Any non-zero value
           ' therefore means visible.
