@@ -442,7 +442,9 @@ Namespace _AudioMeter
             If oShowLabels.Count > 0 Then
                 ' The number is stored as it is; it is not checked against the members of
                 ' EnumLabels.
-                Integer.TryParse(oShowLabels.Item(0).InnerText, Me.m_ShowLabels)
+                Dim iShowLabels As Integer
+                Integer.TryParse(oShowLabels.Item(0).InnerText, iShowLabels)
+                Me.m_ShowLabels = iShowLabels
             End If
             oShowLabels = Nothing
 
@@ -462,8 +464,8 @@ Namespace _AudioMeter
             writer.WriteElementString("MaxValue", Me.m_Max)
             writer.WriteElementString("BlockSize", Me.m_BlockSize)
             writer.WriteElementString("BlockDistance", Me.m_BlockDistance)
-            writer.WriteElementString("MinValue", Me.m_Min)
-            writer.WriteElementString("MaxValue", Me.m_Max)
+            writer.WriteElementString("ValueLimit", Me.m_ValueLimit)
+            writer.WriteElementString("ValuePeak", Me.m_ValuePeak)
             writer.WriteElementString("BlendLimit", Me.m_BlendLimit)
             writer.WriteElementString("BlendPeak", Me.m_BlendPeak)
             writer.WriteElementString("ColorLimit", Me._ColorToString(Me.m_ColorLimit))

@@ -81,6 +81,10 @@ Public Class CButton
         Public MenuContextIconSize As Size
     End Structure
     Private stPrivate As S_Private
+    ''' <summary>
+    ''' Pixels the text and image move right and down in the pressed states.
+    ''' </summary>
+    Protected iOffsetDown As Integer = 2
 
     <Description("Mode to fill button")> _
     <DefaultValue(GetType(LinearGradientMode), "LinearGradientMode.Vertical")> _
@@ -1073,8 +1077,8 @@ Public Class CButton
                             Case EnumImages.DownNormal, EnumImages.DownNormalOver, _
                             EnumImages.GotFocusDownNormal, EnumImages.GotFocusDownNormalOver, _
                             EnumImages.DisableDown
-                                ' Pressed states shift the text 2 px right and down.
-                                cr.Offset(2, 2)
+                                ' Pressed states shift the text iOffsetDown px right and down.
+                                cr.Offset(iOffsetDown, iOffsetDown)
                         End Select
                         ' The shadow is drawn 1 px down and right first, so the main text covers
                         ' most of it. Transparent turns the shadow off. Disabled states use fixed
@@ -1260,9 +1264,9 @@ Public Class CButton
                 Select Case iImg
                     Case EnumImages.DownNormal, EnumImages.DownNormalOver, _
                          EnumImages.GotFocusDownNormal, EnumImages.GotFocusDownNormalOver, EnumImages.DisableDown
-                        ' Pressed states shift the image 2 px, like the text.
-                        x += 2
-                        y += 2
+                        ' Pressed states shift the image iOffsetDown px, like the text.
+                        x += iOffsetDown
+                        y += iOffsetDown
                 End Select
                 Select Case iImg
                     Case EnumImages.DisableDown, EnumImages.DisableNormal
