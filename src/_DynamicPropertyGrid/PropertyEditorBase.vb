@@ -15,6 +15,7 @@ Namespace _DynamicPropertyGrid
         ''' Kept for the length of one edit, so CloseDropDownWindow can reach it.
         ''' </summary>
         Private editorService As IWindowsFormsEditorService
+        Private oEditControl As Control
 
         Protected MustOverride Function GetEditControl(ByVal PropertyName As String, ByVal CurrentValue As Object) As Control
 
@@ -34,11 +35,12 @@ Namespace _DynamicPropertyGrid
 
                 If editorService IsNot Nothing Then
                     Dim sName As String = context.PropertyDescriptor.Name
-                    Dim oControl As Control = GetEditControl(sName, value)
+                    oEditControl = GetEditControl(sName, value)
                     ' This blocks until the drop-down closes.
-                    editorService.DropDownControl(oControl)
-                    value = GetEditedValue(oControl, sName, value)
+                    editorService.DropDownControl(oEditControl)
+                    value = GetEditedValue(oEditControl, sName, value)
                     editorService = Nothing
+                    oEditControl = Nothing
                 End If
             End If
 
@@ -51,10 +53,13 @@ Namespace _DynamicPropertyGrid
         End Function
 
         ''' <summary>
-        ''' Closes the drop-down of the edit in progress; outside an edit it does nothing.
+        ''' Closes the drop-down of the edit in progress while it is on screen. Mono hides the edit
+        ''' control as it places it in the hidden drop-down; closing then would leave an empty
+        ''' drop-down open.
         ''' </summary>
         Protected Sub CloseDropDownWindow()
-            If editorService IsNot Nothing Then editorService.CloseDropDown()
+            If editorService Is Nothing OrElse oEditControl Is Nothing Then Exit Sub
+            If oEditControl.Parent IsNot Nothing AndAlso oEditControl.Parent.Visible Then editorService.CloseDropDown()
         End Sub
 
     End Class
