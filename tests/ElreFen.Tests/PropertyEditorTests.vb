@@ -107,4 +107,84 @@ Public Class PropertyEditorTests
             Assert.Equal("one" & vbCrLf & "two", oBag.oValues.Notes)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub ModalEditors_FileDialogFromAttribute_AndFolderDialog()
+        Dim oBag As New DynamicValues
+        Dim sFile As String = Path.Combine(Path.GetTempPath(), "pe_" & Guid.NewGuid().ToString("N") & ".txt")
+        Dim sTemp As String = Path.GetTempPath().TrimEnd(Path.DirectorySeparatorChar)
+        Dim sTitle As String = Nothing
+        Dim oGrid As New PropertyGrid With {.Dock = DockStyle.Fill, .SelectedObject = oBag}
+        Using oForm = Host(oGrid)
+            OnDialog(Sub(oDialog)
+                         sTitle = oDialog.Text
+                         AllControls(oDialog).OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = sFile
+                         Find(Of Button)(oDialog, "Save").PerformClick()
+                     End Sub)
+            ClickEditButton(oGrid, "Target")
+            Assert.Equal("Export to", sTitle)
+            Assert.Equal(sFile, oBag.oValues.Target)
+
+            OnDialog(Sub(oDialog)
+                         sTitle = oDialog.Text
+                         Find(Of Button)(oDialog, "Cancel").PerformClick()
+                     End Sub)
+            ClickEditButton(oGrid, "Source")
+            Assert.Equal("Select file", sTitle)
+            Assert.Equal("", oBag.oValues.Source)
+
+            oBag.oValues.Folder = sTemp
+            oGrid.Refresh()
+            Dim bWhere As Boolean
+            OnDialog(Sub(oDialog)
+                         bWhere = Find(Of Control)(oDialog, "Where") IsNot Nothing
+                         Find(Of Button)(oDialog, "OK").PerformClick()
+                     End Sub)
+            ClickEditButton(oGrid, "Folder")
+            Assert.True(bWhere)
+            Assert.Equal(sTemp, oBag.oValues.Folder)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ListAndCheckBox_OfferTheListAndPaintTheCheck()
+        Dim oBag As New DynamicValues
+        Dim oGrid As New PropertyGrid With {.Dock = DockStyle.Fill, .SelectedObject = oBag}
+        Using oForm = Host(oGrid)
+            Dim oChoice = DirectCast(GridItem(oGrid, "Choice"), ITypeDescriptorContext)
+            Dim oConverter = oChoice.PropertyDescriptor.Converter
+            Assert.True(oConverter.GetStandardValuesExclusive(oChoice))
+            Assert.Equal({"Red", "Green"}, oConverter.GetStandardValues(oChoice).Cast(Of String)())
+
+            Dim oActive = GridItem(oGrid, "Active")
+            Dim oEditor = DirectCast(oActive.PropertyDescriptor.GetEditor(GetType(UITypeEditor)), UITypeEditor)
+            Assert.True(oEditor.GetPaintValueSupported(DirectCast(oActive, ITypeDescriptorContext)))
+            Assert.NotEqual(Painted(oEditor, False), Painted(oEditor, True))
+        End Using
+    End Sub
+
+    Private Iterator Function AllControls(oParent As Control) As IEnumerable(Of Control)
+        For Each oChild As Control In oParent.Controls
+            Yield oChild
+            For Each oGrandChild In AllControls(oChild)
+                Yield oGrandChild
+            Next
+        Next
+    End Function
+
+    ''' <summary>
+    ''' The pixels the editor paints for the value into a 20x20 box.
+    ''' </summary>
+    Private Function Painted(oEditor As UITypeEditor, bValue As Boolean) As String
+        Using oBmp As New Bitmap(20, 20), g = Graphics.FromImage(oBmp)
+            oEditor.PaintValue(bValue, g, New Rectangle(0, 0, 20, 20))
+            Dim oSb As New Text.StringBuilder()
+            For x As Integer = 0 To 19
+                For y As Integer = 0 To 19
+                    oSb.Append(oBmp.GetPixel(x, y).ToArgb())
+                Next
+            Next
+            Return oSb.ToString()
+        End Using
+    End Function
 End Class
