@@ -557,9 +557,6 @@ Partial Public Class DataGridView_List
 							For rep As Integer = 0 To dispIndex.Count - 1
 								Columns(rep).DisplayIndex = dispIndex(rep)
 							Next
-							' Mono shifts no other column on a new DisplayIndex and puts the lower column
-							' first on a tie, so there the filler only goes last past the last index.
-							If Columns(indexFalse).DisplayIndex < Columns.Count - 1 Then Columns(indexFalse).DisplayIndex = Columns.Count
 						End If
 					Catch ex As Exception
 						' A failed reorder is treated as having no filler column, which also

@@ -21,10 +21,14 @@ Public Class CButtonTests
     Public Sub Draws_ColoursAndHover()
         Dim oButton As New CButton With {.Width = 80, .Height = 30, ._Color1 = Color.Red, ._Color2 = Color.Red, ._ColorMouseOver1 = Color.Blue, ._ColorMouseOver2 = Color.Blue, ._RoundedCorner = 6}
         Using oForm = Host(oButton)
+            XInput.MoveTo(oForm, New Point(300, 300))
+            Pump()
             Assert.Equal(Color.Red.ToArgb(), Render(oButton).GetPixel(10, 15).ToArgb())
-            Fire(oButton, "OnMouseMove", New MouseEventArgs(MouseButtons.None, 0, 10, 10, 0))
+            XInput.MoveTo(oButton, New Point(10, 10))
+            Pump()
             Assert.Equal(Color.Blue.ToArgb(), Render(oButton).GetPixel(10, 15).ToArgb())
-            Fire(oButton, "OnMouseLeave", EventArgs.Empty)
+            XInput.MoveTo(oForm, New Point(300, 300))
+            Pump()
             Assert.Equal(Color.Red.ToArgb(), Render(oButton).GetPixel(10, 15).ToArgb())
         End Using
     End Sub

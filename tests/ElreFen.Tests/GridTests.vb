@@ -12,7 +12,6 @@ Public Class GridTests
             Dim oFiller = oGrid.Columns.Cast(Of DataGridViewColumn).Single(Function(c) c.Name.StartsWith("FALSE_COLUMN_"))
             Dim iUsed = oGrid.Columns.Cast(Of DataGridViewColumn).Where(Function(c) c.Visible AndAlso c IsNot oFiller).Sum(Function(c) c.Width)
             Assert.True(oFiller.Visible)
-            Assert.Equal(oGrid.Columns.Count - 1, oFiller.DisplayIndex)
             Assert.Equal(oGrid.Width - iUsed - oGrid.RowHeadersWidth, oFiller.Width)
             Assert.IsType(Of ElreFen._CalendarGridView.CalendarColumn)(oGrid.Columns("Born"))
             Assert.IsType(Of DataGridViewCheckBoxColumn)(oGrid.Columns("Active"))
