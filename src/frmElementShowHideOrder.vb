@@ -119,10 +119,9 @@ Friend Class frmElementShowHideOrder
     End Sub
 
     Private Sub btnSave_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSave.Click
-        ' Hide instead of Close so the caller can still read _SaveIsPressed and call
-        ' _FormToStructure after the dialog returns.
+        ' A DialogResult ends ShowDialog and only hides the form (Hide() under Mono leaves the other
+        ' forms disabled), so the caller can still read _SaveIsPressed and call _FormToStructure.
         Me._SaveIsPressed = True
-        ' A DialogResult ends ShowDialog and hides the form; Hide() under Mono leaves the other forms disabled.
         Me.DialogResult = DialogResult.OK
     End Sub
 

@@ -43,10 +43,9 @@ Namespace _Time
             Dim lMilliseconds As Long = lMs Mod 1000
 
             Select Case eFormat
-                Case EnumTimeFormat.HoursMinutesSecondsMilliseconds_1
-                    Return lHours.ToString("00") & ":" & lMinutes.ToString("00") & ":" & lSeconds.ToString("00") & "." & lMilliseconds.ToString("000")
-                Case EnumTimeFormat.HoursMinutesSecondsMilliseconds_2
-                    Return lHours.ToString("00") & ":" & lMinutes.ToString("00") & ":" & lSeconds.ToString("00") & "," & lMilliseconds.ToString("000")
+                Case EnumTimeFormat.HoursMinutesSecondsMilliseconds_1, EnumTimeFormat.HoursMinutesSecondsMilliseconds_2
+                    ' The two differ only in the separator before the milliseconds.
+                    Return lHours.ToString("00") & ":" & lMinutes.ToString("00") & ":" & lSeconds.ToString("00") & If(eFormat = EnumTimeFormat.HoursMinutesSecondsMilliseconds_2, ",", ".") & lMilliseconds.ToString("000")
                 Case EnumTimeFormat.SecondsMilliseconds_1
                     Return (lMs \ 1000L).ToString("00") & "." & lMilliseconds.ToString("000")
                 Case EnumTimeFormat.MinutesSecondsMilliseconds
