@@ -90,7 +90,6 @@ Partial Class frmDescription
         Me.AutoScaleDimensions = New System.Drawing.SizeF(8.0!, 16.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.BackColor = System.Drawing.Color.FromArgb(CType(CType(176, Byte), Integer), CType(CType(176, Byte), Integer), CType(CType(176, Byte), Integer))
-        Me.ClientSize = New System.Drawing.Size(563, 102)
         Me.ControlBox = False
         Me.Controls.Add(Me.txtInput)
         Me.Controls.Add(Me.btnCancel)
@@ -102,6 +101,7 @@ Partial Class frmDescription
         Me.ShowInTaskbar = False
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
         Me.Text = "Description"
+        Me.ClientSize = New System.Drawing.Size(563, 102)
         Me.ResumeLayout(False)
         Me.PerformLayout()
 

@@ -209,7 +209,6 @@ Partial Class frmElementShowHideOrder
         Me.AutoScaleDimensions = New System.Drawing.SizeF(8.0!, 16.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.BackColor = System.Drawing.Color.FromArgb(CType(CType(176, Byte), Integer), CType(CType(176, Byte), Integer), CType(CType(176, Byte), Integer))
-        Me.ClientSize = New System.Drawing.Size(682, 550)
         Me.ControlBox = False
         Me.Controls.Add(Me.lblToHide)
         Me.Controls.Add(Me.lstToHide)
@@ -228,6 +227,7 @@ Partial Class frmElementShowHideOrder
         Me.ShowInTaskbar = False
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
         Me.Text = "Show Hide Order"
+        Me.ClientSize = New System.Drawing.Size(682, 550)
         Me.ResumeLayout(False)
         Me.PerformLayout()
 

@@ -442,19 +442,12 @@ Friend Class frmElementShowHideOrder
         ' Index 0 is the Show list's state.
         iSelectedIndex = vListBox(0).SelectedIndex
         If iSelectedIndex >= 0 AndAlso iSelectedIndex < iListboxCount Then
-            ' Only SelectionMode.One is handled; in any other mode the button leaves the list
-            ' unchanged.
-            Select Case Me.lstToShow.SelectionMode
-                Case SelectionMode.One
-                    'If we reach the start of the listbox, the loop restarts at the end of the listbox
-                    If (iSelectedIndex - 1) < 0 Then
-                        iIndex = iListboxCount - 1
-                    Else
-                        iIndex = iSelectedIndex - 1
-                    End If
-                Case Else
-                    Exit Sub
-            End Select
+            'If we reach the start of the listbox, the loop restarts at the end of the listbox
+            If (iSelectedIndex - 1) < 0 Then
+                iIndex = iListboxCount - 1
+            Else
+                iIndex = iSelectedIndex - 1
+            End If
             Call Me._ItemShift(lstToShow, vListBox(0).SelectedIndex, iIndex)
         End If
     End Sub
@@ -467,17 +460,12 @@ Friend Class frmElementShowHideOrder
         iListboxCount = Me.lstToShow.Items.Count
         iSelectedIndex = vListBox(0).SelectedIndex
         If iSelectedIndex >= 0 AndAlso iSelectedIndex < iListboxCount Then
-            Select Case Me.lstToShow.SelectionMode
-                Case SelectionMode.One
-                    'If we reach the end of the listbox, the loop restarts at the start of the listbox
-                    If (iSelectedIndex + 1) < iListboxCount Then
-                        iIndex = iSelectedIndex + 1
-                    Else
-                        iIndex = 0
-                    End If
-                Case Else
-                    Exit Sub
-            End Select
+            'If we reach the end of the listbox, the loop restarts at the start of the listbox
+            If (iSelectedIndex + 1) < iListboxCount Then
+                iIndex = iSelectedIndex + 1
+            Else
+                iIndex = 0
+            End If
             Call Me._ItemShift(lstToShow, vListBox(0).SelectedIndex, iIndex)
         End If
     End Sub

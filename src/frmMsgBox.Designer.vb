@@ -181,7 +181,6 @@ Partial Class frmMsgBox
         Me.AutoScaleDimensions = New System.Drawing.SizeF(8.0!, 16.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.BackColor = System.Drawing.Color.FromArgb(CType(CType(176, Byte), Integer), CType(CType(176, Byte), Integer), CType(CType(176, Byte), Integer))
-        Me.ClientSize = New System.Drawing.Size(589, 203)
         Me.ControlBox = False
         Me.Controls.Add(Me.txtMsgBox)
         Me.Controls.Add(Me.picMsgBox)
@@ -195,6 +194,7 @@ Partial Class frmMsgBox
         Me.Name = "frmMsgBox"
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
         Me.Text = " "
+        Me.ClientSize = New System.Drawing.Size(589, 203)
         CType(Me.picMsgBox, System.ComponentModel.ISupportInitialize).EndInit()
         Me.ResumeLayout(False)
         Me.PerformLayout()

@@ -351,6 +351,7 @@ Friend Class frmMsgBox
             If (Me.stPrivate.DefaultButton >= 1) AndAlso (Not Me.stPrivate.DefaultButton > Me.stPrivate.Button.Number) Then
                 ' An out-of-range DefaultButton leaves the focus where it is.
                 Me.stPrivate.vButton(Me.stPrivate.DefaultButton - 1).Focus()
+                Me.AcceptButton = Me.stPrivate.vButton(Me.stPrivate.DefaultButton - 1)
             End If
         Catch ex As Exception
 

@@ -8,21 +8,37 @@ Public Class DialogsTests
         Return oForm.Controls.OfType(Of ElreFen._Button.CButton)().Where(Function(b) b.Visible).OrderBy(Function(b) b.Left).ToList()
     End Function
 
+    ''' <summary>
+    ''' The dialog's buttons cut by its bottom or right edge.
+    ''' </summary>
+    Private Shared Function ButtonsOutside(oForm As Form) As List(Of String)
+        Return oForm.Controls.OfType(Of ButtonBase)().Where(Function(b) b.Visible AndAlso Not oForm.ClientRectangle.Contains(b.Bounds)).Select(Function(b) b.Name & b.Bounds.ToString).ToList()
+    End Function
+
     <Fact>
     Public Sub MsgBox_Question_ReturnsPressedButton()
+        Dim vOutside As New List(Of String)
         Dim vCaptions As List(Of String) = Nothing
         Dim sMessage As String = Nothing
         OnDialog(Sub(f)
                      vCaptions = Buttons(f).Select(Function(b) b.Text).ToList()
                      sMessage = f.Controls.OfType(Of TextBox)().First().Text
+                     vOutside.AddRange(ButtonsOutside(f))
                      Buttons(f)(1).PerformClick()
                  End Sub)
-        Assert.Equal(DialogResult.No, MsgBox._Question("Go on?", 1, "Yes", "No", "Cancel"))
+        Assert.Equal(DialogResult.No, MsgBox._Question("Go on?", 1, "Yes", "No", "Cancel", Title:="Ask"))
         Assert.Equal({"Yes", "No", "Cancel"}, vCaptions)
         Assert.Equal("Go on?", sMessage)
 
-        OnDialog(Sub(f) Buttons(f)(2).PerformClick())
-        Assert.Equal(DialogResult.Cancel, MsgBox._Question("Go on?", 1, "Yes", "No", "Cancel"))
+        ' Return in the message presses the default button, well before the timeout would.
+        OnDialog(Sub(f)
+                     XInput.Click(f.Controls.OfType(Of TextBox)().First(), New Point(5, 5))
+                     XInput.Key("Return")
+                 End Sub)
+        Dim oWatch = Stopwatch.StartNew()
+        Assert.Equal(DialogResult.No, MsgBox._Question("Go on?", 2, "Yes", "No", "Cancel", Exit_Timeout:=5000))
+        Assert.InRange(oWatch.ElapsedMilliseconds, 0, 3000)
+        Assert.True(vOutside.Count = 0, String.Join(" ", vOutside))
     End Sub
 
     <Fact>
@@ -55,9 +71,11 @@ Public Class DialogsTests
 
     <Fact>
     Public Sub Description_SaveReturnsEditedText_CancelKeepsOld()
+        Dim vOutside As New List(Of String)
         Dim sValue = "old"
         OnDialog(Sub(f)
                      f.Controls.OfType(Of TextBox)().First().Text = "new"
+                     vOutside.AddRange(ButtonsOutside(f))
                      Find(Of ElreFen._Button.CButton)(f, "Keep").PerformClick()
                  End Sub)
         Assert.True(New Description()._Show("Name", "Drop", "Keep", sValue))
@@ -69,10 +87,12 @@ Public Class DialogsTests
                  End Sub)
         Assert.False(New Description()._Show("Name", "Drop", "Keep", sValue))
         Assert.Equal("new", sValue)
+        Assert.True(vOutside.Count = 0, String.Join(" ", vOutside))
     End Sub
 
     <Fact>
     Public Sub ElementShowHideOrder_MovesAndReordersElements()
+        Dim vOutside As New List(Of String)
         Dim vElement(3) As ElementShowHideOrder.S_Element
         For i = 0 To 3
             vElement(i) = New ElementShowHideOrder.S_Element With {.bEnabled = i < 3, .Title = "C" & i, .bVisible = i <> 2, .DisplayIndex = i, .ColumnNumber = i}
@@ -95,10 +115,16 @@ Public Class DialogsTests
                      Fire(lstShow, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, r1.X + 2, r1.Y + 2, 0))
                      Fire(lstShow, "OnMouseMove", New MouseEventArgs(MouseButtons.Left, 0, r0.X + 2, r0.Y + 2, 0))
                      Fire(lstShow, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, r0.X + 2, r0.Y + 2, 0))
+                     ' C1 back above C2 with the up arrow.
+                     Fire(lstShow, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, r1.X + 2, r1.Y + 2, 0))
+                     Fire(lstShow, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, r1.X + 2, r1.Y + 2, 0))
+                     DirectCast(Member(f, "btnMoveBefore"), Button).PerformClick()
+                     vOutside.AddRange(ButtonsOutside(f))
                      Find(Of ElreFen._Button.CButton)(f, "OK").PerformClick()
                  End Sub)
         Assert.True(New ElementShowHideOrder()._Show("Columns", "OK", "Cancel", "Show", "Hide", vElement))
         Assert.Equal({False, True, True}, vElement.Take(3).Select(Function(e) e.bVisible))
-        Assert.Equal({2, 1, 0, 3}, vElement.Select(Function(e) e.DisplayIndex))
+        Assert.Equal({2, 0, 1, 3}, vElement.Select(Function(e) e.DisplayIndex))
+        Assert.True(vOutside.Count = 0, String.Join(" ", vOutside))
     End Sub
 End Class
