@@ -7,10 +7,9 @@ Public Class CTabControl
     Inherits System.Windows.Forms.TabControl
     Private components As System.ComponentModel.Container = Nothing
     ''' <summary>
-    ''' Starts at 0, so tab 0 counts as hovered until the mouse first moves over a tab or leaves the
-    ''' control; with the default selection of 0 this looks the same as selected.
+    ''' Starts at -1, so no tab counts as hovered until the mouse first moves over one.
     ''' </summary>
-    Private hoverIndex As Integer
+    Private hoverIndex As Integer = -1
     Private FlagControl As Boolean = False
     Private Structure S_Private
         Public stringFormat As StringFormat
@@ -267,6 +266,8 @@ Public Class CTabControl
                 Else
                     BackC = _Backcolor
                 End If
+                ' The pages' gradient image is laid over the colour set below.
+                _CreateBackgroundImage()
                 ' Setting BackColor invalidates the page, so it is only assigned when it differs,
                 ' which avoids triggering a repaint on every paint.
                 For I = 0 To TabCount - 1
@@ -322,9 +323,9 @@ Public Class CTabControl
         End If
         For i = 0 To TabCount - 1
             If Not stPrivate.vBackgroundImage(i) Then
-                ' A gradient is used only when the first colour is set and differs from the
-                ' second; otherwise any background image is removed.
-                If Color1 <> Nothing AndAlso Color1 <> Color2 Then
+                ' A gradient is used only when both colours are set and differ; otherwise any
+                ' background image is removed.
+                If Color1 <> Nothing AndAlso Color2 <> Nothing AndAlso Color1 <> Color2 Then
                     ' One bitmap is made, sized from the first page that needs it; every other
                     ' page gets a clone stretched to its own size. Because of this, the shared
                     ' bitmap can be disposed after the loop.

@@ -26,18 +26,30 @@ Public Class ControlsTests
 
     <Fact>
     Public Sub CTabControl_DrawsSelectedAndUnselectedTabs()
-        Dim oTab As New CTabControl With {.Width = 300, .Height = 200, ._SelectedTabBackcolor = Color.Red, ._Backcolor = Color.Blue, ._HoverColor = Color.Lime}
+        Dim oTab As New CTabControl With {.Width = 300, .Height = 200, ._SelectedTabBackcolor = Color.Red, ._Backcolor = Color.Blue, ._HoverColor = Color.Lime, ._PageBackcolor = Color.Red, ._PageBackcolorTo = Color.Blue}
         oTab.TabPages.Add("One")
         oTab.TabPages.Add("Two")
+        oTab.SelectedIndex = 1
         Using oForm = Host(oTab)
-            Fire(oTab, "OnMouseLeave", EventArgs.Empty)
             Dim oBmp = Render(oTab)
             Dim r0 = oTab.GetTabRect(0), r1 = oTab.GetTabRect(1)
-            Assert.Equal(Color.Red.ToArgb(), oBmp.GetPixel(r0.Left + 3, r0.Top + 3).ToArgb())
-            Assert.Equal(Color.Blue.ToArgb(), oBmp.GetPixel(r1.Left + 3, r1.Top + 6).ToArgb())
-            Fire(oTab, "OnMouseMove", New MouseEventArgs(MouseButtons.None, 0, r1.Left + 5, r1.Top + 5, 0))
+            Assert.Equal(Color.Red.ToArgb(), oBmp.GetPixel(r1.Left + 3, r1.Top + 3).ToArgb())
+            Assert.Equal(Color.Blue.ToArgb(), oBmp.GetPixel(r0.Left + 3, r0.Top + 6).ToArgb())
+            Fire(oTab, "OnMouseMove", New MouseEventArgs(MouseButtons.None, 0, r0.Left + 5, r0.Top + 5, 0))
             oBmp = Render(oTab)
-            Assert.Equal(Color.Lime.ToArgb(), oBmp.GetPixel(r1.Left + 3, r1.Top + 6).ToArgb())
+            Assert.Equal(Color.Lime.ToArgb(), oBmp.GetPixel(r0.Left + 3, r0.Top + 6).ToArgb())
+            ' The page shades from red at the top to blue at the bottom.
+            oBmp = Render(oTab.TabPages(1))
+            Dim cTop = oBmp.GetPixel(5, 0), cBottom = oBmp.GetPixel(5, oBmp.Height - 1)
+            Assert.InRange(CInt(cTop.R) - cTop.B, 200, 255)
+            Assert.InRange(CInt(cBottom.B) - cBottom.R, 200, 255)
+            ' With no second colour a new page stays plain.
+            oTab._PageBackcolorTo = Nothing
+            oTab.TabPages.Add("Three")
+            oTab.SelectedIndex = 2
+            Pump()
+            oBmp = Render(oTab.TabPages(2))
+            Assert.Equal(oBmp.GetPixel(5, 0), oBmp.GetPixel(5, oBmp.Height \ 2))
         End Using
     End Sub
 
