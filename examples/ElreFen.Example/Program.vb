@@ -72,7 +72,10 @@ Public Class frmExample
         grdPeople._DataSource = oTable.DefaultView
         grdPeople._Activate = True
         grdPeople._Sort = "Name"
-        grdPeople._ViewLastFile = IO.Path.Combine(grdPeople._ViewFolder, "last")
+        ' The views folder holds the saved views only, which the load and delete menus list: the
+        ' last-view file lies beside it.
+        grdPeople._ViewLastFile = IO.Path.Combine(grdPeople._ViewFolder, "grdPeople_last")
+        grdPeople._ViewFolder = IO.Path.Combine(grdPeople._ViewFolder, "Views")
         barPeople._Add(grdPeople)
     End Sub
 

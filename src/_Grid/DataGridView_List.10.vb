@@ -310,7 +310,7 @@ Namespace _Grid
                                     End If
 
                                     If .Location.X <> oPoint.X OrElse .Location.Y <> iTop Then
-                                        .Location = New Point(oPoint.X, iTop)
+                                        .Location = oPoint
                                     End If
                                 Else
                                     If .Location.Equals(oPoint) = False Then .Location = oPoint

@@ -292,20 +292,21 @@ Namespace _Grid
                     oColumn = Nothing
                 Next
 
-                ' Without a data source the grid sorts itself, so stale glyphs on columns outside
-                ' the sort are cleared and the compare is run by hand.
-                If _DataSource Is Nothing Then
-                    For cnt = 0 To Columns.Count - 1
-                        If stPrivate.oSort.oColumnIndex.IndexOf(cnt) < 0 Then
-                            Dim oColumn As DataGridViewColumn
-                            oColumn = Columns(cnt)
-                            ' The enum converts to True for any direction other than
-                            ' SortOrder.None.
-                            If oColumn.HeaderCell.SortGlyphDirection Then oColumn.HeaderCell.SortGlyphDirection = SortOrder.None
-                            oColumn = Nothing
-                        End If
-                    Next
+                ' Stale glyphs on columns outside the sort are cleared (Mono's reset of a bound grid
+                ' leaves them). Without a data source the grid sorts itself, so the compare is run
+                ' by hand.
+                For cnt = 0 To Columns.Count - 1
+                    If stPrivate.oSort.oColumnIndex.IndexOf(cnt) < 0 Then
+                        Dim oColumn As DataGridViewColumn
+                        oColumn = Columns(cnt)
+                        ' The enum converts to True for any direction other than
+                        ' SortOrder.None.
+                        If oColumn.HeaderCell.SortGlyphDirection Then oColumn.HeaderCell.SortGlyphDirection = SortOrder.None
+                        oColumn = Nothing
+                    End If
+                Next
 
+                If _DataSource Is Nothing Then
                     If Columns.Count > 0 Then
                         Call _Fire_SortCompare()
                     End If

@@ -472,6 +472,13 @@ Partial Public Class DataGridView_List
                 bResfreshDGV = True
             End If
 
+            ' A row hidden above may be the current one, which Mono keeps current: the current
+            ' cell goes to the first visible row.
+            If Me.CurrentRow IsNot Nothing AndAlso Not Me.CurrentRow.Visible Then
+                iPosition = Me.Rows.GetFirstRow(DataGridViewElementStates.Visible)
+                Me.CurrentCell = If(iPosition < 0, Nothing, Me.Rows(iPosition).Cells(Me.CurrentCell.ColumnIndex))
+            End If
+
             If bResfreshDGV Then Me.Refresh()
 
             _ShowRecordNumber(True)
@@ -885,6 +892,8 @@ Partial Public Class DataGridView_List
 
             _RowAdd = oRowView.Row
         Catch ex As Exception
+            ' The pending row of AddNew is dropped, or the next EndEdit would commit it too.
+            If oRowView IsNot Nothing Then oRowView.CancelEdit()
             _RowAdd = Nothing
         End Try
         oRowView = Nothing

@@ -327,35 +327,27 @@ Namespace _Grid
                         End Try
                     End If
 
-                    If Me._DataSource Is Nothing Then
-                        For iCount = 0 To Me.Columns.Count - 1
-                            oAuxColumn = Me.Columns.Item(iCount)
-                            iTemp = stPrivate.oSort.oColumnIndex.IndexOf(iCount)
-                            If iTemp < 0 Then
-                                If oAuxColumn.HeaderCell.SortGlyphDirection <> SortOrder.None Then
-                                    oAuxColumn.HeaderCell.SortGlyphDirection = SortOrder.None
-                                End If
-                            Else
-                                ' SortGlyphDirection cannot be set on a column whose SortMode is
-                                ' NotSortable, so the mode is switched to Automatic first. Columns
-                                ' added while sorting was disabled would otherwise throw here.
-                                oAuxColumn.SortMode = DataGridViewColumnSortMode.Automatic
-                                ' oSortDirection is indexed by position in the sort list, not by
-                                ' column index.
-                                oAuxColumn.HeaderCell.SortGlyphDirection = oSortDirection.Item(iTemp)
+                    ' Bound grids too: Mono's reset of a bound grid leaves the glyphs of columns
+                    ' outside the sort.
+                    For iCount = 0 To Me.Columns.Count - 1
+                        oAuxColumn = Me.Columns.Item(iCount)
+                        iTemp = stPrivate.oSort.oColumnIndex.IndexOf(iCount)
+                        If iTemp < 0 Then
+                            If oAuxColumn.HeaderCell.SortGlyphDirection <> SortOrder.None Then
+                                oAuxColumn.HeaderCell.SortGlyphDirection = SortOrder.None
                             End If
-
-                            oAuxColumn = Nothing
-                        Next
-                    Else
-                        For iCount = 0 To stPrivate.oSort.oColumnIndex.Count - 1
-                            oAuxColumn = Me.Columns.Item(stPrivate.oSort.oColumnIndex.Item(iCount))
+                        Else
+                            ' SortGlyphDirection cannot be set on a column whose SortMode is
+                            ' NotSortable, so the mode is switched to Automatic first. Columns
+                            ' added while sorting was disabled would otherwise throw here.
                             oAuxColumn.SortMode = DataGridViewColumnSortMode.Automatic
-                            oAuxColumn.HeaderCell.SortGlyphDirection = oSortDirection.Item(iCount)
+                            ' oSortDirection is indexed by position in the sort list, not by
+                            ' column index.
+                            oAuxColumn.HeaderCell.SortGlyphDirection = oSortDirection.Item(iTemp)
+                        End If
 
-                            oAuxColumn = Nothing
-                        Next
-                    End If
+                        oAuxColumn = Nothing
+                    Next
 
 
                     strSort = stPrivate.oSort.Sort

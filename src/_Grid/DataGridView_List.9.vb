@@ -201,6 +201,13 @@ Partial Public Class DataGridView_List
 	End Sub
 
 #Region "RowSize"
+	' Under Mono a user's resize raises no RowHeightInfoPushed, and RowHeightInfoNeeded is asked
+	' before RowHeightChanged: the new height is stored first, so that the answer keeps it.
+	Protected Overrides Sub OnRowHeightChanged(e As DataGridViewRowEventArgs)
+		If Not _IsNestedRow(e.Row.Index) Then stPrivate.RowHeight = e.Row.Height
+		MyBase.OnRowHeightChanged(e)
+	End Sub
+
 	Private Sub DataGridView_List_RowHeightChanged(sender As Object, e As DataGridViewRowEventArgs) Handles Me.RowHeightChanged
 		If _IsNestedRow(e.Row.Index) Then Return
 		If RowTemplate.Height <> e.Row.Height Then

@@ -341,6 +341,8 @@ Public Class DataGridView_ListBase
       '--- Restituisce la riga creata
       dRow = dViewRow.Row
     Catch ex As Exception
+      ' The pending row of AddNew is dropped, or the next EndEdit would commit it too.
+      If dViewRow IsNot Nothing Then dViewRow.CancelEdit()
       dRow = Nothing
     End Try
 

@@ -123,6 +123,24 @@ Public Class GridTests
             Wait(400)
             Assert.Equal({"Dario", "Elena"}, oGrid.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells("Name").Value)))
         End Using
+
+        ' Unbound, a text with * hides the rows that don't match, and the current cell leaves them.
+        Dim oFree As New DataGridView_List With {.Name = "grdFree", .Width = 400}
+        oFree._ColumnAdd("Name", "Name", 80)
+        For Each sName In {"Carla", "Anna", "Bruno", "Dario", "Elena"}
+            oFree.Rows(oFree.Rows.Add()).Cells("Name").Value = sName
+        Next
+        oFree._Activate = True
+        AddHandler oFree._evRecordText, Sub(sText) sRecord = sText
+        Using oForm = Host(oFree)
+            oFree._Sort = "Name"
+            oFree.CurrentCell = oFree.Rows(4).Cells("Name")
+            oFree._btnSearch_Click(Nothing, "*r*")
+            Wait(400)
+            Assert.Equal({"Bruno", "Carla", "Dario"}, oFree.Rows.Cast(Of DataGridViewRow).Where(Function(r) r.Visible).Select(Function(r) CStr(r.Cells("Name").Value)))
+            Assert.Equal("Bruno", oFree.CurrentRow.Cells("Name").Value)
+            Assert.Equal("1 / 3", sRecord)
+        End Using
     End Sub
 
     <Fact>
@@ -146,6 +164,12 @@ Public Class GridTests
             Assert.Equal({"Anna", "Dario", "Bruno"}, oGrid.Rows.Cast(Of DataGridViewRow).Take(3).Select(Function(r) CStr(r.Cells("Name").Value)))
             Assert.Equal(SortOrder.Descending, oGrid.Columns("Kind").HeaderCell.SortGlyphDirection)
             Assert.Equal("Dario", oGrid.CurrentRow.Cells("Name").Value)
+            ' Columns that leave the sort lose their arrows, by _Sort and by a header click alike.
+            Dim Glyphs = Function() oGrid.Columns.Cast(Of DataGridViewColumn).Where(Function(c) c.HeaderCell.SortGlyphDirection <> SortOrder.None).Select(Function(c) c.Name).ToArray()
+            Assert.Equal({"Name", "Kind"}, Glyphs())
+            MouseClick(oGrid, CellPoint(oGrid, "ID", -1))
+            Assert.Equal("ID", oGrid._Sort)
+            Assert.Equal({"ID"}, Glyphs())
         End Using
     End Sub
 
@@ -287,6 +311,11 @@ Public Class GridTests
             Dim oRow = oGrid._RowAdd(New List(Of String) From {"ID", "Name"}, New List(Of Object) From {6, "Fabio"})
             Assert.Equal(6, oGrid.Rows.Count)
             Assert.Same(oRow, oGrid._Row(5))
+            ' A field the table lacks adds nothing, and leaves no pending row for the next add.
+            Assert.Null(oGrid._RowAdd(New List(Of String) From {"Nope"}, New List(Of Object) From {1}))
+            Assert.Equal({6, 6}, {oGrid.Rows.Count, oTable.Rows.Count})
+            Assert.True(oGrid._RowDelete(oGrid._RowAdd("ID", 7)))
+            Assert.Equal({6, 6}, {oGrid.Rows.Count, oTable.Rows.Count})
 
             oGrid._Sort = "Name"
             Assert.Equal(1, oGrid._RowIndex(0))
@@ -305,6 +334,12 @@ Public Class GridTests
             oGrid.Rows(1).Height = 40
             Wait(50)
             Assert.True(oGrid.Rows.Cast(Of DataGridViewRow).All(Function(r) r.Height = 40))
+            ' A user's drag of a row divider sets every row to the new height, the second one too.
+            oGrid.AllowUserToResizeRows = True
+            Dim oRect = oGrid.GetCellDisplayRectangle(-1, 1, False)
+            XInput.Drag(oGrid, New Point(oRect.X + 5, oRect.Bottom - 2), oGrid, New Point(oRect.X + 5, oRect.Bottom - 12))
+            Wait(50)
+            Assert.True(oGrid.Rows.Cast(Of DataGridViewRow).All(Function(r) r.Height = 30))
         End Using
 
         Dim oVirtual As New DataGridView_List With {.Name = "grdVirtual"}

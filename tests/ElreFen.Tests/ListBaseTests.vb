@@ -74,6 +74,11 @@ Public Class ListBaseTests
             Assert.Equal(6, oGrid.Rows.Count)
             Assert.Same(oTable.Rows(2), oGrid._Row(2))
             Assert.True(oGrid._RowDelete(dRow))
+            ' A field the table lacks adds nothing, and leaves no pending row for the next add.
+            Assert.Null(oGrid._RowAdd(New List(Of String) From {"Nope"}, New List(Of Object) From {1}))
+            Assert.Equal({5, 5}, {oGrid.Rows.Count, oTable.Rows.Count})
+            Assert.True(oGrid._RowDelete(oGrid._RowAdd("ID", 7)))
+            Assert.Equal({5, 5}, {oGrid.Rows.Count, oTable.Rows.Count})
 
             CType(oGrid.DataSource, DataView).Sort = "Name"
             oGrid._CellSet(0)

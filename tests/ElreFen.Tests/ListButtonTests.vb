@@ -68,7 +68,7 @@ Public Class ListButtonTests
     End Sub
 
     <Fact>
-    Public Sub AsNestedRow_SitsUnderItsButtons_AndClosesItsOwnNestedRow()
+    Public Sub AsNestedRow_SitsUnderItsRowText_AndClosesItsOwnNestedRow()
         Dim oOuter = NewGrid(NewTable().DefaultView)
         Dim oInner = NewGrid(NewTable().DefaultView)
         oInner.Name = "grdInner"
@@ -87,7 +87,10 @@ Public Class ListButtonTests
             MouseClick(oOuter, CellPoint(oOuter, sExpand, 1))
             Wait(300)
             Assert.True(oBar.Visible)
-            Assert.Equal(oOuter.GetRowDisplayRectangle(1, True).Top + iHeight + oBar._HeightButtons(), oBar.Top)
+            ' The row grows by the bar's whole height + 2, so the bar sits right under the row's
+            ' text and leaves the next row in view.
+            Assert.Equal(oOuter.GetRowDisplayRectangle(1, True).Top + iHeight, oBar.Top)
+            Assert.True(oBar.Bottom <= oOuter.GetRowDisplayRectangle(2, True).Top)
 
             MouseClick(oInner, CellPoint(oInner, oInner.Columns(oInner._Nested_ColumnIndex()).Name, 0))
             Wait(300)

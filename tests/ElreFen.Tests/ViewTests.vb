@@ -143,6 +143,24 @@ Public Class ViewTests
         End Using
     End Sub
     <Fact>
+    Public Sub Example_LastViewFileIsNotListedAsAView()
+        Using oForm As New ElreFen.Example.frmExample()
+            oForm.Show()
+            Pump()
+            Dim oGrid = DirectCast(Member(oForm, "grdPeople"), DataGridView_List)
+            Try
+                ' A sort writes the last view; the load and delete menus list the views folder.
+                oGrid._Sort = "ID"
+                Assert.True(IO.File.Exists(oGrid._ViewLastFile & ".xml"))
+                Dim oArgs = New Object() {New String() {}}
+                oGrid.GetType().GetMethod("_FileViewList", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(oGrid, oArgs)
+                Assert.DoesNotContain(IO.Path.GetFullPath(oGrid._ViewLastFile & ".xml"), DirectCast(oArgs(0), String()).Select(Function(f) IO.Path.GetFullPath(f)))
+            Finally
+                IO.File.Delete(oGrid._ViewLastFile & ".xml")
+            End Try
+        End Using
+    End Sub
+    <Fact>
     Public Sub ColumnLayout_DialogHidesAndOrdersColumns()
         Dim oGrid = NewGrid(NewTable().DefaultView)
         Using oForm = Host(NewBar(oGrid))
