@@ -211,6 +211,8 @@ Public Class CBars_Check
             Call _RemoveAt(I)
         Next I
         '
+        stPrivate.Left = 0
+        stPrivate.FirstElementVisible = 0
         Call _Control_Move()
 
         Call ResumeLayout()

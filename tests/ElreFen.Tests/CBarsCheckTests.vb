@@ -73,6 +73,13 @@ Public Class CBarsCheckTests
             Assert.Equal(-100, oBar._Item(0).Left)
             oBar._Arrow_ButtonDown.PerformClick()
             Assert.Equal(oPanel.Width, oBar._Item(5).Right)
+            oBar._Clear()
+            For i As Integer = 0 To 5
+                oBar._Add("n" & i, "New " & i)
+            Next
+            Assert.Equal(0, oBar._Item(0).Left)
+            oBar._Arrow_ButtonDown.PerformClick()
+            oBar._Arrow_ButtonDown.PerformClick()
             oBar._Arrow_ButtonUp.PerformClick()
             oBar._Arrow_ButtonUp.PerformClick()
             Assert.Equal(0, oBar._Item(0).Left)
