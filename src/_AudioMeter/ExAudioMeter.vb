@@ -10,7 +10,7 @@ Partial Public Class ExAudioMeter
     Dim vChannels As New List(Of ExAudioMeterChannel)
     Public vLabels As New List(Of CLabels)
     Private Class CPrivate
-        Public labelWidth As Integer, labelHeight As Integer
+        Public labelWidth As Integer, labelHeight As Integer, showLabels As ExAudioMeterStyle.EnumLabels
     End Class
     ''' <summary>
     ''' Value is a position on the meter scale between Style Min and Max. Size stays empty until
@@ -112,7 +112,16 @@ Partial Public Class ExAudioMeter
         _ChannelsLocate()
         MyBase.Invalidate()
     End Sub
+    ''' <summary>
+    ''' A PropertyGrid or designer code may change Channels or ShowLabels in place, past the _Style
+    ''' setter, so a layout that no longer matches them is rebuilt before laying out or painting.
+    ''' </summary>
+    Protected Overrides Sub OnLayout(ByVal e As System.Windows.Forms.LayoutEventArgs)
+        If vChannels.Count <> m_Style.Channels OrElse stPrivate.showLabels <> m_Style.ShowLabels Then _ChannelsCreate()
+        MyBase.OnLayout(e)
+    End Sub
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
+        If vChannels.Count <> m_Style.Channels OrElse stPrivate.showLabels <> m_Style.ShowLabels Then _ChannelsCreate()
         MyBase.OnPaint(e)
         If m_Style.ShowLabels <> ExAudioMeterStyle.EnumLabels.None AndAlso vLabels.Count > 0 Then
             ' Taller than wide means vertical bars that fill upward; otherwise the bars fill left
@@ -193,6 +202,7 @@ Partial Public Class ExAudioMeter
         Return Math.Min(AreaPosPixel, AreaMaxPixel)
     End Function
     Private Sub _ChannelsLocate()
+        stPrivate.showLabels = m_Style.ShowLabels
         ' Guards the integer divisions by the channel count below.
         If m_Style.Channels <= 0 Then Return
         Dim N As Integer, Cond As Boolean, Size As New Size, Point As New Point, SizeText As Size

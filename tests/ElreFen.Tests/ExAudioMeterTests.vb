@@ -40,17 +40,24 @@ Public Class ExAudioMeterTests
     <Fact>
     Public Sub ShowLabels_PutsTheScaleLeftOrRightOfTheChannels()
         Dim oMeter As New ExAudioMeter With {.Size = New Size(120, 200)}
+        ' Changed in place, as a form's designer code does.
+        oMeter._Style.Channels = 3
+        oMeter._Style.ShowLabels = ExAudioMeterStyle.EnumLabels.Left
         Using oForm = Host(oMeter)
-            Dim oStyle As New ExAudioMeterStyle With {.ShowLabels = ExAudioMeterStyle.EnumLabels.Left}
-            oMeter._Style = oStyle
-            Dim oFirst = oMeter.Controls(0), oLast = oMeter.Controls(1)
+            Dim oFirst = oMeter.Controls(0), oLast = oMeter.Controls(2)
             Assert.True(oFirst.Left > 20)
             Assert.True(HasText(oMeter, 0, oFirst.Left))
 
-            oMeter._Style = New ExAudioMeterStyle With {.ShowLabels = ExAudioMeterStyle.EnumLabels.Right}
+            oMeter._Style = New ExAudioMeterStyle With {.Channels = 3, .ShowLabels = ExAudioMeterStyle.EnumLabels.Right}
             Assert.Equal(0, oFirst.Left)
             Assert.True(oLast.Right < oMeter.Width - 20)
             Assert.True(HasText(oMeter, oLast.Right, oMeter.Width))
+
+            ' In place on a shown meter, as a PropertyGrid does: the next paint lays it out again.
+            oMeter._Style.ShowLabels = ExAudioMeterStyle.EnumLabels.None
+            oMeter.Invalidate()
+            Pump()
+            Assert.Equal(oMeter.Width, oLast.Right)
         End Using
     End Sub
 
