@@ -358,6 +358,7 @@ Namespace _DynamicPropertyGrid
 						If Not String.IsNullOrEmpty(aFolder.Title) Then
 							.Description = aFolder.Title
 						End If
+						.ShowNewFolderButton = aFolder.NewFolderButton
 					End If
 				End With
 

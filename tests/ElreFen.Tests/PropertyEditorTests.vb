@@ -135,13 +135,15 @@ Public Class PropertyEditorTests
 
             oBag.oValues.Folder = sTemp
             oGrid.Refresh()
-            Dim bWhere As Boolean
+            Dim bWhere, bNewFolder As Boolean
             OnDialog(Sub(oDialog)
                          bWhere = Find(Of Control)(oDialog, "Where") IsNot Nothing
+                         bNewFolder = Find(Of Button)(oDialog, "Make New Folder").Visible
                          Find(Of Button)(oDialog, "OK").PerformClick()
                      End Sub)
             ClickEditButton(oGrid, "Folder")
             Assert.True(bWhere)
+            Assert.False(bNewFolder)
             Assert.Equal(sTemp, oBag.oValues.Folder)
         End Using
     End Sub
