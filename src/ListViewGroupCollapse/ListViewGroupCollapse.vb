@@ -98,6 +98,9 @@ Namespace ListViewGroupCollapse
                 ' CbSize must be the unmanaged size of the structure, which Marshal.SizeOf gives.
                 grpParams.CbSize = Marshal.SizeOf(grpParams)
                 grpParams.State = state
+                ' Only the state bits named in StateMask change: those given, and always the
+                ' collapse bits, so a state without Collapsed expands the group again.
+                grpParams.StateMask = state Or ListViewGroupState.Collapsed Or ListViewGroupState.Collapsible
                 ' Only the State flag is set in Mask, so the other fields of the structure are not
                 ' applied.
                 grpParams.Mask = ListViewGroupMask.State
