@@ -452,11 +452,7 @@ Public Class Win32Collection
     End Function
 
     Public Function HiWord(ByVal dw As Long) As Integer
-        If (dw And &H80000000) Then
-            HiWord = (dw \ 65535) - 1
-        Else
-            HiWord = dw \ 65535
-        End If
+        HiWord = dw >> 16
     End Function
 
     Public Function LoWord(ByVal dw As Long) As Integer

@@ -34,7 +34,7 @@ Namespace _DockManager.Win32
             Dim x As Integer
             Dim y As Integer
             x = (LParam.ToInt32 And &HFFFF)
-            y = LParam.ToInt32 / &H10000
+            y = LParam.ToInt32 >> 16
             result = New Point(x, y)
             Return result
         End Function
