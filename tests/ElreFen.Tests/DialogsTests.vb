@@ -32,12 +32,17 @@ Public Class DialogsTests
 
         ' Return in the message presses the default button, well before the timeout would.
         OnDialog(Sub(f)
-                     XInput.Click(f.Controls.OfType(Of TextBox)().First(), New Point(5, 5))
+                     Dim oText = f.Controls.OfType(Of TextBox)().First()
+                     XInput.Click(oText, New Point(5, 5))
+                     Dim oWait = Stopwatch.StartNew()
+                     Do Until oText.Focused OrElse oWait.ElapsedMilliseconds > 2000
+                         Pump()
+                     Loop
                      XInput.Key("Return")
                  End Sub)
         Dim oWatch = Stopwatch.StartNew()
-        Assert.Equal(DialogResult.No, MsgBox._Question("Go on?", 2, "Yes", "No", "Cancel", Exit_Timeout:=5000))
-        Assert.InRange(oWatch.ElapsedMilliseconds, 0, 3000)
+        Assert.Equal(DialogResult.No, MsgBox._Question("Go on?", 2, "Yes", "No", "Cancel", Exit_Timeout:=8000))
+        Assert.InRange(oWatch.ElapsedMilliseconds, 0, 6000)
         Assert.True(vOutside.Count = 0, String.Join(" ", vOutside))
     End Sub
 
