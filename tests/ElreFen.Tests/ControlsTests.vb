@@ -173,4 +173,10 @@ Public Class ControlsTests
             Assert.Equal("-0130", oBox._Text)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub DockManager_LParamHighWord()
+        Assert.Equal(New Point(&HFFFF, 1), _DockManager.Win32.Message.GetPointFromLParam(New IntPtr(&H1FFFF)))
+        Assert.Equal(1, New _DockManager.Win32Collection().HiWord(&H1FFFF))
+    End Sub
 End Class

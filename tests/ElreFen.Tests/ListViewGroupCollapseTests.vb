@@ -62,10 +62,4 @@ Public Class ListViewGroupCollapseTests
             Assert.Equal(0, iHides)
         End Using
     End Sub
-
-    <Fact>
-    Public Sub DockManager_LParamHighWord()
-        Assert.Equal(New Point(&HFFFF, 1), _DockManager.Win32.Message.GetPointFromLParam(New IntPtr(&H1FFFF)))
-        Assert.Equal(1, New _DockManager.Win32Collection().HiWord(&H1FFFF))
-    End Sub
 End Class
