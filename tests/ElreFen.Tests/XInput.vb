@@ -37,20 +37,11 @@ Public Module XInput
 
     Public Sub Type(sKeys As String)
         For Each c As Char In sKeys
-            Key(c.ToString)
-            Pump()
+            Dim iCode = XKeysymToKeycode(oDisplay, XStringToKeysym(c.ToString))
+            Send(Sub() XTestFakeKeyEvent(oDisplay, iCode, True, 0))
+            Send(Sub() XTestFakeKeyEvent(oDisplay, iCode, False, 0))
         Next
-    End Sub
-
-    ''' <summary>
-    ''' Presses and releases one key, named as X names it ("a", "Return"). It is left to the caller's
-    ''' message loop: Pump's DoEvents skips the dialog keys, such as Return, that a form's loop handles.
-    ''' </summary>
-    Public Sub Key(sKeysym As String)
-        Dim iCode = XKeysymToKeycode(oDisplay, XStringToKeysym(sKeysym))
-        XTestFakeKeyEvent(oDisplay, iCode, True, 0)
-        XTestFakeKeyEvent(oDisplay, iCode, False, 0)
-        XFlush(oDisplay)
+        Pump()
     End Sub
 
     ''' <summary>
