@@ -116,12 +116,15 @@ Partial Public Class ExAudioMeter
     ''' A PropertyGrid or designer code may change Channels or ShowLabels in place, past the _Style
     ''' setter, so a layout that no longer matches them is rebuilt before laying out or painting.
     ''' </summary>
-    Protected Overrides Sub OnLayout(ByVal e As System.Windows.Forms.LayoutEventArgs)
+    Private Sub _ChannelsCheck()
         If vChannels.Count <> m_Style.Channels OrElse stPrivate.showLabels <> m_Style.ShowLabels Then _ChannelsCreate()
+    End Sub
+    Protected Overrides Sub OnLayout(ByVal e As System.Windows.Forms.LayoutEventArgs)
+        _ChannelsCheck()
         MyBase.OnLayout(e)
     End Sub
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
-        If vChannels.Count <> m_Style.Channels OrElse stPrivate.showLabels <> m_Style.ShowLabels Then _ChannelsCreate()
+        _ChannelsCheck()
         MyBase.OnPaint(e)
         If m_Style.ShowLabels <> ExAudioMeterStyle.EnumLabels.None AndAlso vLabels.Count > 0 Then
             ' Taller than wide means vertical bars that fill upward; otherwise the bars fill left
