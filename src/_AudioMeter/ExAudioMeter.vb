@@ -94,11 +94,13 @@ Partial Public Class ExAudioMeter
     End Sub
     Public Sub _ChannelsCreate()
         While vChannels.Count > m_Style.Channels
-            ' The handler is detached before Dispose so the discarded channel keeps no delegate to
-            ' this control.
-            RemoveHandler vChannels(vChannels.Count - 1).DoubleClick, AddressOf Execute_DoubleClick_Channel
-            vChannels(vChannels.Count - 1).Dispose()
-            vChannels.RemoveAt(vChannels.Count - 1)
+            ' The channel leaves the list before Dispose, whose layout may check the count again, and
+            ' the handler is detached so the discarded channel keeps no delegate to this control.
+            With vChannels(vChannels.Count - 1)
+                vChannels.RemoveAt(vChannels.Count - 1)
+                RemoveHandler .DoubleClick, AddressOf Execute_DoubleClick_Channel
+                .Dispose()
+            End With
         End While
         While vChannels.Count < m_Style.Channels
             vChannels.Add(New ExAudioMeterChannel)

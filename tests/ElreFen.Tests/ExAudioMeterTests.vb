@@ -38,7 +38,7 @@ Public Class ExAudioMeterTests
     End Sub
 
     <Fact>
-    Public Sub ShowLabels_PutsTheScaleLeftOrRightOfTheChannels()
+    Public Sub ShowLabelsAndChannels_LayTheMeterOutAgain()
         Dim oMeter As New ExAudioMeter With {.Size = New Size(120, 200)}
         ' Changed in place, as a form's designer code does.
         oMeter._Style.Channels = 3
@@ -58,6 +58,14 @@ Public Class ExAudioMeterTests
             oMeter.Invalidate()
             Pump()
             Assert.Equal(oMeter.Width, oLast.Right)
+
+            ' Fewer channels, in place and through the setter, leave that many channel bars.
+            oMeter._Style.Channels = 2
+            oMeter.Invalidate()
+            Pump()
+            Assert.Equal(2, oMeter.Controls.Count)
+            oMeter._Style = New ExAudioMeterStyle With {.Channels = 1}
+            Assert.Equal(1, oMeter.Controls.Count)
         End Using
     End Sub
 
