@@ -202,7 +202,7 @@ Partial Public Class DataGridView_List
 
 #Region "RowSize"
 	' Under Mono a user's resize raises no RowHeightInfoPushed, and RowHeightInfoNeeded is asked
-	' before RowHeightChanged: the new height is stored first, so that the answer keeps it.
+	' before RowHeightChanged: the new height is stored here, before the base method raises it.
 	Protected Overrides Sub OnRowHeightChanged(e As DataGridViewRowEventArgs)
 		If Not _IsNestedRow(e.Row.Index) Then stPrivate.RowHeight = e.Row.Height
 		MyBase.OnRowHeightChanged(e)
@@ -212,7 +212,6 @@ Partial Public Class DataGridView_List
 		If _IsNestedRow(e.Row.Index) Then Return
 		If RowTemplate.Height <> e.Row.Height Then
 			RowTemplate.Height = e.Row.Height
-			stPrivate.RowHeight = e.Row.Height
 			' The saved view keeps the row height, so it is rewritten unless saving is frozen.
 			If stPrivate.FreezeSaveView = False AndAlso String.IsNullOrEmpty(_ViewLastFile) = False Then
 				_Perform_SaveLastFile()
