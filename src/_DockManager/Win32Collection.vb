@@ -1,3 +1,5 @@
+Imports System.Runtime.InteropServices
+
 Namespace _DockManager
 ''' <summary>
 ''' Win32 handle class for windows to give them some kind of object :)
@@ -11,8 +13,8 @@ Public Class Win32Collection
     ''' Y, so reordering the fields swaps the coordinates.
     ''' </summary>
     Public Structure POINTAPI
-        Dim x As Long
-        Dim Y As Long
+        Dim x As Integer
+        Dim Y As Integer
     End Structure
 
     ''' <summary>
@@ -20,10 +22,10 @@ Public Class Win32Collection
     ''' read the four values in this order.
     ''' </summary>
     Public Structure RECT
-        Dim Left As Long
-        Dim Top As Long
-        Dim Right As Long
-        Dim Bottom As Long
+        Dim Left As Integer
+        Dim Top As Integer
+        Dim Right As Integer
+        Dim Bottom As Integer
     End Structure
 
     ''' <summary>
@@ -307,27 +309,27 @@ Public Class Win32Collection
     Public Declare Function DeleteDC Lib "gdi32" (ByVal hDC As Long) As Long
 
     Public Declare Function CreateDCAsNull Lib "gdi32" Alias "CreateDCA" _
-      (ByVal lpDriverName As String, ByVal lpDeviceName As Object, _
-       ByVal lpOutput As Object, ByVal lpInitData As Object) As Long
+      (ByVal lpDriverName As String, ByVal lpDeviceName As String, _
+       ByVal lpOutput As String, ByVal lpInitData As IntPtr) As Long
 
     Public Declare Function Putfocus Lib "user32" Alias "SetFocus" (ByVal hwnd As Long) As Long
 
     Public Declare Function GetWindowDC Lib "user32" (ByVal hwnd As Long) As Long
 
-    Public Declare Function ScreenToClient Lib "user32" (ByVal hwnd As Long, lpPoint As POINTAPI) As Long
+    Public Declare Function ScreenToClient Lib "user32" (ByVal hwnd As Long, ByRef lpPoint As POINTAPI) As Long
 
-    Public Declare Function ClientToScreen Lib "user32" (ByVal hwnd As Long, lpPoint As POINTAPI) As Long
+    Public Declare Function ClientToScreen Lib "user32" (ByVal hwnd As Long, ByRef lpPoint As POINTAPI) As Long
 
     Public Declare Function SetCursorPos Lib "user32" (ByVal x As Long, ByVal Y As Long) As Long
-    Public Declare Function GetClientRect Lib "user32" (ByVal hwnd As Long, lpRect As RECT) As Long
+    Public Declare Function GetClientRect Lib "user32" (ByVal hwnd As Long, ByRef lpRect As RECT) As Long
     Public Declare Function SetCapture Lib "user32" (ByVal hwnd As Long) As Long
     ''' <summary>
     ''' Passing 0 removes the cursor clip and lets the cursor move over the whole screen again.
     ''' </summary>
     Public Declare Sub ClipCursorClear Lib "user32" Alias "ClipCursor" (ByVal lpRect As Long)
-    Public Declare Sub ClipCursorRect Lib "user32" Alias "ClipCursor" (ByVal lpRect As RECT)
+    Public Declare Sub ClipCursorRect Lib "user32" Alias "ClipCursor" (ByRef lpRect As RECT)
 
-    Public Declare Function PtInRect Lib "user32" (lpRect As RECT, ByVal lLeft As Long, _
+    Public Declare Function PtInRect Lib "user32" (ByRef lpRect As RECT, ByVal lLeft As Long, _
      ByVal lTop As Long) As Long
 
     ''' <summary>
@@ -336,7 +338,7 @@ Public Class Win32Collection
     Public Declare Function LockWindowUpdate Lib "user32" (ByVal hWndLock As Long) As Long
 
     Public Declare Function SendMessage Lib "user32" Alias "SendMessageA" (ByVal hwnd As Long, _
-     ByVal wMsg As Long, ByVal wParam As Long, ByVal lParam As Object) As Long
+     ByVal wMsg As Long, ByVal wParam As Long, ByVal lParam As IntPtr) As Long
 
     Public Declare Function CreateRectRgn Lib "gdi32" (ByVal X1 As Long, _
        ByVal Y1 As Long, ByVal X2 As Long, ByVal Y2 As Long) As Long
@@ -393,9 +395,9 @@ Public Class Win32Collection
     Public Declare Function MoveWindow Lib "user32" (ByVal hwnd As Long, ByVal x As Long, ByVal Y As Long, ByVal nWidth As Long, ByVal nHeight As Long, ByVal bRepaint As Long) As Long
     Public Declare Function ReleaseDC Lib "user32" (ByVal hwnd As Long, ByVal hDC As Long) As Long
     Public Declare Function GetStockObject Lib "gdi32" (ByVal nIndex As Long) As Long
-    Public Declare Function GetCursorPos Lib "user32" (lpPoint As POINTAPI) As Long
+    Public Declare Function GetCursorPos Lib "user32" (ByRef lpPoint As POINTAPI) As Long
 
-    Public Declare Function GetWindowRect Lib "user32" (ByVal hwnd As Long, lpRect As Object) As Long
+    Public Declare Function GetWindowRect Lib "user32" (ByVal hwnd As Long, ByRef lpRect As RECT) As Long
 
     Public Declare Function SetParent Lib "user32" (ByVal hWndChild As Long, ByVal _
     hWndNewParent As Long) As Long
@@ -420,35 +422,26 @@ Public Class Win32Collection
 
     Public Declare Function UpdateWindow Lib "user32" (ByVal hwnd As Long) As Long
 
-    Public Declare Sub CopyMemory Lib "kernel32" Alias "RtlMoveMemory" (pDest As Object, pSrc As Object, _
-                                                ByVal ByteLen As Long)
-    Public Declare Function DrawEdge Lib "user32" (ByVal hDC As Long, qrc As RECT, _
+    Public Declare Sub CopyMemory Lib "kernel32" Alias "RtlMoveMemory" (ByVal pDest As IntPtr, ByVal pSrc As IntPtr, _
+                                                ByVal ByteLen As IntPtr)
+    Public Declare Function DrawEdge Lib "user32" (ByVal hDC As Long, ByRef qrc As RECT, _
     ByVal Edge As Long, ByVal grfFlags As Long) As Long
     Public Declare Function GetClassName Lib "user32" Alias "GetClassNameA" (ByVal hwnd As Long, ByVal lpClassName As String, ByVal nMaxCount As Long) As Long
 
     Public Declare Function CreateWindowEx Lib "user32" Alias "CreateWindowExA" (ByVal dwExStyle As WsStyle, ByVal lpClassName As String, _
       ByVal lpWindowName As String, ByVal dwStyle As WsStyle, ByVal x As Long, ByVal Y As Long, _
       ByVal nWidth As Long, ByVal nHeight As Long, ByVal hWndParent As Long, ByVal hMenu As Long, _
-      ByVal hInstance As Long, ByVal lpParam As Object) As Long
+      ByVal hInstance As Long, ByVal lpParam As IntPtr) As Long
 #End Region
 
     Public Function ObjectFromPtr(ByVal lPtr As Long) As Object
-        Dim oTemp As Object
-
-        ' copy the object's memory to our variable's memory
-        CopyMemory(oTemp, lPtr, 4)
-
-        ' clear the object ref passed in, or the GPF
-        CopyMemory(oTemp, 0&, 4)
-
-        ' return the object
-        ObjectFromPtr = oTemp
+        ' the pointer is the handle that PtrFromObject gave out; Nothing once the object is gone
+        ObjectFromPtr = GCHandle.FromIntPtr(New IntPtr(lPtr)).Target
     End Function
 
     Public Function PtrFromObject(ByRef oThis As Object) As Long
-        ' extract the typeinfo that starts at the instance handle, and
-        ' store it here.
-        PtrFromObject = CType(oThis.GetType.TypeHandle.Value, IntPtr)
+        ' a weak handle of this instance, so the pointer doesn't keep it alive
+        PtrFromObject = GCHandle.ToIntPtr(GCHandle.Alloc(oThis, GCHandleType.Weak)).ToInt64
     End Function
 
     Public Function HiWord(ByVal dw As Long) As Integer

@@ -176,7 +176,17 @@ Public Class ControlsTests
 
     <Fact>
     Public Sub DockManager_LParamHighWord()
-        Assert.Equal(New Point(&HFFFF, 1), _DockManager.Win32.Message.GetPointFromLParam(New IntPtr(&H1FFFF)))
+        Assert.Equal(New Point(-1, 1), _DockManager.Win32.Message.GetPointFromLParam(New IntPtr(&H1FFFF)))
         Assert.Equal(1, New _DockManager.Win32Collection().HiWord(&H1FFFF))
+    End Sub
+
+    <Fact>
+    Public Sub DockManager_NativeLayoutAndObjectPointer()
+        Assert.Equal(8, Runtime.InteropServices.Marshal.SizeOf(GetType(_DockManager.Win32Collection.POINTAPI)))
+        Assert.Equal(16, Runtime.InteropServices.Marshal.SizeOf(GetType(_DockManager.Win32Collection.RECT)))
+        Dim oWin32 As New _DockManager.Win32Collection(), oA As Object = New Object(), oB As Object = New Object()
+        Dim lPtr As Long = oWin32.PtrFromObject(oA)
+        Assert.NotEqual(lPtr, oWin32.PtrFromObject(oB))
+        Assert.Same(oA, oWin32.ObjectFromPtr(lPtr))
     End Sub
 End Class

@@ -26,14 +26,14 @@ Namespace _DockManager.Win32
     End Structure
     Public Class Message
         ''' <summary>
-        ''' The low 16 bits give x and the high part gives y, e.g. &amp;H320064 gives x = 100, y =
-        ''' 50. ToInt32 throws OverflowException when the pointer value does not fit 32 bits.
+        ''' The low 16 bits give x and the high part gives y, both signed, e.g. &amp;H320064 gives x = 100, y =
+        ''' 50, and &amp;H1FFFF gives x = -1, y = 1. ToInt32 throws OverflowException when the pointer value does not fit 32 bits.
         ''' </summary>
         Public Shared Function GetPointFromLParam(ByVal LParam As IntPtr) As Point
             Dim result As Point
             Dim x As Integer
             Dim y As Integer
-            x = (LParam.ToInt32 And &HFFFF)
+            x = (LParam.ToInt32 << 16) >> 16
             y = LParam.ToInt32 >> 16
             result = New Point(x, y)
             Return result
@@ -58,17 +58,17 @@ Namespace _DockManager.Win32
         Private Declare Auto Function InvalidateRect Lib "user32.dll" _
          (ByVal hWnd As IntPtr, ByRef pRect As RECT, ByVal [Erase] As Integer) As Integer
         Private Declare Auto Function InvalidateRectPointer Lib "user32.dll" Alias "InvalidateRect" _
-         (ByVal hWnd As IntPtr, ByRef pRect As IntPtr, ByVal [Erase] As Integer) As Integer
+         (ByVal hWnd As IntPtr, ByVal pRect As IntPtr, ByVal [Erase] As Integer) As Integer
 
 
         Private Declare Auto Function MoveWindow Lib "user32.dll" _
-         (ByVal hWnd As IntPtr, ByVal x As Long, ByVal y As Long, ByVal Width As Int32, ByVal Height As Int32, ByVal bRepaint As Int32) As Int32
+         (ByVal hWnd As IntPtr, ByVal x As Int32, ByVal y As Int32, ByVal Width As Int32, ByVal Height As Int32, ByVal bRepaint As Int32) As Int32
 
         Private Declare Auto Function RedrawWindow Lib "user32.dll" _
          (ByVal Handle As IntPtr, ByRef UpdateRect As RECT, ByVal RgnUpdate As Integer, ByVal fuRedraw As Integer) As Integer
         ' if u find this function, tell me ;) you hide it from the online help :)
         Private Declare Auto Function RedrawWindow Lib "user32.dll" _
-        (ByVal Handle As IntPtr, ByRef UpdateRect As Integer, ByVal RgnUpdate As Integer, ByVal fuRedraw As Integer) As Integer
+        (ByVal Handle As IntPtr, ByVal UpdateRect As IntPtr, ByVal RgnUpdate As Integer, ByVal fuRedraw As Integer) As Integer
 
 
 
@@ -174,7 +174,7 @@ Namespace _DockManager.Win32
         End Sub
 
         Public Shared Sub ReDraw(ByVal Handle As IntPtr, ByVal RedrawMode As RedrawWindowMessages)
-            RedrawWindow(Handle, 0, 0, RedrawMode)
+            RedrawWindow(Handle, IntPtr.Zero, 0, RedrawMode)
         End Sub
         ''' <summary>
         ''' RgnUpdate is 0, so the rectangle alone selects the area to redraw.
