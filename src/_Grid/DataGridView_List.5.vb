@@ -235,9 +235,12 @@ Partial Public Class DataGridView_List
 
                                                 ' Leading and trailing asterisks mean contains, a
                                                 ' leading one only means ends-with, and anything
-                                                ' else means starts-with. Both sides are lower-cased
-                                                ' before comparing.
-                                                If bFirstCharUserFilter AndAlso bLastCharUserFilter Then
+                                                ' else means starts-with. An inner one splits the
+                                                ' value as the bound path does. Both sides are
+                                                ' lower-cased before comparing.
+                                                If oSeekInfoUserFilter.ValueToFind.IndexOf("*") >= 0 Then
+                                                    bVisible = _SeekMatch(sFilterUser, oSeekInfoUserFilter.ValueToFind, bFirstCharUserFilter, bLastCharUserFilter)
+                                                ElseIf bFirstCharUserFilter AndAlso bLastCharUserFilter Then
                                                     'Aggiornamento Solo Visualizzazione
                                                     If sFilterUser.IndexOf(oSeekInfoUserFilter.ValueToFind) >= 0 Then bVisible = True
                                                 Else
@@ -311,7 +314,9 @@ Partial Public Class DataGridView_List
 
                                                 bVisible = False
 
-                                                If bFirstCharUserFilter AndAlso bLastCharUserFilter Then
+                                                If oSeekInfoUserFilter.ValueToFind.IndexOf("*") >= 0 Then
+                                                    bVisible = _SeekMatch(sFilterUser, oSeekInfoUserFilter.ValueToFind, bFirstCharUserFilter, bLastCharUserFilter)
+                                                ElseIf bFirstCharUserFilter AndAlso bLastCharUserFilter Then
                                                     'Aggiornamento Solo Visualizzazione
                                                     If sFilterUser.IndexOf(oSeekInfoUserFilter.ValueToFind) >= 0 Then bVisible = True
                                                 Else
@@ -340,7 +345,9 @@ Partial Public Class DataGridView_List
 
                                                 bVisible = False
 
-                                                If bFirstCharFilter AndAlso bLastCharFilter Then
+                                                If oSeekInfo.ValueToFind.IndexOf("*") >= 0 Then
+                                                    bVisible = _SeekMatch(sFilterUser, oSeekInfo.ValueToFind, bFirstCharFilter, bLastCharFilter)
+                                                ElseIf bFirstCharFilter AndAlso bLastCharFilter Then
                                                     'Aggiornamento Solo Visualizzazione
                                                     If sFilterUser.IndexOf(oSeekInfo.ValueToFind.ToLower) >= 0 Then bVisible = True
                                                 Else
@@ -364,7 +371,9 @@ Partial Public Class DataGridView_List
                                         If Me._Activate AndAlso Me.Enabled Then
                                             Try
                                                 sFilterUser = ""
-                                                If Not String.IsNullOrEmpty(oSeekInfo.ValueToFind) Then
+                                                ' With no sorted column the search text has no field
+                                                ' to test, so only the user and fixed filters apply.
+                                                If Not String.IsNullOrEmpty(oSeekInfo.ValueToFind) AndAlso Not String.IsNullOrEmpty(vGridSortField.Fieldname) Then
                                                     sFilterUser = oSeekInfo.ValueToFind
 
                                                     iField = oSeekInfo.ValueToFind.IndexOf("*", 1)
@@ -500,6 +509,28 @@ Partial Public Class DataGridView_List
         oSortList.Clear()
         oSortList = Nothing
     End Sub
+
+    ''' <summary>
+    ''' Matches a lower-cased cell text against a search value that still holds inner asterisks,
+    ''' its outer ones already stripped (bFirstChar, bLastChar). As the LIKE terms of the bound
+    ''' path, the first piece is a prefix, the last a suffix and each other piece is contained.
+    ''' Example: "ab*cd" matches "abxcd" but not "xabcd".
+    ''' </summary>
+    Private Function _SeekMatch(ByVal sText As String, ByVal sValueToFind As String, ByVal bFirstChar As Boolean, ByVal bLastChar As Boolean) As Boolean
+        Dim vPart() As String = sValueToFind.Split("*"c)
+        Dim iPart As Integer
+
+        For iPart = 0 To vPart.Length - 1
+            If iPart = 0 AndAlso Not bFirstChar Then
+                If Not sText.StartsWith(vPart(iPart)) Then Return False
+            ElseIf iPart = vPart.Length - 1 AndAlso Not bLastChar Then
+                If Not sText.EndsWith(vPart(iPart)) Then Return False
+            ElseIf sText.IndexOf(vPart(iPart)) < 0 Then
+                Return False
+            End If
+        Next
+        Return True
+    End Function
 
     Private Sub _Execute_DelegateTmrMain(ByVal Obj As Object)
         ' When called from another thread, this marshals to the thread that owns the control with

@@ -144,6 +144,43 @@ Public Class GridTests
     End Sub
 
     <Fact>
+    Public Sub Search_InnerStarSplitsAsBound_NoSortKeepsTheUserFilter()
+        Dim Shown = Function(oList As DataGridView) oList.Rows.Cast(Of DataGridViewRow).Where(Function(r) r.Visible).Select(Function(r) CStr(r.Cells("Name").Value)).ToArray()
+        Dim oFree As New DataGridView_List With {.Name = "grdFree", .Width = 400}
+        oFree._ColumnAdd("Name", "Name", 80)
+        For Each sName In {"Carla", "Anna", "Bruno", "Dario", "Elena"}
+            oFree.Rows(oFree.Rows.Add()).Cells("Name").Value = sName
+        Next
+        oFree._Activate = True
+        Using oForm = Host(oFree)
+            ' An inner * joins pieces that must all be there, as the bound LIKE terms.
+            oFree._Sort = "Name"
+            oFree._btnSearch_Click(Nothing, "*r*o")
+            Wait(400)
+            Assert.Equal({"Bruno", "Dario"}, Shown(oFree))
+            oFree._btnSearch_Click(Nothing, "")
+            oFree._btnFilter_Click("*l*a", False)
+            Wait(400)
+            Assert.Equal({"Carla", "Elena"}, Shown(oFree))
+            oFree._btnSearch_Click(Nothing, "*n*")
+            Wait(400)
+            Assert.Equal({"Elena"}, Shown(oFree))
+        End Using
+
+        ' Bound, with no sorted column a * search has no field: the user filter alone decides.
+        Dim oView = NewTable().DefaultView
+        Dim oGrid = NewGrid(oView)
+        Using oForm = Host(oGrid)
+            oGrid._Sort = "Name"
+            oGrid._btnFilter_Click("a", False)
+            oView.Sort = ""
+            oGrid._btnSearch_Click(Nothing, "*r*")
+            Wait(400)
+            Assert.Equal({"Carla", "Anna", "Dario", "Elena"}, Shown(oGrid))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Sort_HeaderClicks_KeepCurrentRow_SortPropertyAndEvent()
         Dim oGrid = NewGrid(NewTable().DefaultView)
         Dim iChanged = 0
