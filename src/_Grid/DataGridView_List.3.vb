@@ -584,7 +584,7 @@ Namespace _Grid
         Public Function _ColumnAddComboBox(FieldName As String, HeaderText As String, Width As Integer, Optional Visible As Boolean = True, _
                                            Optional ByVal Alignment As DataGridViewContentAlignment = DataGridViewContentAlignment.MiddleLeft, _
                                            Optional ShowOrder As Boolean = True) As Integer
-            Return _Execute_ColumnAdd(FieldName, HeaderText, Width, Visible, EnumFormatDetail.ComboBox, "", Nothing, False, False, Alignment, EnumGridColumnType.CheckBox, ShowOrder, False, ImageLayout.Stretch)
+            Return _Execute_ColumnAdd(FieldName, HeaderText, Width, Visible, EnumFormatDetail.ComboBox, "", Nothing, False, False, Alignment, EnumGridColumnType.ComboBox, ShowOrder, False, ImageLayout.Stretch)
         End Function
 #End Region
 
