@@ -9,7 +9,7 @@ Namespace _Grid
         Implements IDisposable
 
         Private Function _Execute_ColumnAdd(ByVal FieldName As String, ByVal HeaderText As String, ByVal Width As Integer, ByVal Visible As Boolean, ByVal FormatDetail As EnumFormatDetail, ByVal Format As String, ByVal TimeFormat As EnumTimeFormat, ByVal WithoutMilliseconds As Boolean, ByVal DeleteZeroUnnecessary As Boolean, ByVal Alignment As System.Windows.Forms.DataGridViewContentAlignment, ByVal ColumnType As EnumGridColumnType, ByVal ShowOrder As Boolean, ByVal KeepAtLeastZeroMinute As Boolean, ByVal LayoutImage As System.Windows.Forms.ImageLayout) As Integer
-            Dim i As Integer
+            Dim i As Integer = -1
             Dim iFalse As Integer = -1
             Dim iNested As Integer = -1
             Dim iIndex As Integer = -1
@@ -122,8 +122,9 @@ Namespace _Grid
             Finally
                 stPrivate.FreezeSaveView = FreezeSaveView_
 
+                ' Only a column that never reached the grid is disposed; the grid owns the others.
                 If ColumnLayout IsNot Nothing Then
-                    ColumnLayout.Dispose()
+                    If ColumnLayout.DataGridView Is Nothing Then ColumnLayout.Dispose()
                     ColumnLayout = Nothing
                 End If
                 _S_GridColumn = Nothing
