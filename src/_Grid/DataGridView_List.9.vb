@@ -9,9 +9,9 @@ Partial Public Class DataGridView_List
 		If e.Control Then
 			If e.Shift OrElse e.Alt Then Return
 			Select Case e.KeyCode
-				' Ctrl+C and Ctrl+Home both copy; Shift+Home pastes. Handler exceptions are
+				' Ctrl+C and Ctrl+Insert both copy; Shift+Insert pastes. Handler exceptions are
 				' swallowed and the key is still marked handled.
-				Case Keys.C, Keys.Home
+				Case Keys.C, Keys.Insert
 					If _EnableFromKeyboard Then
 						Try
 							RaiseEvent _evCopy()
@@ -42,7 +42,7 @@ Partial Public Class DataGridView_List
 		ElseIf e.Shift Then
 			If e.Alt Then Return
 			Select Case e.KeyCode
-				Case Keys.Home
+				Case Keys.Insert
 					If _EnableFromKeyboard Then
 						Try
 							RaiseEvent _evPaste()

@@ -802,11 +802,11 @@ Public Class DataGridView_ListBase
     End Select
   End Sub
   Private Sub DataGridView_List_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
-    ' Control is tested before Shift, so Ctrl+Shift+V still raises paste. Ctrl+C and Ctrl+Home
-    ' both raise copy, and Shift+Home raises paste.
+    ' Control is tested before Shift, so Ctrl+Shift+V still raises paste. Ctrl+C and Ctrl+Insert
+    ' both raise copy, and Shift+Insert raises paste.
     If e.Control Then
       Select Case e.KeyCode
-        Case Keys.C, Keys.Home
+        Case Keys.C, Keys.Insert
           ' When keyboard handling is off, e.Handled stays False and the grid's default key
           ' handling runs.
           If _EnableFromKeyboard Then
@@ -837,7 +837,7 @@ Public Class DataGridView_ListBase
       End Select
     ElseIf e.Shift Then
       Select Case e.KeyCode
-        Case Keys.Home
+        Case Keys.Insert
           If _EnableFromKeyboard Then
             Try
               RaiseEvent _evPaste()

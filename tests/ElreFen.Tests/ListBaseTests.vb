@@ -27,11 +27,16 @@ Public Class ListBaseTests
         AddHandler oGrid.DoubleClick, Sub() oSeen.Add("open")
         Using oForm = Host(oGrid)
             oGrid.CurrentCell = oGrid.Rows(1).Cells("Name")
-            For Each eKey In {Keys.Control Or Keys.C, Keys.Control Or Keys.X, Keys.Control Or Keys.V, Keys.Shift Or Keys.Home, Keys.Delete, Keys.Enter}
+            For Each eKey In {Keys.Control Or Keys.C, Keys.Control Or Keys.X, Keys.Control Or Keys.V, Keys.Shift Or Keys.Insert, Keys.Delete, Keys.Enter}
                 PressKey(oGrid, eKey)
             Next
             Assert.Equal({"copy", "cut", "paste", "paste", "delete", "open"}, oSeen)
             Assert.Equal(1, oGrid.CurrentRow.Index)
+
+            ' Shift+Home is the grid's own selection key: it pastes nothing.
+            PressKey(oGrid, Keys.Shift Or Keys.Home)
+            Assert.Equal(6, oSeen.Count)
+            Assert.Equal(oGrid.Columns("ID").Index, oGrid.CurrentCell.ColumnIndex)
         End Using
     End Sub
 
