@@ -401,9 +401,13 @@ Namespace _Grid
                             Obj.Visible = vValue(0)
 
                         Case EnumThreadOperation.Parent
+                            Dim iIndex As Integer = -1
                             Try
                                 ' Detaching before re-attaching makes the parent lay the grid out
-                                ' again, even when the new parent is the same control.
+                                ' again, even when the new parent is the same control. The grid
+                                ' then goes back to its place among the parent's controls, so the
+                                ' z-order and docking order stay as they were.
+                                iIndex = Obj.Parent.Controls.GetChildIndex(Obj)
                                 Obj.Parent = Nothing
                             Catch ex As Exception
 
@@ -411,6 +415,7 @@ Namespace _Grid
 
                             Try
                                 Obj.Parent = vValue(0)
+                                If iIndex >= 0 Then Obj.Parent.Controls.SetChildIndex(Obj, iIndex)
                             Catch ex As Exception
 
                             End Try

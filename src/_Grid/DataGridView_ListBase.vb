@@ -255,13 +255,17 @@ Public Class DataGridView_ListBase
             Obj.Visible = vValue(0)
           Case EnumThreadOperation.Parent
             ' The parent is cleared and set again as separate steps, so a failure in one does not
-            ' skip the other.
+            ' skip the other. The control goes back to its place among the parent's controls, so
+            ' the z-order and docking order stay as they were.
+            Dim iIndex As Integer = -1
             Try
+              iIndex = Obj.Parent.Controls.GetChildIndex(Obj)
               Obj.Parent = Nothing
             Catch ex As Exception
             End Try
             Try
               Obj.Parent = vValue(0)
+              If iIndex >= 0 Then Obj.Parent.Controls.SetChildIndex(Obj, iIndex)
             Catch ex As Exception
             End Try
             Try

@@ -27,6 +27,18 @@ Public Class GridTests
     End Sub
 
     <Fact>
+    Public Sub RefreshLayout_KeepsItsPlaceAmongDockedControls()
+        Dim oGrid = NewGrid(NewTable().DefaultView)
+        oGrid.Dock = DockStyle.Fill
+        Using oForm = Host(oGrid, New Panel With {.Dock = DockStyle.Top, .Height = 40})
+            oGrid._RefreshLayout()
+            Pump()
+            Assert.Equal(0, oForm.Controls.GetChildIndex(oGrid))
+            Assert.Equal(40, oGrid.Top)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub CellFormatting_TimeLengthFramesDatesAndCodes()
         Dim oTable = NewTable()
         For Each sName In {"Trimmed", "Cut", "Pal", "Ntsc"}

@@ -41,6 +41,18 @@ Public Class ListBaseTests
     End Sub
 
     <Fact>
+    Public Sub RefreshLayout_KeepsItsPlaceAmongDockedControls()
+        Dim oGrid = NewBase()
+        oGrid.Dock = DockStyle.Fill
+        Using oForm = Host(oGrid, New Panel With {.Dock = DockStyle.Top, .Height = 40})
+            oGrid._RefreshLayout()
+            Pump()
+            Assert.Equal(0, oForm.Controls.GetChildIndex(oGrid))
+            Assert.Equal(40, oGrid.Top)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub DragAndDrop_DragEvent_DropMoveAndDropOnRow()
         Dim oGrid = NewBase()
         oGrid._AllowDrag = True
