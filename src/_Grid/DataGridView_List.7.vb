@@ -165,17 +165,21 @@ Namespace _Grid
                                                                 Catch ex As Exception
                                                                 End Try
                                                                 If Not String.IsNullOrEmpty(sValue) Then
-                                                                    iImageIndex = _ImageLoad(sValue, e.RowIndex, oColumns(iArrayIndex).FieldName)
-                                                                    Try
-                                                                        ' A negative index means the cache was not used, so
-                                                                        ' the file is loaded directly.
-                                                                        If iImageIndex < 0 Then
-                                                                            e.Value = modMiscellaneous._Image_Load(sValue)
-                                                                        Else
-                                                                            e.Value = vImageLoaded(iImageIndex).oImage
-                                                                        End If
-                                                                    Catch ex As Exception
-                                                                    End Try
+                                                                    ' The cache is held while the slot is found and read, so
+                                                                    ' the background sweep can't remove or dispose it between.
+                                                                    SyncLock vImageLoaded
+                                                                        iImageIndex = _ImageLoad(sValue, e.RowIndex, oColumns(iArrayIndex).FieldName)
+                                                                        Try
+                                                                            ' A negative index means the cache was not used, so
+                                                                            ' the file is loaded directly.
+                                                                            If iImageIndex < 0 Then
+                                                                                e.Value = modMiscellaneous._Image_Load(sValue)
+                                                                            Else
+                                                                                e.Value = vImageLoaded(iImageIndex).oImage
+                                                                            End If
+                                                                        Catch ex As Exception
+                                                                        End Try
+                                                                    End SyncLock
                                                                 Else
                                                                     e.Value = Nothing
                                                                 End If
@@ -346,15 +350,18 @@ Namespace _Grid
                                                         Catch ex As Exception
                                                         End Try
 
-                                                        iImageIndex = _ImageLoad(sValue, e.RowIndex, oColumns(iArrayIndex).FieldName)
-                                                        Try
-                                                            If iImageIndex < 0 Then
-                                                                e.Value = modMiscellaneous._Image_Load(sValue)
-                                                            Else
-                                                                e.Value = vImageLoaded(iImageIndex).oImage
-                                                            End If
-                                                        Catch ex As Exception
-                                                        End Try
+                                                        ' Held as above, against the background sweep.
+                                                        SyncLock vImageLoaded
+                                                            iImageIndex = _ImageLoad(sValue, e.RowIndex, oColumns(iArrayIndex).FieldName)
+                                                            Try
+                                                                If iImageIndex < 0 Then
+                                                                    e.Value = modMiscellaneous._Image_Load(sValue)
+                                                                Else
+                                                                    e.Value = vImageLoaded(iImageIndex).oImage
+                                                                End If
+                                                            Catch ex As Exception
+                                                            End Try
+                                                        End SyncLock
 
                                                         e.FormattingApplied = True
                                                     Case Else
@@ -597,29 +604,33 @@ Namespace _Grid
                                 ' With an empty keep list nothing is evicted, so the whole cache
                                 ' survives.
                                 If oImageKeepList.Count > 0 Then
-                                    ' Walking backwards keeps RemoveAt from shifting entries that
-                                    ' are still to be visited.
-                                    For iImageIndex As Integer = vImageLoaded.Count - 1 To 0 Step -1
-                                        Try
-                                            If oImageKeepList.IndexOf(vImageLoaded(iImageIndex).Filename.ToUpper) < 0 Then
-                                                If vImageLoaded(iImageIndex).oImage IsNot Nothing Then
-                                                    vImageLoaded(iImageIndex).oImage.Dispose()
-                                                End If
-                                                vImageLoaded.RemoveAt(iImageIndex)
-                                            Else
-                                                ' Kept entries flagged bLoadImage are reloaded here,
-                                                ' on this thread, and the flag is cleared.
-                                                If vImageLoaded(iImageIndex).bLoadImage Then
-                                                    stImageLoaded = vImageLoaded(iImageIndex) : stImageLoaded.bLoadImage = False
-                                                    If stImageLoaded.oImage IsNot Nothing Then
-                                                        stImageLoaded.oImage.Dispose()
+                                    ' The cache is held while entries are removed or reloaded, so a cell
+                                    ' being formatted never reads one that is going or gone.
+                                    SyncLock vImageLoaded
+                                        ' Walking backwards keeps RemoveAt from shifting entries that
+                                        ' are still to be visited.
+                                        For iImageIndex As Integer = vImageLoaded.Count - 1 To 0 Step -1
+                                            Try
+                                                If oImageKeepList.IndexOf(vImageLoaded(iImageIndex).Filename.ToUpper) < 0 Then
+                                                    If vImageLoaded(iImageIndex).oImage IsNot Nothing Then
+                                                        vImageLoaded(iImageIndex).oImage.Dispose()
                                                     End If
-                                                    stImageLoaded.oImage = modMiscellaneous._Image_Load(stImageLoaded.Filename) : vImageLoaded(iImageIndex) = stImageLoaded
+                                                    vImageLoaded.RemoveAt(iImageIndex)
+                                                Else
+                                                    ' Kept entries flagged bLoadImage are reloaded here,
+                                                    ' on this thread, and the flag is cleared.
+                                                    If vImageLoaded(iImageIndex).bLoadImage Then
+                                                        stImageLoaded = vImageLoaded(iImageIndex) : stImageLoaded.bLoadImage = False
+                                                        If stImageLoaded.oImage IsNot Nothing Then
+                                                            stImageLoaded.oImage.Dispose()
+                                                        End If
+                                                        stImageLoaded.oImage = modMiscellaneous._Image_Load(stImageLoaded.Filename) : vImageLoaded(iImageIndex) = stImageLoaded
+                                                    End If
                                                 End If
-                                            End If
-                                        Catch ex As Exception
-                                        End Try
-                                    Next iImageIndex
+                                            Catch ex As Exception
+                                            End Try
+                                        Next iImageIndex
+                                    End SyncLock
                                 End If
                             End If
                         End If
