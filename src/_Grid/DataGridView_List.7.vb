@@ -639,12 +639,16 @@ Namespace _Grid
 
                     ' Zero means nothing restarted the stopwatch during the sweep, so the thread
                     ' ends. Otherwise the list is emptied and the loop waits for the next five
-                    ' seconds.
-                    If stPrivate.swImageRemove.ElapsedMilliseconds = 0 Then
-                        Exit While
-                    Else
-                        oImageKeepList.Clear()
-                    End If
+                    ' seconds. The check and the release of thrImage are made under the lock
+                    ' _ThreadStart_Image takes, so a load just after the check starts a new sweep.
+                    SyncLock vImageLoaded
+                        If stPrivate.swImageRemove.ElapsedMilliseconds = 0 Then
+                            thrImage = Nothing
+                            Exit While
+                        Else
+                            oImageKeepList.Clear()
+                        End If
+                    End SyncLock
                 End If
 
                 Thread.Sleep(100)
@@ -657,19 +661,21 @@ Namespace _Grid
 
         Private Sub _ThreadStart_Image()
             Try
-                ' Restarting first makes a sweep already running wait five more seconds. It also
-                ' keeps that loop alive instead of letting it exit.
-                stPrivate.swImageRemove.Restart()
+                SyncLock vImageLoaded
+                    ' Restarting first makes a sweep already running wait five more seconds. It also
+                    ' keeps that loop alive instead of letting it exit.
+                    stPrivate.swImageRemove.Restart()
 
-                ' There is only ever one sweep thread. A new one starts only when none is alive.
-                If thrImage Is Nothing OrElse Not thrImage.IsAlive Then
-                    thrImage = Nothing
+                    ' There is only ever one sweep thread. A new one starts only when none is alive.
+                    If thrImage Is Nothing OrElse Not thrImage.IsAlive Then
+                        thrImage = Nothing
 
-                    thrImage = New Thread(AddressOf _ImageRemove)
-                    ' As a background thread it never keeps the process running on exit.
-                    thrImage.IsBackground = True
-                    thrImage.Start()
-                End If
+                        thrImage = New Thread(AddressOf _ImageRemove)
+                        ' As a background thread it never keeps the process running on exit.
+                        thrImage.IsBackground = True
+                        thrImage.Start()
+                    End If
+                End SyncLock
             Catch ex As Exception
             End Try
         End Sub
