@@ -274,9 +274,10 @@ Namespace _Grid
                 For cnt = 0 To vSort.Count - 1
                     Dim oColumn As DataGridViewColumn
 
-                    ' Each sort field name must match a column name; otherwise the lookup fails,
-                    ' the Catch ends the sort, and the later steps are skipped.
+                    ' A sort field with no column of the same name has no glyph to show, so it
+                    ' is skipped here and the later steps still run.
                     oColumn = Columns(vSort(cnt).Fieldname)
+                    If oColumn Is Nothing Then Continue For
 
                     If Not _SortEnable Then
                         oColumn.SortMode = DataGridViewColumnSortMode.NotSortable
