@@ -315,15 +315,17 @@ Namespace _Grid
                     ' re-sort.
                     If String.Compare(stPrivate.oSort.Sort, strSort) <> 0 Then
                         Try
-                            stPrivate.oSort.Sort = strSort
-
-
                             ' DataBinding sort link
                             If Me._DataSource IsNot Nothing Then
                                 Me._DataSource.Sort = strSort
                             End If
-                        Catch ex As Exception
 
+
+                            stPrivate.oSort.Sort = strSort
+                        Catch ex As Exception
+                            ' A sort the data source rejects is not stored, and the glyphs, the
+                            ' event and the view save below are skipped.
+                            Throw
                         End Try
                     End If
 
