@@ -274,9 +274,10 @@ Namespace _Grid
                 For cnt = 0 To vSort.Count - 1
                     Dim oColumn As DataGridViewColumn
 
-                    ' Each sort field name must match a column name; otherwise the lookup fails,
-                    ' the Catch ends the sort, and the later steps are skipped.
+                    ' A sort field with no column of the same name has no glyph to show, so it
+                    ' is skipped here and the later steps still run.
                     oColumn = Columns(vSort(cnt).Fieldname)
+                    If oColumn Is Nothing Then Continue For
 
                     If Not _SortEnable Then
                         oColumn.SortMode = DataGridViewColumnSortMode.NotSortable
@@ -401,9 +402,13 @@ Namespace _Grid
                             Obj.Visible = vValue(0)
 
                         Case EnumThreadOperation.Parent
+                            Dim iIndex As Integer = -1
                             Try
                                 ' Detaching before re-attaching makes the parent lay the grid out
-                                ' again, even when the new parent is the same control.
+                                ' again, even when the new parent is the same control. The grid
+                                ' then goes back to its place among the parent's controls, so the
+                                ' z-order and docking order stay as they were.
+                                iIndex = Obj.Parent.Controls.GetChildIndex(Obj)
                                 Obj.Parent = Nothing
                             Catch ex As Exception
 
@@ -411,6 +416,7 @@ Namespace _Grid
 
                             Try
                                 Obj.Parent = vValue(0)
+                                If iIndex >= 0 Then Obj.Parent.Controls.SetChildIndex(Obj, iIndex)
                             Catch ex As Exception
 
                             End Try

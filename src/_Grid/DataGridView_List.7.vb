@@ -165,17 +165,21 @@ Namespace _Grid
                                                                 Catch ex As Exception
                                                                 End Try
                                                                 If Not String.IsNullOrEmpty(sValue) Then
-                                                                    iImageIndex = _ImageLoad(sValue, e.RowIndex, oColumns(iArrayIndex).FieldName)
-                                                                    Try
-                                                                        ' A negative index means the cache was not used, so
-                                                                        ' the file is loaded directly.
-                                                                        If iImageIndex < 0 Then
-                                                                            e.Value = modMiscellaneous._Image_Load(sValue)
-                                                                        Else
-                                                                            e.Value = vImageLoaded(iImageIndex).oImage
-                                                                        End If
-                                                                    Catch ex As Exception
-                                                                    End Try
+                                                                    ' The cache is held while the slot is found and read, so
+                                                                    ' the background sweep can't remove or dispose it between.
+                                                                    SyncLock vImageLoaded
+                                                                        iImageIndex = _ImageLoad(sValue, e.RowIndex, oColumns(iArrayIndex).FieldName)
+                                                                        Try
+                                                                            ' A negative index means the cache was not used, so
+                                                                            ' the file is loaded directly.
+                                                                            If iImageIndex < 0 Then
+                                                                                e.Value = modMiscellaneous._Image_Load(sValue)
+                                                                            Else
+                                                                                e.Value = vImageLoaded(iImageIndex).oImage
+                                                                            End If
+                                                                        Catch ex As Exception
+                                                                        End Try
+                                                                    End SyncLock
                                                                 Else
                                                                     e.Value = Nothing
                                                                 End If
@@ -346,15 +350,18 @@ Namespace _Grid
                                                         Catch ex As Exception
                                                         End Try
 
-                                                        iImageIndex = _ImageLoad(sValue, e.RowIndex, oColumns(iArrayIndex).FieldName)
-                                                        Try
-                                                            If iImageIndex < 0 Then
-                                                                e.Value = modMiscellaneous._Image_Load(sValue)
-                                                            Else
-                                                                e.Value = vImageLoaded(iImageIndex).oImage
-                                                            End If
-                                                        Catch ex As Exception
-                                                        End Try
+                                                        ' Held as above, against the background sweep.
+                                                        SyncLock vImageLoaded
+                                                            iImageIndex = _ImageLoad(sValue, e.RowIndex, oColumns(iArrayIndex).FieldName)
+                                                            Try
+                                                                If iImageIndex < 0 Then
+                                                                    e.Value = modMiscellaneous._Image_Load(sValue)
+                                                                Else
+                                                                    e.Value = vImageLoaded(iImageIndex).oImage
+                                                                End If
+                                                            Catch ex As Exception
+                                                            End Try
+                                                        End SyncLock
 
                                                         e.FormattingApplied = True
                                                     Case Else
@@ -597,29 +604,33 @@ Namespace _Grid
                                 ' With an empty keep list nothing is evicted, so the whole cache
                                 ' survives.
                                 If oImageKeepList.Count > 0 Then
-                                    ' Walking backwards keeps RemoveAt from shifting entries that
-                                    ' are still to be visited.
-                                    For iImageIndex As Integer = vImageLoaded.Count - 1 To 0 Step -1
-                                        Try
-                                            If oImageKeepList.IndexOf(vImageLoaded(iImageIndex).Filename.ToUpper) < 0 Then
-                                                If vImageLoaded(iImageIndex).oImage IsNot Nothing Then
-                                                    vImageLoaded(iImageIndex).oImage.Dispose()
-                                                End If
-                                                vImageLoaded.RemoveAt(iImageIndex)
-                                            Else
-                                                ' Kept entries flagged bLoadImage are reloaded here,
-                                                ' on this thread, and the flag is cleared.
-                                                If vImageLoaded(iImageIndex).bLoadImage Then
-                                                    stImageLoaded = vImageLoaded(iImageIndex) : stImageLoaded.bLoadImage = False
-                                                    If stImageLoaded.oImage IsNot Nothing Then
-                                                        stImageLoaded.oImage.Dispose()
+                                    ' The cache is held while entries are removed or reloaded, so a cell
+                                    ' being formatted never reads one that is going or gone.
+                                    SyncLock vImageLoaded
+                                        ' Walking backwards keeps RemoveAt from shifting entries that
+                                        ' are still to be visited.
+                                        For iImageIndex As Integer = vImageLoaded.Count - 1 To 0 Step -1
+                                            Try
+                                                If oImageKeepList.IndexOf(vImageLoaded(iImageIndex).Filename.ToUpper) < 0 Then
+                                                    If vImageLoaded(iImageIndex).oImage IsNot Nothing Then
+                                                        vImageLoaded(iImageIndex).oImage.Dispose()
                                                     End If
-                                                    stImageLoaded.oImage = modMiscellaneous._Image_Load(stImageLoaded.Filename) : vImageLoaded(iImageIndex) = stImageLoaded
+                                                    vImageLoaded.RemoveAt(iImageIndex)
+                                                Else
+                                                    ' Kept entries flagged bLoadImage are reloaded here,
+                                                    ' on this thread, and the flag is cleared.
+                                                    If vImageLoaded(iImageIndex).bLoadImage Then
+                                                        stImageLoaded = vImageLoaded(iImageIndex) : stImageLoaded.bLoadImage = False
+                                                        If stImageLoaded.oImage IsNot Nothing Then
+                                                            stImageLoaded.oImage.Dispose()
+                                                        End If
+                                                        stImageLoaded.oImage = modMiscellaneous._Image_Load(stImageLoaded.Filename) : vImageLoaded(iImageIndex) = stImageLoaded
+                                                    End If
                                                 End If
-                                            End If
-                                        Catch ex As Exception
-                                        End Try
-                                    Next iImageIndex
+                                            Catch ex As Exception
+                                            End Try
+                                        Next iImageIndex
+                                    End SyncLock
                                 End If
                             End If
                         End If
@@ -628,12 +639,16 @@ Namespace _Grid
 
                     ' Zero means nothing restarted the stopwatch during the sweep, so the thread
                     ' ends. Otherwise the list is emptied and the loop waits for the next five
-                    ' seconds.
-                    If stPrivate.swImageRemove.ElapsedMilliseconds = 0 Then
-                        Exit While
-                    Else
-                        oImageKeepList.Clear()
-                    End If
+                    ' seconds. The check and the release of thrImage are made under the lock
+                    ' _ThreadStart_Image takes, so a load just after the check starts a new sweep.
+                    SyncLock vImageLoaded
+                        If stPrivate.swImageRemove.ElapsedMilliseconds = 0 Then
+                            thrImage = Nothing
+                            Exit While
+                        Else
+                            oImageKeepList.Clear()
+                        End If
+                    End SyncLock
                 End If
 
                 Thread.Sleep(100)
@@ -646,19 +661,21 @@ Namespace _Grid
 
         Private Sub _ThreadStart_Image()
             Try
-                ' Restarting first makes a sweep already running wait five more seconds. It also
-                ' keeps that loop alive instead of letting it exit.
-                stPrivate.swImageRemove.Restart()
+                SyncLock vImageLoaded
+                    ' Restarting first makes a sweep already running wait five more seconds. It also
+                    ' keeps that loop alive instead of letting it exit.
+                    stPrivate.swImageRemove.Restart()
 
-                ' There is only ever one sweep thread. A new one starts only when none is alive.
-                If thrImage Is Nothing OrElse Not thrImage.IsAlive Then
-                    thrImage = Nothing
+                    ' There is only ever one sweep thread. A new one starts only when none is alive.
+                    If thrImage Is Nothing OrElse Not thrImage.IsAlive Then
+                        thrImage = Nothing
 
-                    thrImage = New Thread(AddressOf _ImageRemove)
-                    ' As a background thread it never keeps the process running on exit.
-                    thrImage.IsBackground = True
-                    thrImage.Start()
-                End If
+                        thrImage = New Thread(AddressOf _ImageRemove)
+                        ' As a background thread it never keeps the process running on exit.
+                        thrImage.IsBackground = True
+                        thrImage.Start()
+                    End If
+                End SyncLock
             Catch ex As Exception
             End Try
         End Sub
