@@ -278,7 +278,9 @@ Public Class CBars_Check
         '
 
         For I = 0 To _Item.Count - 1
-            ' Every item is placed back to back from Left, visible or not.
+            ' Visible items are placed back to back from Left, as the scroll code counts them; a
+            ' hidden item takes no room. While the panel itself is not shown every item reads as
+            ' hidden, so all of them take room until the panel shows and the layout is redone.
             With _Item(I)
                 szTmp = szItem
                 '
@@ -291,10 +293,12 @@ Public Class CBars_Check
                 .Location = PntItem
                 .Size = szTmp
 
-                If stPrivate.bVertical = True Then
-                    PntItem.Y = PntItem.Y + szTmp.Height
-                Else
-                    PntItem.X = PntItem.X + szTmp.Width
+                If .Visible = True OrElse pnlButton.Visible = False Then
+                    If stPrivate.bVertical = True Then
+                        PntItem.Y = PntItem.Y + szTmp.Height
+                    Else
+                        PntItem.X = PntItem.X + szTmp.Width
+                    End If
                 End If
 
             End With
@@ -303,13 +307,14 @@ Public Class CBars_Check
         If _Item.Count > 0 Then
             '
             With _Item(_Item.Count - 1)
-                ' The arrows show only when the strip overruns the panel at either end.
+                ' The arrows show only when the strip overruns the panel at either end; PntItem
+                ' is the end of the strip.
                 If stPrivate.bVertical = True Then
-                    If _Item(0).Top < 0 OrElse .Location.Y + .Size.Height > pnlButton.Height Then
+                    If _Item(0).Top < 0 OrElse PntItem.Y > pnlButton.Height Then
                         bVisibleArrow = True
                     End If
                 Else
-                    If _Item(0).Left < 0 OrElse .Location.X + .Size.Width > pnlButton.Width Then
+                    If _Item(0).Left < 0 OrElse PntItem.X > pnlButton.Width Then
                         bVisibleArrow = True
                     End If
                 End If
@@ -489,6 +494,12 @@ Public Class CBars_Check
 
     Private Sub UC_Bars_Check_Resize(sender As Object, e As System.EventArgs) Handles Me.Resize
         Call _Control_Move()
+
+    End Sub
+
+    Private Sub pnlButton_VisibleChanged(sender As Object, e As System.EventArgs) Handles pnlButton.VisibleChanged
+        ' Items hidden before the panel showed are read only now.
+        If pnlButton.Visible = True Then Call _Control_Move()
 
     End Sub
 

@@ -85,4 +85,21 @@ Public Class CBarsCheckTests
             Assert.Equal(0, oBar._Item(0).Left)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub HiddenItems_TakeNoRoom()
+        Dim oBar = NewBar(6)
+        Using oForm = Host(oBar)
+            Dim oPanel = oBar._Item(0).Parent
+            oBar._Item(1).Visible = False
+            oBar._Item(5).Visible = False
+            oBar._Control_Move()
+            Assert.Equal(oBar._Item(0).Right, oBar._Item(2).Left)
+            Assert.False(oBar._Arrow_ButtonDown.Visible)
+            oBar._Item(5).Visible = True
+            oBar._Control_Move()
+            oBar._Arrow_ButtonDown.PerformClick()
+            Assert.Equal(oPanel.Width, oBar._Item(5).Right)
+        End Using
+    End Sub
 End Class
