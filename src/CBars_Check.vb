@@ -574,6 +574,7 @@ Public Class CBars_Check
         Dim iStart As Integer
         Dim iSizeControl As Integer
         Dim iSizeButton As Integer
+        Dim iSizeFirst As Integer
 
 
         '
@@ -607,13 +608,15 @@ Public Class CBars_Check
 
                 For I = stPrivate.FirstElementVisible + 1 To iStart
                     If _Item(I).Visible = True Then
+                        iSizeFirst = If(stPrivate.bVertical, _Item(stPrivate.FirstElementVisible).Height, _Item(stPrivate.FirstElementVisible).Width)
                         stPrivate.FirstElementVisible = I
                         Exit For
                     End If
                 Next I
 
                 ' If the last item starts inside the panel, its end is aligned with the panel end;
-                ' otherwise the strip steps back by its length.
+                ' otherwise the strip steps back by the length of the item leaving view, the old
+                ' first one.
                 If iSizeArea <= iSizeControl Then
                     stPrivate.Left = iSizeControl - iSizeButton
 
@@ -631,7 +634,7 @@ Public Class CBars_Check
                     Next I
 
                 Else
-                    stPrivate.Left -= iSizeButton
+                    stPrivate.Left -= iSizeFirst
                 End If
 
 
@@ -664,20 +667,20 @@ Public Class CBars_Check
             Exit Sub
         End If
 
-        If stPrivate.bVertical = True Then
-            ' The step is the length of the item that was first before the move.
-            iSizeControl = _Item(stPrivate.FirstElementVisible).Height
-        Else
-            iSizeControl = _Item(stPrivate.FirstElementVisible).Width
-
-        End If
-
         For I = stPrivate.FirstElementVisible - 1 To iStart Step -1
             If _Item(I).Visible = True Then
                 stPrivate.FirstElementVisible = I
                 Exit For
             End If
         Next I
+
+        If stPrivate.bVertical = True Then
+            ' The step is the length of the item coming into view, the new first one.
+            iSizeControl = _Item(stPrivate.FirstElementVisible).Height
+        Else
+            iSizeControl = _Item(stPrivate.FirstElementVisible).Width
+
+        End If
         stPrivate.Left += iSizeControl
         '
         If stPrivate.FirstElementVisible = iStart Then

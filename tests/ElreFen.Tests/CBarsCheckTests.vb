@@ -102,4 +102,19 @@ Public Class CBarsCheckTests
             Assert.Equal(oPanel.Width, oBar._Item(5).Right)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub ArrowButtons_AutosizeItems_StepByTheirOwnLength()
+        Dim oBar As New CBars_Check With {.Size = New Size(478, 58), ._Autosize = True}
+        For Each s In {"One", "A much longer caption", "Two", "Another long caption here", "Three", "Four", "Five"}
+            oBar._Add(s, s)
+        Next
+        Using oForm = Host(oBar)
+            oBar._Arrow_ButtonDown.PerformClick()
+            oBar._Arrow_ButtonDown.PerformClick()
+            Assert.Equal(0, oBar._Item(2).Left)
+            oBar._Arrow_ButtonUp.PerformClick()
+            Assert.Equal(0, oBar._Item(1).Left)
+        End Using
+    End Sub
 End Class
