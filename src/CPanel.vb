@@ -158,6 +158,7 @@ Public Class CPanel
                 ' Assigning the same image again skips rebuilding the grey copy.
                 If Not value.Equals(stPrivate.oImage) Then
                     vChange = True
+                    vOperations(EnumOperations.CreateImage) = True
                 End If
                 stPrivate.oImage = value
             End If

@@ -25,6 +25,16 @@ Public Class ControlsTests
     End Sub
 
     <Fact>
+    Public Sub CPanel_NewPictureOnShownPanel_Draws()
+        Dim oPanel As New CPanel With {.Width = 100, .Height = 60, ._Color1 = Color.Yellow, ._Color2 = Color.Yellow}
+        Using oForm = Host(oPanel)
+            Assert.Equal(Color.Yellow.ToArgb(), Render(oPanel).GetPixel(50, 30).ToArgb())
+            oPanel.BackgroundImage = Solid(Color.Blue, 10)
+            Assert.Equal(Color.Blue.ToArgb(), Render(oPanel).GetPixel(50, 30).ToArgb())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub CTabControl_DrawsSelectedAndUnselectedTabs()
         Dim oTab As New CTabControl With {.Width = 300, .Height = 200, ._SelectedTabBackcolor = Color.Red, ._Backcolor = Color.Blue, ._HoverColor = Color.Lime, ._PageBackcolor = Color.Red, ._PageBackcolorTo = Color.Blue}
         oTab.TabPages.Add("One")
