@@ -297,6 +297,7 @@ Public Class CButton
                 'EQUALS SOSTITUISCE DI IMAGE
                 If value.Equals(stPrivate.oImage) = False Then
                     bImageChanged = True
+                    vOperations(CInt(EnumOperations.CreateImage)) = True
                 End If
                 stPrivate.oImage = value
             End If

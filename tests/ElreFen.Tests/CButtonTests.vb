@@ -34,6 +34,16 @@ Public Class CButtonTests
     End Sub
 
     <Fact>
+    Public Sub NewImageOnShownButton_Draws()
+        Dim oButton As New CButton With {.Width = 80, .Height = 30, ._Color1 = Color.Red, ._Color2 = Color.Red}
+        Using oForm = Host(oButton)
+            Assert.Equal(Color.Red.ToArgb(), Render(oButton).GetPixel(40, 15).ToArgb())
+            oButton.Image = Solid(Color.Blue, 10)
+            Assert.Equal(Color.Blue.ToArgb(), Render(oButton).GetPixel(40, 15).ToArgb())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub TextNothing_CreatesWindow()
         Dim oButton As New CButton With {.Text = Nothing, ._ImageDefault = CButton.EnumImageDefault.Arrow_Left}
         Using oForm = Host(oButton)
