@@ -114,7 +114,7 @@ Public Class CButton
         End Set
     End Property
 
-    <DefaultValue(GetType(Color), "Color.Gray")> _
+    <DefaultValue(GetType(Color), "DarkGray")> _
     Public Property _Color1() As Color
         Get
             Return stPrivate.Color1
@@ -126,7 +126,7 @@ Public Class CButton
             End If
         End Set
     End Property
-    <DefaultValue(GetType(Color), "Color.DarkGray")> _
+    <DefaultValue(GetType(Color), "Gray")> _
     Public Property _Color2() As Color
         Get
             Return stPrivate.Color2
@@ -385,7 +385,7 @@ Public Class CButton
     <Browsable(False), EditorBrowsable(EditorBrowsableState.Never)> Overloads Property TextImageRelation As TextImageRelation
 
     <Description("Menu context icon size")> _
-    <DefaultValue(GetType(Color), "Color.Transparent")> _
+    <DefaultValue(GetType(Size), "8, 4")> _
     Public Property _MenuContextIconSize() As Size
         Get
             Return stPrivate.MenuContextIconSize
@@ -876,6 +876,7 @@ Public Class CButton
                         cr.Y += _BorderSizeGotFocus
                         cr.Width -= (_BorderSizeGotFocus * 2)
                         cr.Height -= (_BorderSizeGotFocus * 2)
+                        lgb.Dispose()
                         lgb = New LinearGradientBrush(cr, c1Fill, c2Fill, _FillMode)
                         g.FillRegion(lgb, rInside)
                     End If
@@ -902,6 +903,7 @@ Public Class CButton
                         cr.Y += _BorderSizeGotFocus
                         cr.Width -= (_BorderSizeGotFocus * 2)
                         cr.Height -= (_BorderSizeGotFocus * 2)
+                        lgb.Dispose()
                         lgb = New LinearGradientBrush(cr, c1FillOver, c2FillOver, _FillMode)
                         g.FillRegion(lgb, rInside)
                     End If
@@ -928,6 +930,7 @@ Public Class CButton
                         cr.Y += _BorderSizeGotFocus
                         cr.Width -= (_BorderSizeGotFocus * 2)
                         cr.Height -= (_BorderSizeGotFocus * 2)
+                        lgb.Dispose()
                         lgb = New LinearGradientBrush(cr, c2Fill, c1Fill, _FillMode)
                         g.FillRegion(lgb, rInside)
                     End If
@@ -954,6 +957,7 @@ Public Class CButton
                         cr.Y += _BorderSizeGotFocus
                         cr.Width -= (_BorderSizeGotFocus * 2)
                         cr.Height -= (_BorderSizeGotFocus * 2)
+                        lgb.Dispose()
                         lgb = New LinearGradientBrush(cr, c2FillOver, c1FillOver, _FillMode)
                         g.FillRegion(lgb, rInside)
                     End If
