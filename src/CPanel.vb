@@ -69,7 +69,7 @@ Public Class CPanel
         End Set
     End Property
 
-    <DefaultValue(GetType(Color), "Color.Gray")> _
+    <DefaultValue(GetType(Color), "DarkGray")> _
     Public Shadows Property _Color1() As Color
         Get
             Return stPrivate.Color1
@@ -82,7 +82,7 @@ Public Class CPanel
         End Set
     End Property
 
-    <DefaultValue(GetType(Color), "Color.DarkGray")> _
+    <DefaultValue(GetType(Color), "Gray")> _
     Public Shadows Property _Color2() As Color
         Get
             Return stPrivate.Color2
