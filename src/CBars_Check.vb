@@ -278,7 +278,9 @@ Public Class CBars_Check
         '
 
         For I = 0 To _Item.Count - 1
-            ' Every item is placed back to back from Left, visible or not.
+            ' Visible items are placed back to back from Left, as the scroll code counts them; a
+            ' hidden item takes no room. While the panel itself is not shown every item reads as
+            ' hidden, so all of them take room until the panel shows and the layout is redone.
             With _Item(I)
                 szTmp = szItem
                 '
@@ -291,10 +293,12 @@ Public Class CBars_Check
                 .Location = PntItem
                 .Size = szTmp
 
-                If stPrivate.bVertical = True Then
-                    PntItem.Y = PntItem.Y + szTmp.Height
-                Else
-                    PntItem.X = PntItem.X + szTmp.Width
+                If .Visible = True OrElse pnlButton.Visible = False Then
+                    If stPrivate.bVertical = True Then
+                        PntItem.Y = PntItem.Y + szTmp.Height
+                    Else
+                        PntItem.X = PntItem.X + szTmp.Width
+                    End If
                 End If
 
             End With
@@ -303,13 +307,14 @@ Public Class CBars_Check
         If _Item.Count > 0 Then
             '
             With _Item(_Item.Count - 1)
-                ' The arrows show only when the strip overruns the panel at either end.
+                ' The arrows show only when the strip overruns the panel at either end; PntItem
+                ' is the end of the strip.
                 If stPrivate.bVertical = True Then
-                    If _Item(0).Top < 0 OrElse .Location.Y + .Size.Height > pnlButton.Height Then
+                    If _Item(0).Top < 0 OrElse PntItem.Y > pnlButton.Height Then
                         bVisibleArrow = True
                     End If
                 Else
-                    If _Item(0).Left < 0 OrElse .Location.X + .Size.Width > pnlButton.Width Then
+                    If _Item(0).Left < 0 OrElse PntItem.X > pnlButton.Width Then
                         bVisibleArrow = True
                     End If
                 End If
@@ -492,6 +497,12 @@ Public Class CBars_Check
 
     End Sub
 
+    Private Sub pnlButton_VisibleChanged(sender As Object, e As System.EventArgs) Handles pnlButton.VisibleChanged
+        ' Items hidden before the panel showed are read only now.
+        If pnlButton.Visible = True Then Call _Control_Move()
+
+    End Sub
+
     Private Sub _Control_Resize()
 
         If Me.Height > Me.Width Then
@@ -563,6 +574,7 @@ Public Class CBars_Check
         Dim iStart As Integer
         Dim iSizeControl As Integer
         Dim iSizeButton As Integer
+        Dim iSizeFirst As Integer
 
 
         '
@@ -596,13 +608,15 @@ Public Class CBars_Check
 
                 For I = stPrivate.FirstElementVisible + 1 To iStart
                     If _Item(I).Visible = True Then
+                        iSizeFirst = If(stPrivate.bVertical, _Item(stPrivate.FirstElementVisible).Height, _Item(stPrivate.FirstElementVisible).Width)
                         stPrivate.FirstElementVisible = I
                         Exit For
                     End If
                 Next I
 
                 ' If the last item starts inside the panel, its end is aligned with the panel end;
-                ' otherwise the strip steps back by its length.
+                ' otherwise the strip steps back by the length of the item leaving view, the old
+                ' first one.
                 If iSizeArea <= iSizeControl Then
                     stPrivate.Left = iSizeControl - iSizeButton
 
@@ -620,7 +634,7 @@ Public Class CBars_Check
                     Next I
 
                 Else
-                    stPrivate.Left -= iSizeButton
+                    stPrivate.Left -= iSizeFirst
                 End If
 
 
@@ -653,20 +667,20 @@ Public Class CBars_Check
             Exit Sub
         End If
 
-        If stPrivate.bVertical = True Then
-            ' The step is the length of the item that was first before the move.
-            iSizeControl = _Item(stPrivate.FirstElementVisible).Height
-        Else
-            iSizeControl = _Item(stPrivate.FirstElementVisible).Width
-
-        End If
-
         For I = stPrivate.FirstElementVisible - 1 To iStart Step -1
             If _Item(I).Visible = True Then
                 stPrivate.FirstElementVisible = I
                 Exit For
             End If
         Next I
+
+        If stPrivate.bVertical = True Then
+            ' The step is the length of the item coming into view, the new first one.
+            iSizeControl = _Item(stPrivate.FirstElementVisible).Height
+        Else
+            iSizeControl = _Item(stPrivate.FirstElementVisible).Width
+
+        End If
         stPrivate.Left += iSizeControl
         '
         If stPrivate.FirstElementVisible = iStart Then
