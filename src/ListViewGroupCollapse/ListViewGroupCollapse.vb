@@ -213,7 +213,9 @@ Namespace ListViewGroupCollapse
                     selItem = hitInfo.Item.Bounds
                 End If
 
-                selIndex = getClickedColumn(e.X, iLeft)
+                ' The row's left edge is the horizontal scroll offset (0 or less), so the click
+                ' is measured against the header widths from the row start.
+                selIndex = getClickedColumn(e.X - hitInfo.Item.Bounds.Left, iLeft)
 
                 'Scroll Case
                 If selItem.Left < 0 Then
@@ -222,8 +224,9 @@ Namespace ListViewGroupCollapse
                     selItem.Width += selItem.Left
                 End If
 
-                ' X becomes the column's left edge as summed from the header widths.
-                selItem.X = iLeft
+                ' X becomes the column's left edge as summed from the header widths, moved by
+                ' the horizontal scroll.
+                selItem.X = iLeft + hitInfo.Item.Bounds.Left
 
                 'First Cell Case
                 If selItem.Left = 0 Then
@@ -268,11 +271,11 @@ Namespace ListViewGroupCollapse
                 ' An editor already shown gets _evHide before the new _evShow.
                 If stPrivate.bShow Then ListViewExtended_SelectedIndexChanged(Me, Nothing)
 
-                ' Exceptions thrown by _evShow handlers are swallowed here.
+                ' An _evShow handler that throws counts as a canceled show.
                 Try
                     RaiseEvent _evShow(hitInfo, selItem, selIndex, bCancel)
                 Catch ex As Exception
-                    'no event handler
+                    bCancel = True
                 End Try
 
                 ' A canceled show is not stored, so no _evHide follows it.

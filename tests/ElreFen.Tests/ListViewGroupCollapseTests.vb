@@ -62,4 +62,27 @@ Public Class ListViewGroupCollapseTests
             Assert.Equal(0, iHides)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub ClickAfterHorizontalScroll_ReportsTheCellUnderThePointer()
+        Dim oList = NewList()
+        oList.Columns(0).Width = 200
+        oList.Columns(1).Width = 150
+        oList.Columns.Add("More", 120)
+        Dim rShown As Rectangle, iShownColumn As Integer = -1
+        AddHandler oList._evShow, Sub(hit, r, iCol, ByRef bCancel)
+                                      rShown = r
+                                      iShownColumn = iCol
+                                  End Sub
+        Using oForm = Host(oList)
+            ' A click on the right of the horizontal scroll bar's track scrolls the list a page.
+            Dim oBar = DirectCast(GetType(ListView).GetField("h_scroll", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(oList), ScrollBar)
+            XInput.Click(oList, New Point(oBar.Right - 40, oBar.Top + oBar.Height \ 2))
+            Dim rCell = oList.Items(1).SubItems(1).Bounds
+            Assert.True(oList.Items(1).Bounds.X < 0 AndAlso rCell.X > 0)
+            ClickAt(oList, New Point(rCell.X + 10, rCell.Y + 2))
+            Assert.Equal(1, iShownColumn)
+            Assert.Equal(New Rectangle(10 + rCell.X, 20 + rCell.Y, 150, rCell.Height), rShown)
+        End Using
+    End Sub
 End Class
