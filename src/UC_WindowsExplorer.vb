@@ -62,6 +62,11 @@ Public Class UC_WindowsExplorer
     ''' replaced as a whole, written by the worker thread and read on the UI thread.
     ''' </summary>
     Private vListArray() As S_ListData = {}
+    ''' <summary>
+    ''' Held while the worker fills and sorts vListArray and while a header click sorts it, so a
+    ''' click during a listing waits for the rows instead of moving them under the worker.
+    ''' </summary>
+    Private oListArrayLock As New Object
     'type de pointeur
     Private Structure S_InfoExtension
         Dim Extension As String
@@ -385,7 +390,9 @@ Public Class UC_WindowsExplorer
         ' A virtual ListView does not order its rows, so the backing array is sorted instead and
         ' lv1.Sorting only remembers the direction. Array.Sort is not stable, so rows with equal
         ' keys (all folders under Size) can change order.
-        System.Array.Sort(vListArray, ColComparer)
+        SyncLock oListArrayLock
+            System.Array.Sort(vListArray, ColComparer)
+        End SyncLock
         SystemImageListManager.SetListViewImageList(lv1, False, False)
         SystemImageListManager.SetListViewImageList(lv1, True, False)
 
@@ -462,6 +469,7 @@ Public Class UC_WindowsExplorer
         Dim ilv As Integer = -1
         Dim bHidden As Boolean
 
+        Threading.Monitor.Enter(oListArrayLock)
         Try
             If combList.Count > 0 Then
                 vListArray = Nothing 'Force la suppresion de l'objet avant d'en crée un nouveau
@@ -541,6 +549,8 @@ Public Class UC_WindowsExplorer
             SortByColumn(_previouslySortedColumn)
         Catch ex As Exception
             ex = ex
+        Finally
+            Threading.Monitor.Exit(oListArrayLock)
         End Try
 
         ' Set last, after sorting, so the list reads rows only once the array is final.
@@ -598,7 +608,10 @@ Public Class UC_WindowsExplorer
             vInfoExt.Add(InfoExt)
             iA = vInfoExt.Count - 1
 
-            If vInfoExt.Count > 15000 Then vInfoExt.RemoveRange(0, 100)
+            If vInfoExt.Count > 15000 Then
+                vInfoExt.RemoveRange(0, 100)
+                iA -= 100
+            End If
         End If
 
         Return vInfoExt.Item(iA).Typename
@@ -668,7 +681,10 @@ Public Class UC_WindowsExplorer
                                 vInfoExt.Add(bFisInfo)
                                 i = vInfoExt.Count - 1
 
-                                If vInfoExt.Count > 15000 Then vInfoExt.RemoveRange(0, 100)
+                                If vInfoExt.Count > 15000 Then
+                                    vInfoExt.RemoveRange(0, 100)
+                                    i -= 100
+                                End If
                             End If
 
                             ' The icon is looked up once per extension, so every file with that

@@ -183,4 +183,28 @@ Public Class UC_WindowsExplorerTests
         Assert.Equal("Taille", oList.Columns(2).Text)
         Assert.Equal("Liste", CType(oMenu.Items(0), ToolStripMenuItem).DropDownItems(2).Text)
     End Sub
+
+    <Fact>
+    Public Sub HeaderClick_WhileAFolderIsListed_KeepsEveryRowWhole()
+        Dim sMany = IO.Path.Combine(sDir, "Many")
+        IO.Directory.CreateDirectory(sMany)
+        Dim vExpected As New List(Of String)
+        For i = 0 To 2999
+            vExpected.Add("f" & i.ToString("0000") & ".e" & i.ToString("0000"))
+            IO.File.WriteAllText(IO.Path.Combine(sMany, vExpected(i)), "")
+        Next
+        Open()
+        oExp.FolderInitial = sMany
+        WaitFor(Function() oList.VirtualListSize = 0)
+        ' Header clicks while the background listing fills the rows.
+        Dim dEnd = Date.Now.AddSeconds(10)
+        Do Until oList.VirtualListSize > 0 OrElse Date.Now > dEnd
+            Fire(oList, "OnColumnClick", New ColumnClickEventArgs(0))
+            Application.DoEvents()
+        Loop
+        WaitFor(Function() oList.VirtualListSize = 3000)
+        Dim vRows = Enumerable.Range(0, 3000).Select(Function(i) oList.Items(i)).ToList()
+        Assert.Equal(vExpected, vRows.Select(Function(r) r.Text).OrderBy(Function(s) s, StringComparer.Ordinal))
+        Assert.All(vRows, Sub(r) Assert.Equal("File " & IO.Path.GetExtension(r.Text).ToUpper, r.SubItems(3).Text))
+    End Sub
 End Class
