@@ -415,7 +415,8 @@ Friend Class frmElementShowHideOrder
                             End If
                     End Select
 
-                    If iListBoxIndexTarget >= 0 Then
+                    ' A press off the items (start index -1) began no drag, so nothing moves.
+                    If iListBoxIndexTarget >= 0 AndAlso vListBox(stPrivate.iListBox).SelectedIndex >= 0 Then
                         Select Case CType(stPrivate.iListBox, EnumListBox)
                             Case EnumListBox.Show
                                 If sender.SelectedItems.Count > 1 Then

@@ -127,4 +127,25 @@ Public Class DialogsTests
         Assert.Equal({2, 0, 1, 3}, vElement.Select(Function(e) e.DisplayIndex))
         Assert.True(vOutside.Count = 0, String.Join(" ", vOutside))
     End Sub
+
+    <Fact>
+    Public Sub ElementShowHideOrder_PressBelowTheItems_ThenMoveOverOne_KeepsTheOrder()
+        Dim vElement(2) As ElementShowHideOrder.S_Element
+        For i = 0 To 2
+            vElement(i) = New ElementShowHideOrder.S_Element With {.bEnabled = True, .Title = "C" & i, .bVisible = True, .DisplayIndex = i, .ColumnNumber = i}
+        Next
+        OnDialog(Sub(f)
+                     Dim lstShow = DirectCast(Member(f, "lstToShow"), ListBox)
+                     lstShow.Focus()
+                     Pump()
+                     lstShow.SetSelected(0, True)
+                     Dim r1 = lstShow.GetItemRectangle(1), r2 = lstShow.GetItemRectangle(2)
+                     Fire(lstShow, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, r2.X + 2, r2.Bottom + 40, 0))
+                     Fire(lstShow, "OnMouseMove", New MouseEventArgs(MouseButtons.Left, 0, r1.X + 2, r1.Y + 2, 0))
+                     Fire(lstShow, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, r1.X + 2, r1.Y + 2, 0))
+                     Find(Of ElreFen._Button.CButton)(f, "OK").PerformClick()
+                 End Sub)
+        Assert.True(New ElementShowHideOrder()._Show("Columns", "OK", "Cancel", "Show", "Hide", vElement))
+        Assert.Equal({0, 1, 2}, vElement.Select(Function(e) e.DisplayIndex))
+    End Sub
 End Class
