@@ -350,7 +350,7 @@ Friend Class frmMsgBox
             'imposta il pulsante forcus
             If (Me.stPrivate.DefaultButton >= 1) AndAlso (Not Me.stPrivate.DefaultButton > Me.stPrivate.Button.Number) Then
                 ' An out-of-range DefaultButton leaves the focus where it is.
-                Me.stPrivate.vButton(Me.stPrivate.DefaultButton - 1).Focus()
+                Me.stPrivate.vButton(Me.stPrivate.DefaultButton - 1).Select()
                 Me.AcceptButton = Me.stPrivate.vButton(Me.stPrivate.DefaultButton - 1)
             End If
         Catch ex As Exception
