@@ -233,7 +233,7 @@ Public Class CTabControl
                 ' The gradient covers only the display rectangle; the clear before it paints the
                 ' rest of the control.
                 If BackC <> Nothing AndAlso BackC_To <> Nothing Then
-                    g.Clear(_HeaderBackcolor)
+                    g.Clear(BackC)
                     BC = New LinearGradientBrush(Rect4, BackC, BackC_To, LinearGradientMode.Horizontal)
                     g.FillRectangle(BC, Rect4)
                     BC.Dispose()

@@ -50,6 +50,10 @@ Public Class ControlsTests
             Pump()
             oBmp = Render(oTab.TabPages(2))
             Assert.Equal(oBmp.GetPixel(5, 0), oBmp.GetPixel(5, oBmp.Height \ 2))
+            ' With no header colour, the strip beside the tabs takes the shaded page's colour.
+            oTab._HeaderBackcolor = Color.Empty
+            oTab._PageBackcolorTo = Color.Blue
+            Assert.Equal(Color.Red.ToArgb(), Render(oTab).GetPixel(oTab.Width - 3, 3).ToArgb())
         End Using
     End Sub
 
