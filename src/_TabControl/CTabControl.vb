@@ -78,6 +78,14 @@ Public Class CTabControl
             If Not (components Is Nothing) Then
                 components.Dispose()
             End If
+            With stPrivate
+                .stringFormat.Dispose()
+                .penTabBorder.Dispose()
+                .penBackcolor.Dispose()
+                .HB_Selected.Dispose()
+                .HB_Hover.Dispose()
+                .HB.Dispose()
+            End With
         End If
         MyBase.Dispose(disposing)
     End Sub
