@@ -461,7 +461,7 @@ Public Class CTabControl
             End If
 
             If tabPage.ImageIndex >= 0 AndAlso Me.ImageList IsNot Nothing AndAlso _
-               Me.ImageList.Images.Item(tabPage.ImageIndex) IsNot Nothing Then
+               tabPage.ImageIndex < Me.ImageList.Images.Count Then
                 image = Me.ImageList.Images(tabPage.ImageIndex)
                 'calcola l'area dell'immagine
                 rectImage = New Rectangle(rectBounds.X + leftMargin, rectBounds.Y + 1, image.Width, image.Height)
