@@ -559,10 +559,9 @@ Public Class CTabControl
     End Sub
     Protected Overrides Sub OnMouseLeave(ByVal e As System.EventArgs)
         MyBase.OnMouseLeave(e)
-        ' Pointing the hover index at the selected tab makes DrawTab take its selected-and-hovered
-        ' branch, which paints exactly like a plain selected tab, so no tab keeps the hover colour
-        ' once the pointer has left.
-        hoverIndex = SelectedIndex
+        ' No tab is hovered once the pointer has left, so none keeps the hover colour, even after
+        ' the selection changes.
+        hoverIndex = -1
         Me.Invalidate()
     End Sub
 End Class
