@@ -72,7 +72,7 @@ Public Class CCheckBoxImage
     Private vImageUser() As S_Image
 
 #Region "IDisposable Support"
-    Public Sub Dispose() Implements IDisposable.Dispose
+    Public Overloads Sub Dispose() Implements IDisposable.Dispose
         Dispose(True)
         GC.SuppressFinalize(Me)
     End Sub
@@ -80,14 +80,14 @@ Public Class CCheckBoxImage
     ''' The disposed flag makes repeated calls do nothing. Local_Finalize detaches the tooltip
     ''' before the base class disposes the child controls.
     ''' </summary>
-    Private Sub Dispose(disposing As Boolean)
+    Protected Overrides Sub Dispose(disposing As Boolean)
         If disposed Then Exit Sub
         If disposing Then
+            Local_Finalize()
         End If
 
-        Local_Finalize()
         Try
-            MyBase.Dispose()
+            MyBase.Dispose(disposing)
         Catch ex As Exception
         End Try
         disposed = True

@@ -59,7 +59,8 @@ Public Class ControlsTests
 
     <Fact>
     Public Sub CCheckBoxImage_ClickTogglesImageAndText()
-        Dim oCheck As New CCheckBoxImage With {._Text = "Off", ._TextChecked = "On", ._ImageChecked = Solid(Color.Red), ._ImageUnchecked = Solid(Color.Blue), .Width = 120, .Height = 20}
+        Dim oRed = Solid(Color.Red)
+        Dim oCheck As New CCheckBoxImage With {._Text = "Off", ._TextChecked = "On", ._ImageChecked = oRed, ._ImageUnchecked = Solid(Color.Blue), .Width = 120, .Height = 20}
         Dim iChanged As Integer
         AddHandler oCheck.CheckedChanged, Sub() iChanged += 1
         Using oForm = Host(oCheck)
@@ -78,6 +79,8 @@ Public Class ControlsTests
             ClickOn(oPic)
             Assert.False(oCheck.Checked)
         End Using
+        ' Closing the form disposes the box, and with it the images it was handed.
+        Assert.Throws(Of ArgumentException)(Function() oRed.Width)
     End Sub
 
     ''' <summary>
