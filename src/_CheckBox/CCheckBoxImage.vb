@@ -857,6 +857,7 @@ Public Class CCheckBoxImage
                 iLeft = 0
                 bStretch = True
             End If
+            If iMax < iWidth Then iWidth = iMax
             iMax = iHeight
             If oPic IsNot Nothing AndAlso oPic.Image IsNot Nothing Then
                 iMax = Math.Min(iHeight, oPic.Image.Size.Height)
