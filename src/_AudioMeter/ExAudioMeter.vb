@@ -158,9 +158,10 @@ Partial Public Class ExAudioMeter
                             End If
 
                         Case ExAudioMeterStyle.EnumLabels.Right
+                            ' Right labels start at the right edge of the last channel, so with no
+                            ' channel they have no place and are not drawn.
+                            If vChannels.Count = 0 Then Exit For
                             If cond Then
-                                ' Right labels start at the right edge of the last channel, so at
-                                ' least one channel must exist here.
                                 X = vChannels(vChannels.Count - 1).Left + vChannels(vChannels.Count - 1).Width
                                 Y = Me.Height - m_Style.Border - _VolumeToPixel(vLabels(N).Value)
                                 L = X

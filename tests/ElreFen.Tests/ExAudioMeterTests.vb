@@ -66,6 +66,9 @@ Public Class ExAudioMeterTests
             Assert.Equal(2, oMeter.Controls.Count)
             oMeter._Style = New ExAudioMeterStyle With {.Channels = 1}
             Assert.Equal(1, oMeter.Controls.Count)
+            ' With no channel at all, right labels have no place, and the meter still paints.
+            oMeter._Style = New ExAudioMeterStyle With {.Channels = 0, .ShowLabels = ExAudioMeterStyle.EnumLabels.Right}
+            Assert.False(HasText(oMeter, 0, oMeter.Width))
         End Using
     End Sub
 
