@@ -289,7 +289,7 @@ Partial Public Class ExAudioMeterChannel
                     Area.Width = Me.Width - (m_Style.Border * 2)
                     Area.Height = m_Style.BlockDistance
                     While N < Max
-                        Area.Y = Me.Height - m_Style.Border - N
+                        Area.Y = Me.Height - N
                         g.FillRectangle(SB, Area)
                         N += m_Style.BlockDistance + m_Style.BlockSize
                     End While
