@@ -96,8 +96,8 @@ Public Class BoldedDateCategoryCollection
 
         Dim l = items.ToList()
 
-        ' All or nothing: if any item is refused, none is inserted.
-        If l.Any(Function(d) Not Me.CanAddItem(d)) Then
+        ' All or nothing: if any item is refused, or two items share a name, none is inserted.
+        If l.Any(Function(d) Not Me.CanAddItem(d)) OrElse l.Distinct().Count() < l.Count Then
             Return
         End If
 

@@ -34,6 +34,7 @@ Public Class MonthCalendarTests
             .Add(New BoldedDateCategory("work"))
             .Add(New BoldedDateCategory(""))
             .Add(New BoldedDateCategory())
+            .InsertRange(0, {New BoldedDateCategory("Home"), New BoldedDateCategory("HOME")})
             Assert.Single(oCal.BoldedDateCategoryCollection)
         End With
         With oCal.BoldedDatesCollection
