@@ -36,8 +36,8 @@ Public Class BoldedDatesCollection
 
         Dim l = items.ToList()
 
-        ' If any date is refused, the whole range is skipped.
-        If l.Any(Function(d) Not Me.CanAddItem(d)) Then
+        ' If any date is refused, or two dates fall on one day, the whole range is skipped.
+        If l.Any(Function(d) Not Me.CanAddItem(d)) OrElse l.Select(Function(d) d.Value.Date).Distinct().Count() < l.Count Then
             Return
         End If
 
