@@ -78,6 +78,14 @@ Public Class CTabControl
             If Not (components Is Nothing) Then
                 components.Dispose()
             End If
+            With stPrivate
+                .stringFormat.Dispose()
+                .penTabBorder.Dispose()
+                .penBackcolor.Dispose()
+                .HB_Selected.Dispose()
+                .HB_Hover.Dispose()
+                .HB.Dispose()
+            End With
         End If
         MyBase.Dispose(disposing)
     End Sub
@@ -233,7 +241,7 @@ Public Class CTabControl
                 ' The gradient covers only the display rectangle; the clear before it paints the
                 ' rest of the control.
                 If BackC <> Nothing AndAlso BackC_To <> Nothing Then
-                    g.Clear(_HeaderBackcolor)
+                    g.Clear(BackC)
                     BC = New LinearGradientBrush(Rect4, BackC, BackC_To, LinearGradientMode.Horizontal)
                     g.FillRectangle(BC, Rect4)
                     BC.Dispose()
@@ -453,7 +461,7 @@ Public Class CTabControl
             End If
 
             If tabPage.ImageIndex >= 0 AndAlso Me.ImageList IsNot Nothing AndAlso _
-               Me.ImageList.Images.Item(tabPage.ImageIndex) IsNot Nothing Then
+               tabPage.ImageIndex < Me.ImageList.Images.Count Then
                 image = Me.ImageList.Images(tabPage.ImageIndex)
                 'calcola l'area dell'immagine
                 rectImage = New Rectangle(rectBounds.X + leftMargin, rectBounds.Y + 1, image.Width, image.Height)
@@ -551,10 +559,9 @@ Public Class CTabControl
     End Sub
     Protected Overrides Sub OnMouseLeave(ByVal e As System.EventArgs)
         MyBase.OnMouseLeave(e)
-        ' Pointing the hover index at the selected tab makes DrawTab take its selected-and-hovered
-        ' branch, which paints exactly like a plain selected tab, so no tab keeps the hover colour
-        ' once the pointer has left.
-        hoverIndex = SelectedIndex
+        ' No tab is hovered once the pointer has left, so none keeps the hover colour, even after
+        ' the selection changes.
+        hoverIndex = -1
         Me.Invalidate()
     End Sub
 End Class

@@ -60,12 +60,17 @@ Public Class ControlsTests
             Pump()
             oBmp = Render(oTab.TabPages(2))
             Assert.Equal(oBmp.GetPixel(5, 0), oBmp.GetPixel(5, oBmp.Height \ 2))
+            ' With no header colour, the strip beside the tabs takes the shaded page's colour.
+            oTab._HeaderBackcolor = Color.Empty
+            oTab._PageBackcolorTo = Color.Blue
+            Assert.Equal(Color.Red.ToArgb(), Render(oTab).GetPixel(oTab.Width - 3, 3).ToArgb())
         End Using
     End Sub
 
     <Fact>
     Public Sub CCheckBoxImage_ClickTogglesImageAndText()
-        Dim oCheck As New CCheckBoxImage With {._Text = "Off", ._TextChecked = "On", ._ImageChecked = Solid(Color.Red), ._ImageUnchecked = Solid(Color.Blue), .Width = 120, .Height = 20}
+        Dim oRed = Solid(Color.Red)
+        Dim oCheck As New CCheckBoxImage With {._Text = "Off", ._TextChecked = "On", ._ImageChecked = oRed, ._ImageUnchecked = Solid(Color.Blue), .Width = 120, .Height = 20}
         Dim iChanged As Integer
         AddHandler oCheck.CheckedChanged, Sub() iChanged += 1
         Using oForm = Host(oCheck)
@@ -84,6 +89,8 @@ Public Class ControlsTests
             ClickOn(oPic)
             Assert.False(oCheck.Checked)
         End Using
+        ' Closing the form disposes the box, and with it the images it was handed.
+        Assert.Throws(Of ArgumentException)(Function() oRed.Width)
     End Sub
 
     ''' <summary>
