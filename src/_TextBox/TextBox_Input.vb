@@ -85,10 +85,10 @@ Namespace _TextBox
                         n = Me.Text.IndexOf(ch_Sep)
                         If n >= 0 Then
                             If Me.SelectionStart > n Then
-                                ' Position of the new digit after the separator. Example: "1.5"
-                                ' with caret at 3 gives 2, allowed only when at least 2 decimals
-                                ' are permitted.
-                                n = Me.SelectionStart - n
+                                ' Decimals there would be with the new digit, the selected ones it
+                                ' replaces taken off. Example: "1.5" with caret at 3 gives 2,
+                                ' allowed only when at least 2 decimals are permitted.
+                                n = Me.Text.Length - n - Me.SelectionLength
                                 If n > _DecimalsNumber Then IsBlocked = True
                             End If
                         End If

@@ -104,6 +104,9 @@ Public Class ControlsTests
             Assert.Equal("-12.34", TypeKeys(oBox, Keys.OemMinus, Keys.D1, Keys.A, Keys.D2, Keys.OemPeriod, Keys.D3, Keys.OemPeriod, Keys.D4, Keys.D5, Keys.OemMinus))
             ' A second minus at the start is refused.
             Assert.Equal("-12.34", TypeKeys(oBox, Keys.Home, Keys.OemMinus))
+            ' With both decimals in, a digit right after the point is refused too.
+            oBox.SelectionStart = 4
+            Assert.Equal("-12.34", TypeKeys(oBox, Keys.D5))
             oBox._AllowMinus = False
             oBox._DecimalsNumber = 0
             oBox.Text = ""
