@@ -38,8 +38,11 @@ Namespace _TextBox
             ' The separator is always '.', whatever the culture settings.
             Dim ch_Sep As Char = "."c
             Try
-                ' Key combinations with Ctrl, Alt or Shift skip the filter entirely.
-                If e.Control OrElse e.Alt OrElse e.Shift Then Exit Sub
+                ' Key combinations with Ctrl or Alt skip the filter entirely, and so do those with
+                ' Shift, except on a letter or digit key, where Shift writes a capital or a symbol.
+                If e.Control OrElse e.Alt Then Exit Sub
+                If e.Shift AndAlso Not (e.KeyCode >= Keys.A AndAlso e.KeyCode <= Keys.Z) _
+                    AndAlso Not (e.KeyCode >= Keys.D0 AndAlso e.KeyCode <= Keys.D9) Then Exit Sub
                 Select Case e.KeyCode
                     Case Keys.OemPeriod, Keys.Decimal   'Separatore decimale
                         If _DecimalsNumber <= 0 Then IsBlocked = True : Exit Select
@@ -81,6 +84,7 @@ Namespace _TextBox
                             If Me.SelectionStart = 0 AndAlso Me.SelectionLength >= 1 Then IsBlocked = False
                         End If
                     Case Keys.D0 To Keys.D9, Keys.NumPad0 To Keys.NumPad9   'Numeri
+                        If e.Shift Then IsBlocked = True : Exit Select
                         'Controllo sufficenza decimali per carattere
                         n = Me.Text.IndexOf(ch_Sep)
                         If n >= 0 Then
