@@ -72,6 +72,9 @@ Namespace _TextBox
                                 End If
                             End If
                         End If
+                        ' The keypad key writes the separator of the keyboard, a comma in many
+                        ' cultures, so the '.' the checks look for is written in its place.
+                        If Not IsBlocked AndAlso e.KeyCode = Keys.Decimal Then Me.SelectedText = ch_Sep : IsBlocked = True
 
 
                     Case Keys.OemMinus, Keys.Subtract   'Segno negativo
