@@ -140,6 +140,8 @@ Public Class MaskedTextBox_InputTime
                 Catch ex As Exception
                 End Try
             Next
+            ' A value without separators, as the getter returns it, already holds the digits in order.
+            If value.Length = stPrivate.sMaskHourShort.Length Then sText = value
 
             MyBase.Text = sText
             sText = Nothing

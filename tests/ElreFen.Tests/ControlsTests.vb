@@ -160,9 +160,14 @@ Public Class ControlsTests
             Assert.Equal("00:00", oBox.Mask)
             oBox._Text = "01:30"
             Assert.Equal("0130", oBox._Text)
+            ' The text read back, without the separator, sets the same time.
+            oBox._Text = oBox._Text
+            Assert.Equal("0130", oBox._Text)
             oBox._AllowMinus = True
             oBox._Text = "-01:30"
             Assert.Equal("-00:00", oBox.Mask)
+            Assert.Equal("-0130", oBox._Text)
+            oBox._Text = oBox._Text
             Assert.Equal("-0130", oBox._Text)
             oBox._AllowMinus = False
             Assert.Equal("00:00", oBox.Mask)
