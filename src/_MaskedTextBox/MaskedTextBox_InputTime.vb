@@ -26,10 +26,10 @@ Public Class MaskedTextBox_InputTime
         GC.SuppressFinalize(Me)
     End Sub
     ''' <summary>
-    ''' Private Overloads, not Overrides: MyBase.Dispose reaches the base Dispose(Boolean), not this
-    ''' one, so there is no recursion.
+    ''' Overrides, so a parent that disposes its controls reaches it too. MyBase.Dispose(disposing)
+    ''' goes to the base, so there is no recursion.
     ''' </summary>
-    Private Overloads Sub Dispose(ByVal disposing As Boolean)
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         If Not Me.disposed Then
             If disposing Then
             End If
@@ -37,7 +37,7 @@ Public Class MaskedTextBox_InputTime
             ' Stops the timer so no tick runs after disposal.
             Local_Finalize()
             Try
-                MyBase.Dispose()
+                MyBase.Dispose(disposing)
             Catch ex As Exception
             End Try
             disposed = True
