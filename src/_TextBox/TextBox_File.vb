@@ -67,10 +67,10 @@ Partial Public Class TextBox_File
      ComponentModel.DefaultValue(False)> Public Property _Multiselect() As Boolean = False
 
     <ComponentModel.Description("Controlla se percorso esiste"), _
-     ComponentModel.DefaultValue(True)> Public Property _CheckPathExist() As Boolean = False
+     ComponentModel.DefaultValue(False)> Public Property _CheckPathExist() As Boolean = False
 
     <ComponentModel.Description("Controlla se file esiste"), _
-     ComponentModel.DefaultValue(True)> Public Property _CheckFileExist() As Boolean = False
+     ComponentModel.DefaultValue(False)> Public Property _CheckFileExist() As Boolean = False
 
     <ComponentModel.Description("Titolo finestra"), _
      ComponentModel.DefaultValue("")> Public Property _Title() As String = ""

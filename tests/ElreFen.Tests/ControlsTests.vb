@@ -154,6 +154,15 @@ Public Class ControlsTests
     End Sub
 
     <Fact>
+    Public Sub TextBox_File_DesignerSavesChecksSetTrue()
+        ' The designer writes a property only where ShouldSerializeValue finds it off its default.
+        Dim oBox As New TextBox_File With {._CheckPathExist = True, ._CheckFileExist = True}
+        For Each sName In {"_CheckPathExist", "_CheckFileExist"}
+            Assert.True(ComponentModel.TypeDescriptor.GetProperties(oBox)(sName).ShouldSerializeValue(oBox), sName)
+        Next
+    End Sub
+
+    <Fact>
     Public Sub MaskedTextBox_InputTime_TextAndMinus()
         Dim oBox As New MaskedTextBox_InputTime()
         Using oForm = Host(oBox)
