@@ -250,7 +250,8 @@ Partial Public Class TextBox_File
             dlg.FileName = sValue
             Res = dlg.ShowDialog()
             If Res = Windows.Forms.DialogResult.OK Then
-                sValue = dlg.FileName
+                ' Several chosen files are all kept, separated by ';'.
+                sValue = String.Join(";", dlg.FileNames)
             End If
         Catch
         End Try

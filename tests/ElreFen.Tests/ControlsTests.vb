@@ -154,6 +154,24 @@ Public Class ControlsTests
     End Sub
 
     <Fact>
+    Public Sub TextBox_File_MultiselectKeepsEveryFile()
+        Dim sDir = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "elrefen_" & Guid.NewGuid().ToString("N"))).FullName
+        Dim sFile1 = IO.Path.Combine(sDir, "one.txt"), sFile2 = IO.Path.Combine(sDir, "two.txt")
+        IO.File.WriteAllText(sFile1, "1")
+        IO.File.WriteAllText(sFile2, "2")
+        Dim oBox As New TextBox_File With {.Width = 200, .Text = sFile1, ._Multiselect = True}
+        Using oForm = Host(oBox)
+            OnDialog(Sub(f)
+                         f.Controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = """one.txt"" ""two.txt"""
+                         f.AcceptButton.PerformClick()
+                     End Sub)
+            oForm.Controls.OfType(Of Button)().Single().PerformClick()
+            Pump()
+            Assert.Equal(sFile1 & ";" & sFile2, oBox.Text)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub TextBox_File_DesignerSavesChecksSetTrue()
         ' The designer writes a property only where ShouldSerializeValue finds it off its default.
         Dim oBox As New TextBox_File With {._CheckPathExist = True, ._CheckFileExist = True}
