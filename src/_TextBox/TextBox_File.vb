@@ -146,10 +146,10 @@ Partial Public Class TextBox_File
     End Sub
     Private Sub TextBox_File_ParentChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.ParentChanged
         Try
-            ' The button has no parent until the box gets one, and _Redraw does nothing until
-            ' then.
+            ' The button follows the box to its parent, and leaves with it. _Redraw does nothing
+            ' while there is none.
             If btnPath IsNot Nothing Then
-                If btnPath.Parent Is Nothing Then btnPath.Parent = Me.Parent
+                btnPath.Parent = Me.Parent
             End If
             Me._Redraw()
 

@@ -210,9 +210,8 @@ Public Class TextBox_Folder
     Private Sub TextBox_Folder_ParentChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.ParentChanged
         'Imposta il parent del pulsante uguale a quello della TextBox....
         Try
-            ' The button takes the box's parent only while it has none. A later parent change does
-            ' not move it again.
-            If (btnPath IsNot Nothing) AndAlso btnPath.Parent Is Nothing Then
+            ' The button follows the box to its parent, and leaves with it.
+            If (btnPath IsNot Nothing) Then
                 btnPath.Parent = Me.Parent
             End If
             _Redraw()
