@@ -67,10 +67,10 @@ Partial Public Class TextBox_File
      ComponentModel.DefaultValue(False)> Public Property _Multiselect() As Boolean = False
 
     <ComponentModel.Description("Controlla se percorso esiste"), _
-     ComponentModel.DefaultValue(True)> Public Property _CheckPathExist() As Boolean = False
+     ComponentModel.DefaultValue(False)> Public Property _CheckPathExist() As Boolean = False
 
     <ComponentModel.Description("Controlla se file esiste"), _
-     ComponentModel.DefaultValue(True)> Public Property _CheckFileExist() As Boolean = False
+     ComponentModel.DefaultValue(False)> Public Property _CheckFileExist() As Boolean = False
 
     <ComponentModel.Description("Titolo finestra"), _
      ComponentModel.DefaultValue("")> Public Property _Title() As String = ""
@@ -146,10 +146,10 @@ Partial Public Class TextBox_File
     End Sub
     Private Sub TextBox_File_ParentChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.ParentChanged
         Try
-            ' The button has no parent until the box gets one, and _Redraw does nothing until
-            ' then.
+            ' The button follows the box to its parent, and leaves with it. _Redraw does nothing
+            ' while there is none.
             If btnPath IsNot Nothing Then
-                If btnPath.Parent Is Nothing Then btnPath.Parent = Me.Parent
+                btnPath.Parent = Me.Parent
             End If
             Me._Redraw()
 
@@ -250,7 +250,8 @@ Partial Public Class TextBox_File
             dlg.FileName = sValue
             Res = dlg.ShowDialog()
             If Res = Windows.Forms.DialogResult.OK Then
-                sValue = dlg.FileName
+                ' Several chosen files are all kept, separated by ';'.
+                sValue = String.Join(";", dlg.FileNames)
             End If
         Catch
         End Try

@@ -38,8 +38,11 @@ Namespace _TextBox
             ' The separator is always '.', whatever the culture settings.
             Dim ch_Sep As Char = "."c
             Try
-                ' Key combinations with Ctrl, Alt or Shift skip the filter entirely.
-                If e.Control OrElse e.Alt OrElse e.Shift Then Exit Sub
+                ' Key combinations with Ctrl or Alt skip the filter entirely, and so do those with
+                ' Shift, except on a letter or digit key, where Shift writes a capital or a symbol.
+                If e.Control OrElse e.Alt Then Exit Sub
+                If e.Shift AndAlso Not (e.KeyCode >= Keys.A AndAlso e.KeyCode <= Keys.Z) _
+                    AndAlso Not (e.KeyCode >= Keys.D0 AndAlso e.KeyCode <= Keys.D9) Then Exit Sub
                 Select Case e.KeyCode
                     Case Keys.OemPeriod, Keys.Decimal   'Separatore decimale
                         If _DecimalsNumber <= 0 Then IsBlocked = True : Exit Select
@@ -69,6 +72,9 @@ Namespace _TextBox
                                 End If
                             End If
                         End If
+                        ' The keypad key writes the separator of the keyboard, a comma in many
+                        ' cultures, so the '.' the checks look for is written in its place.
+                        If Not IsBlocked AndAlso e.KeyCode = Keys.Decimal Then Me.SelectedText = ch_Sep : IsBlocked = True
 
 
                     Case Keys.OemMinus, Keys.Subtract   'Segno negativo
@@ -81,14 +87,15 @@ Namespace _TextBox
                             If Me.SelectionStart = 0 AndAlso Me.SelectionLength >= 1 Then IsBlocked = False
                         End If
                     Case Keys.D0 To Keys.D9, Keys.NumPad0 To Keys.NumPad9   'Numeri
+                        If e.Shift Then IsBlocked = True : Exit Select
                         'Controllo sufficenza decimali per carattere
                         n = Me.Text.IndexOf(ch_Sep)
                         If n >= 0 Then
                             If Me.SelectionStart > n Then
-                                ' Position of the new digit after the separator. Example: "1.5"
-                                ' with caret at 3 gives 2, allowed only when at least 2 decimals
-                                ' are permitted.
-                                n = Me.SelectionStart - n
+                                ' Decimals there would be with the new digit, the selected ones it
+                                ' replaces taken off. Example: "1.5" with caret at 3 gives 2,
+                                ' allowed only when at least 2 decimals are permitted.
+                                n = Me.Text.Length - n - Me.SelectionLength
                                 If n > _DecimalsNumber Then IsBlocked = True
                             End If
                         End If

@@ -121,6 +121,9 @@ Public Class ControlsTests
             Assert.Equal("-12.34", TypeKeys(oBox, Keys.OemMinus, Keys.D1, Keys.A, Keys.D2, Keys.OemPeriod, Keys.D3, Keys.OemPeriod, Keys.D4, Keys.D5, Keys.OemMinus))
             ' A second minus at the start is refused.
             Assert.Equal("-12.34", TypeKeys(oBox, Keys.Home, Keys.OemMinus))
+            ' With both decimals in, a digit right after the point is refused too.
+            oBox.SelectionStart = 4
+            Assert.Equal("-12.34", TypeKeys(oBox, Keys.D5))
             oBox._AllowMinus = False
             oBox._DecimalsNumber = 0
             oBox.Text = ""
@@ -168,15 +171,47 @@ Public Class ControlsTests
     End Sub
 
     <Fact>
+    Public Sub TextBox_File_MultiselectKeepsEveryFile()
+        Dim sDir = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "elrefen_" & Guid.NewGuid().ToString("N"))).FullName
+        Dim sFile1 = IO.Path.Combine(sDir, "one.txt"), sFile2 = IO.Path.Combine(sDir, "two.txt")
+        IO.File.WriteAllText(sFile1, "1")
+        IO.File.WriteAllText(sFile2, "2")
+        Dim oBox As New TextBox_File With {.Width = 200, .Text = sFile1, ._Multiselect = True}
+        Using oForm = Host(oBox)
+            OnDialog(Sub(f)
+                         f.Controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = """one.txt"" ""two.txt"""
+                         f.AcceptButton.PerformClick()
+                     End Sub)
+            oForm.Controls.OfType(Of Button)().Single().PerformClick()
+            Pump()
+            Assert.Equal(sFile1 & ";" & sFile2, oBox.Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TextBox_File_DesignerSavesChecksSetTrue()
+        ' The designer writes a property only where ShouldSerializeValue finds it off its default.
+        Dim oBox As New TextBox_File With {._CheckPathExist = True, ._CheckFileExist = True}
+        For Each sName In {"_CheckPathExist", "_CheckFileExist"}
+            Assert.True(ComponentModel.TypeDescriptor.GetProperties(oBox)(sName).ShouldSerializeValue(oBox), sName)
+        Next
+    End Sub
+
+    <Fact>
     Public Sub MaskedTextBox_InputTime_TextAndMinus()
         Dim oBox As New MaskedTextBox_InputTime()
         Using oForm = Host(oBox)
             Assert.Equal("00:00", oBox.Mask)
             oBox._Text = "01:30"
             Assert.Equal("0130", oBox._Text)
+            ' The text read back, without the separator, sets the same time.
+            oBox._Text = oBox._Text
+            Assert.Equal("0130", oBox._Text)
             oBox._AllowMinus = True
             oBox._Text = "-01:30"
             Assert.Equal("-00:00", oBox.Mask)
+            Assert.Equal("-0130", oBox._Text)
+            oBox._Text = oBox._Text
             Assert.Equal("-0130", oBox._Text)
             oBox._AllowMinus = False
             Assert.Equal("00:00", oBox.Mask)
