@@ -83,6 +83,20 @@ Public Class CBarsCheckTests
             oBar._Arrow_ButtonUp.PerformClick()
             oBar._Arrow_ButtonUp.PerformClick()
             Assert.Equal(0, oBar._Item(0).Left)
+
+            ' Removing the items the strip was scrolled to leaves it at the start, and up is safe.
+            For i As Integer = 6 To 9
+                oBar._Add("n" & i, "New " & i)
+            Next
+            For i As Integer = 1 To 9
+                oBar._Arrow_ButtonDown.PerformClick()
+            Next
+            For i As Integer = 9 To 3 Step -1
+                oBar._RemoveAt(i)
+            Next
+            Assert.Equal(0, oBar._Item(0).Left)
+            oBar._Arrow_ButtonUp.PerformClick()
+            Assert.Equal(0, oBar._Item(0).Left)
         End Using
     End Sub
 
