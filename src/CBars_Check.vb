@@ -177,8 +177,6 @@ Public Class CBars_Check
                 Exit For
             End If
         Next I
-        ' The strip goes back to its start when the item it was scrolled to is gone.
-        If stPrivate.FirstElementVisible >= _Item.Count Then stPrivate.Left = 0 : stPrivate.FirstElementVisible = 0
         '
         Call _Control_Move()
 
@@ -196,8 +194,6 @@ Public Class CBars_Check
         _Item(Index) = Nothing
         ' An out-of-range Index throws from the list indexer before anything is removed.
         Call _Item.RemoveAt(Index)
-        ' The strip goes back to its start when the item it was scrolled to is gone.
-        If stPrivate.FirstElementVisible >= _Item.Count Then stPrivate.Left = 0 : stPrivate.FirstElementVisible = 0
         '
         Call _Control_Move()
 
@@ -239,6 +235,8 @@ Public Class CBars_Check
     Public Sub _Control_Move()
         '
         Call _Control_Resize()
+        ' The strip goes back to its start when the item it was scrolled to is gone.
+        If stPrivate.FirstElementVisible >= _Item.Count Then stPrivate.Left = 0 : stPrivate.FirstElementVisible = 0
         '
         Dim PntItem As Point
         Dim szItem As Size
