@@ -109,6 +109,7 @@ Public Class GridTests
 
     <Fact>
     Public Sub Search_SeeksOnSortedColumn_StarFilters_UserAndSqlFilter_RecordText()
+        Dim Shown = Function(oList As DataGridView) oList.Rows.Cast(Of DataGridViewRow).Where(Function(r) r.Visible).Select(Function(r) CStr(r.Cells("Name").Value)).ToArray()
         Dim oGrid = NewGrid(NewTable().DefaultView)
         Dim sRecord = ""
         Dim iSearches = 0
@@ -149,24 +150,11 @@ Public Class GridTests
             oFree.CurrentCell = oFree.Rows(4).Cells("Name")
             oFree._btnSearch_Click(Nothing, "*r*")
             Wait(400)
-            Assert.Equal({"Bruno", "Carla", "Dario"}, oFree.Rows.Cast(Of DataGridViewRow).Where(Function(r) r.Visible).Select(Function(r) CStr(r.Cells("Name").Value)))
+            Assert.Equal({"Bruno", "Carla", "Dario"}, Shown(oFree))
             Assert.Equal("Bruno", oFree.CurrentRow.Cells("Name").Value)
             Assert.Equal("1 / 3", sRecord)
-        End Using
-    End Sub
 
-    <Fact>
-    Public Sub Search_InnerStarSplitsAsBound_NoSortKeepsTheUserFilter()
-        Dim Shown = Function(oList As DataGridView) oList.Rows.Cast(Of DataGridViewRow).Where(Function(r) r.Visible).Select(Function(r) CStr(r.Cells("Name").Value)).ToArray()
-        Dim oFree As New DataGridView_List With {.Name = "grdFree", .Width = 400}
-        oFree._ColumnAdd("Name", "Name", 80)
-        For Each sName In {"Carla", "Anna", "Bruno", "Dario", "Elena"}
-            oFree.Rows(oFree.Rows.Add()).Cells("Name").Value = sName
-        Next
-        oFree._Activate = True
-        Using oForm = Host(oFree)
             ' An inner * joins pieces that must all be there, as the bound LIKE terms.
-            oFree._Sort = "Name"
             oFree._btnSearch_Click(Nothing, "*r*o")
             Wait(400)
             Assert.Equal({"Bruno", "Dario"}, Shown(oFree))
@@ -181,14 +169,14 @@ Public Class GridTests
 
         ' Bound, with no sorted column a * search has no field: the user filter alone decides.
         Dim oView = NewTable().DefaultView
-        Dim oGrid = NewGrid(oView)
-        Using oForm = Host(oGrid)
-            oGrid._Sort = "Name"
-            oGrid._btnFilter_Click("a", False)
+        Dim oBound = NewGrid(oView)
+        Using oForm = Host(oBound)
+            oBound._Sort = "Name"
+            oBound._btnFilter_Click("a", False)
             oView.Sort = ""
-            oGrid._btnSearch_Click(Nothing, "*r*")
+            oBound._btnSearch_Click(Nothing, "*r*")
             Wait(400)
-            Assert.Equal({"Carla", "Anna", "Dario", "Elena"}, Shown(oGrid))
+            Assert.Equal({"Carla", "Anna", "Dario", "Elena"}, Shown(oBound))
         End Using
     End Sub
 
