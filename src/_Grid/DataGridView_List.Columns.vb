@@ -228,7 +228,7 @@ Namespace _Grid
 
                     ' Each caption falls back to an English default when its text entry is empty;
                     ' the title adds the name of the view in use.
-                    If ColumnLayoutOptions._Show((If(String.IsNullOrEmpty(Me.oText.Item(0)) = True, "View", Me.oText.Item(0)) & " " & stPrivate.oView.Used), If(String.IsNullOrEmpty(Me.oText.Item(12)) = True, "Save", Me.oText.Item(12)), If(String.IsNullOrEmpty(Me.oText.Item(13)) = True, "Cancel", Me.oText.Item(13)), If(String.IsNullOrEmpty(Me.oText.Item(2)) = True, "Show", Me.oText.Item(2)), If(String.IsNullOrEmpty(Me.oText.Item(3)) = True, "Hide", Me.oText.Item(3)), aELement) = True Then
+                    If ColumnLayoutOptions._Show((If(String.IsNullOrEmpty(Me.oText.Item(EnumGridText.View)) = True, "View", Me.oText.Item(EnumGridText.View)) & " " & stPrivate.oView.Used), If(String.IsNullOrEmpty(Me.oText.Item(EnumGridText.View_Button_Save)) = True, "Save", Me.oText.Item(EnumGridText.View_Button_Save)), If(String.IsNullOrEmpty(Me.oText.Item(EnumGridText.View_Button_Cancel)) = True, "Cancel", Me.oText.Item(EnumGridText.View_Button_Cancel)), If(String.IsNullOrEmpty(Me.oText.Item(EnumGridText.Column_Show)) = True, "Show", Me.oText.Item(EnumGridText.Column_Show)), If(String.IsNullOrEmpty(Me.oText.Item(EnumGridText.Column_Hide)) = True, "Hide", Me.oText.Item(EnumGridText.Column_Hide)), aELement) = True Then
 
                         Try
                             Array.Sort(aELement, oLayoutELementOrderComparer)
