@@ -619,9 +619,9 @@ Partial Public Class DataGridView_List
 
             ' oText must hold at least 14 entries, since indexes up to 13 are read. An empty entry
             ' falls back to the English default.
-            bOk = vForm._Show(If(String.IsNullOrEmpty(oText(0)), "View", oText(0)), _
-                              If(String.IsNullOrEmpty(oText(13)), "Cancel", oText(13)), _
-                              If(String.IsNullOrEmpty(oText(12)), "Save", oText(12)), _
+            bOk = vForm._Show(If(String.IsNullOrEmpty(oText(EnumGridText.View)), "View", oText(EnumGridText.View)), _
+                              If(String.IsNullOrEmpty(oText(EnumGridText.View_Button_Cancel)), "Cancel", oText(EnumGridText.View_Button_Cancel)), _
+                              If(String.IsNullOrEmpty(oText(EnumGridText.View_Button_Save)), "Save", oText(EnumGridText.View_Button_Save)), _
                               sSelectedName)
             If bOk Then
                 ' An empty name saves nothing and leaves the current view unchanged.
@@ -680,9 +680,9 @@ Partial Public Class DataGridView_List
         _FileViewList(vFile)
 
         bCheck = String.IsNullOrEmpty(Me.stPrivate.oView.Used)
-        ' The default entry is always added, so the menu always has at least one item. oText(7) is
-        ' read outside any Try, so oText must be long enough here too.
-        vForm._Add("DEFAULT", If(String.IsNullOrEmpty(oText(7)), "<Default>", oText(7)), bCheck)
+        ' The default entry is always added, so the menu always has at least one item. Its caption
+        ' is read outside any Try, so oText must be long enough here too.
+        vForm._Add("DEFAULT", If(String.IsNullOrEmpty(oText(EnumGridText.View_Default)), "<Default>", oText(EnumGridText.View_Default)), bCheck)
 
         If vFile.Length > 0 Then vForm._AddSeparator()
         For iCount = 0 To vFile.Length - 1
@@ -754,7 +754,7 @@ Partial Public Class DataGridView_List
         ' The LAST entry is offered only when a last file is configured. With no last file and no
         ' views, no menu is shown.
         If Not String.IsNullOrEmpty(_ViewLastFile) Then
-            vForm._Add("LAST", If(String.IsNullOrEmpty(oText(8)), "<Last>", oText(8)))
+            vForm._Add("LAST", If(String.IsNullOrEmpty(oText(EnumGridText.View_Last)), "<Last>", oText(EnumGridText.View_Last)))
             If vFile.Length > 0 Then vForm._AddSeparator()
         End If
 
@@ -774,7 +774,7 @@ Partial Public Class DataGridView_List
                     Case "LAST"
                         ' _ViewLastFile is held without its extension.
                         sFileDelete = _ViewLastFile & ".xml"
-                        sNameDelete = If(String.IsNullOrEmpty(oText(8)), "<Last>", oText(8))
+                        sNameDelete = If(String.IsNullOrEmpty(oText(EnumGridText.View_Last)), "<Last>", oText(EnumGridText.View_Last))
                         bDelete = True
                     Case Else
                         ' A key that does not parse or is out of range deletes nothing.
@@ -787,10 +787,10 @@ Partial Public Class DataGridView_List
                 End Select
 
                 If bDelete Then
-                    If ElreFen._Forms.MsgBox._Question(If(String.IsNullOrEmpty(oText(5)), "Delete", oText(5)) & " " & sNameDelete, 1, _
-                                        If(String.IsNullOrEmpty(oText(6)), "Yes", oText(6)), _
-                                        If(String.IsNullOrEmpty(oText(4)), "No", oText(4)), _
-                                        "", "", "", If(String.IsNullOrEmpty(oText(0)), "View", oText(0)), 0) = Windows.Forms.DialogResult.Yes Then
+                    If ElreFen._Forms.MsgBox._Question(If(String.IsNullOrEmpty(oText(EnumGridText.View_Question_Delete)), "Delete", oText(EnumGridText.View_Question_Delete)) & " " & sNameDelete, 1, _
+                                        If(String.IsNullOrEmpty(oText(EnumGridText.View_Question_Yes)), "Yes", oText(EnumGridText.View_Question_Yes)), _
+                                        If(String.IsNullOrEmpty(oText(EnumGridText.View_Question_No)), "No", oText(EnumGridText.View_Question_No)), _
+                                        "", "", "", If(String.IsNullOrEmpty(oText(EnumGridText.View)), "View", oText(EnumGridText.View)), 0) = Windows.Forms.DialogResult.Yes Then
 
                         _Delete(sFileDelete)
 
