@@ -144,8 +144,8 @@ Namespace _Grid
 
         Private Sub _ShowHideButton(ByVal bForce As Boolean)
             Dim iIndex As Integer
-            Dim bBouttonColumnLayout As Boolean
-            Dim bBouttonViewLayout As Boolean
+            Dim bButtonView As Boolean
+            Dim bButtonColumnLayout As Boolean
 
             Dim aTemp() As String = {}
             Try
@@ -159,26 +159,26 @@ Namespace _Grid
                             ' An unnamed grid is never evaluated and its last-check time is not
                             ' updated.
                             If Not String.IsNullOrEmpty(Me.Name) Then
-                                bBouttonViewLayout = False
+                                bButtonColumnLayout = False
                                 ' This visibility depends on user column reordering being allowed
                                 ' and on at least one column having bShowOrder set.
                                 If AllowUserToOrderColumns = True Then
                                     iIndex = oColumns.FindIndex(Function(x As S_GridColumn) x.bShowOrder)
                                     If iIndex >= 0 Then
-                                        bBouttonViewLayout = True
+                                        bButtonColumnLayout = True
                                     End If
                                 End If
 
                                 ' Each event is raised only when the visibility changes, not on
                                 ' every check.
-                                If .bButtonViewLayoutVisible <> bBouttonViewLayout Then
-                                    RaiseEvent _evButtonColumnLayoutVisible(bBouttonViewLayout)
-                                    .bButtonViewLayoutVisible = bBouttonViewLayout
+                                If .bButtonViewLayoutVisible <> bButtonColumnLayout Then
+                                    RaiseEvent _evButtonColumnLayoutVisible(bButtonColumnLayout)
+                                    .bButtonViewLayoutVisible = bButtonColumnLayout
                                 End If
-                                bBouttonColumnLayout = _ViewEnable
-                                If .bButtonViewVisible <> bBouttonColumnLayout Then
-                                    RaiseEvent _evButtonViewVisible(bBouttonColumnLayout)
-                                    .bButtonViewVisible = bBouttonColumnLayout
+                                bButtonView = _ViewEnable
+                                If .bButtonViewVisible <> bButtonView Then
+                                    RaiseEvent _evButtonViewVisible(bButtonView)
+                                    .bButtonViewVisible = bButtonView
                                 End If
                                 _PanelButtonShowHide()
                                 .oView.dLastCheck = Date.UtcNow
