@@ -53,10 +53,8 @@ Namespace _Grid
                                     .Clear()
                                     _CItem = New CItem(Nothing, My.Resources.expand_large_silver)
                                     .Add(_CItem)
-                                    _CItem = Nothing
                                     _CItem = New CItem(False, My.Resources.expand_large_silver)
                                     .Add(_CItem)
-                                    _CItem = Nothing
                                     _CItem = New CItem(True, My.Resources.collapse_large_silver)
                                     .Add(_CItem)
                                     _CItem = Nothing
@@ -127,7 +125,6 @@ Namespace _Grid
                     If ColumnLayout.DataGridView Is Nothing Then ColumnLayout.Dispose()
                     ColumnLayout = Nothing
                 End If
-                _S_GridColumn = Nothing
                 _CItem = Nothing
             End Try
 
@@ -147,7 +144,6 @@ Namespace _Grid
             Dim bButtonView As Boolean
             Dim bButtonColumnLayout As Boolean
 
-            Dim aTemp() As String = {}
             Try
                 ' Unless forced, this runs at most once every 2000 ms. The flag stops a call that
                 ' starts while another is still running, and the Catch clears it so an exception
@@ -189,9 +185,6 @@ Namespace _Grid
                 End If
             Catch
                 stPrivate.bRunning_ShowHideButton = False
-            Finally
-                aTemp = Nothing
-                aTemp = Nothing
             End Try
         End Sub
 
@@ -291,7 +284,6 @@ Namespace _Grid
                 End With
             Catch
             Finally
-                aELement = Nothing
                 aELement = Nothing
                 oElementComparer = Nothing
                 oLayoutELementOrderComparer = Nothing
