@@ -46,7 +46,7 @@ Partial Public Class DataGridView_List
         Dim sFilterUser As String
         Dim sRowFilter As String
         Dim bRemoveSort As Boolean = False
-        Dim bMemoryDataSource As Boolean
+        Dim bMemoryActivate As Boolean
         Dim oSeekInfo As S_SeekInfo = Nothing
         Dim oSeekInfoUserFilter As S_SeekInfo = Nothing
         Dim oSortList As New List(Of S_GridSortField)
@@ -468,7 +468,7 @@ Partial Public Class DataGridView_List
             ' is off during the reset so the code it guards in this class does not react, and it
             ' is restored even if the reset fails.
             If bRemoveSort AndAlso Me.VirtualMode Then
-                bMemoryDataSource = Me._Activate
+                bMemoryActivate = Me._Activate
                 Me._Activate = False
                 Try
                     Me.RowCount = 0
@@ -476,7 +476,7 @@ Partial Public Class DataGridView_List
                 Catch ex As Exception
                 End Try
 
-                Me._Activate = bMemoryDataSource
+                Me._Activate = bMemoryActivate
 
                 bResfreshDGV = True
             End If
@@ -555,7 +555,7 @@ Partial Public Class DataGridView_List
     Private Sub _Execute_SearchFindRow()
         Dim vSeekInfo As S_SeekInfo
         Dim iColumn As Integer
-        Dim bTmp As Boolean
+        Dim bMemoryActivate As Boolean
 
         vSeekInfo = stPrivate.oAsyncSearch.oSeekInfo
 
@@ -563,7 +563,7 @@ Partial Public Class DataGridView_List
 
         ' _Activate is off while the grid scrolls and the current cell changes. It is restored
         ' after the Try block even when positioning fails.
-        bTmp = Me._Activate
+        bMemoryActivate = Me._Activate
         Me._Activate = False
         Try
             ' An iRow below 0 means no match was found, and nothing moves.
@@ -583,7 +583,7 @@ Partial Public Class DataGridView_List
         Catch ex As Exception
             ex = ex
         End Try
-        Me._Activate = bTmp
+        Me._Activate = bMemoryActivate
     End Sub
 
 #End Region
