@@ -42,7 +42,6 @@ Partial Public Class DataGridView_List
         Dim bLastCharUserFilter As Boolean = False
         Dim bResfreshDGV As Boolean = False
         Dim vGridSortField As New S_GridSortField
-        Dim oDataSource As Object
         Dim sFilterUser As String
         Dim sRowFilter As String
         Dim bRemoveSort As Boolean = False
@@ -501,11 +500,7 @@ Partial Public Class DataGridView_List
         Catch ex As Exception
         End Try
 
-        oSeekInfo = Nothing
         sFilterUser = Nothing
-        vGridSortField = Nothing
-        vGridSortField = Nothing
-        oDataSource = Nothing
         oSortList.Clear()
         oSortList = Nothing
     End Sub
@@ -581,7 +576,6 @@ Partial Public Class DataGridView_List
                 Next
             End If
         Catch ex As Exception
-            ex = ex
         End Try
         Me._Activate = bMemoryActivate
     End Sub
@@ -734,7 +728,6 @@ Partial Public Class DataGridView_List
 
         vForm.Dispose()
         vForm = Nothing
-        vFile = Nothing
     End Sub
 
     Public Sub _btnViewDelete_Click(ByVal sender As Object)
@@ -892,7 +885,6 @@ Partial Public Class DataGridView_List
         End If
 
         vSortLocal = Nothing
-        vGridSortField = Nothing
         sSortItem = Nothing
 
         oList = Nothing
