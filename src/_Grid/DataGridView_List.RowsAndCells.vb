@@ -95,29 +95,29 @@ Partial Public Class DataGridView_List
     ''' is sorted or filtered. Returns -1 on any failure or when the row is not found.
     ''' </summary>
     Public Function _RowIndex(Optional ByVal iRow As Long = -1) As Long
-        Dim oTab0 As Object
+        Dim oTableRows As Object
 
         ' Non impostando Raise Event questo evento (SelectionChanged) NON viene richiamato.
         Try
-            oTab0 = _DataSource.Table.Rows
+            oTableRows = _DataSource.Table.Rows
             Try
                 If VirtualMode Then
                     If iRow >= 0 Then
-                        _RowIndex = oTab0.IndexOf(_DataSource(iRow).Row)
+                        _RowIndex = oTableRows.IndexOf(_DataSource(iRow).Row)
                     Else
-                        _RowIndex = oTab0.IndexOf(_DataSource(CurrentRow.Index).Row)
+                        _RowIndex = oTableRows.IndexOf(_DataSource(CurrentRow.Index).Row)
                     End If
                 Else
                     If iRow >= 0 Then
-                        _RowIndex = oTab0.IndexOf(Rows(iRow).DataBoundItem.Row)
+                        _RowIndex = oTableRows.IndexOf(Rows(iRow).DataBoundItem.Row)
                     Else
-                        _RowIndex = oTab0.IndexOf(CurrentRow.DataBoundItem.Row)
+                        _RowIndex = oTableRows.IndexOf(CurrentRow.DataBoundItem.Row)
                     End If
                 End If
             Catch exR As Exception
                 _RowIndex = -1
             End Try
-            oTab0 = Nothing
+            oTableRows = Nothing
         Catch ex As Exception
             Return -1
         End Try
@@ -139,8 +139,8 @@ Partial Public Class DataGridView_List
     ''' </summary>
     ''' <remarks></remarks>
     Public Sub _Perform_ViewSave(ByVal sViewFile As String)
-        Dim iIC1 As Integer
-        Dim iIC2 As Integer
+        Dim iColumn As Integer
+        Dim iArr As Integer
         Dim oConfig As New WelsaLio_GP._Config.CConfig
         Dim sSection As String = ""
         Dim sSectionID As String
@@ -187,21 +187,21 @@ Partial Public Class DataGridView_List
 
                 ' Salvo le colonne, escluse quelle di tipo False e Nested
                 Try
-                    For iIC1 = 0 To Columns.Count - 1
-                        iIC2 = _ArrayIndexFromColumnIndex(iIC1)
+                    For iColumn = 0 To Columns.Count - 1
+                        iArr = _ArrayIndexFromColumnIndex(iColumn)
 
                         ' Switch
-                        Select Case oColumns(iIC2).Type
+                        Select Case oColumns(iArr).Type
                             Case EnumGridColumnType.False, EnumGridColumnType.Nested
                                 Continue For
                             Case Else
 
                         End Select
 
-                        With Columns(iIC1)
+                        With Columns(iColumn)
                             ' Sections are numbered by grid column index, and False or Nested
                             ' columns are skipped, so the numbering can have gaps.
-                            sSectionID = "Column" & iIC1
+                            sSectionID = "Column" & iColumn
                             oConfig._Write(sSectionID, "Name", .Name)
                             oConfig._HeaderSelect(sSectionID)
                             oConfig._Write(sSectionID, "DisplayIndex", .DisplayIndex.ToString)
@@ -496,7 +496,7 @@ Partial Public Class DataGridView_List
     Private Function _SeekInfoForColumn(ByVal sField As String,
                                           ByRef oSeekInfo As S_SeekInfo) As Boolean
         Dim bField As Boolean = False
-        Dim iC2 As Integer
+        Dim iArr As Integer
         Dim iFormat As Integer
 
         oSeekInfo.bFieldString = False
@@ -509,12 +509,12 @@ Partial Public Class DataGridView_List
         End Try
 
         If bField Then
-            iC2 = _ArrayIndexFromColumnIndex(oSeekInfo.iColumn)
+            iArr = _ArrayIndexFromColumnIndex(oSeekInfo.iColumn)
             ' Il formato viene gestito solo se la colonna è presente nell'elenco delle colonne.
-            If iC2 >= 0 Then
+            If iArr >= 0 Then
                 ' Formato
                 ' Per gestire -> prd#
-                Select Case oColumns(iC2).FormatDetail
+                Select Case oColumns(iArr).FormatDetail
                     Case EnumFormatDetail.Date, EnumFormatDetail.Time, EnumFormatDetail.Year, EnumFormatDetail.YearMonth, EnumFormatDetail.YearMonthDay, EnumFormatDetail.YearWeek
                         ' Se il risultato non è numerico lo considero zero.
                         If Double.TryParse(oSeekInfo.ValueToFind, iFormat) = False Then iFormat = 0
