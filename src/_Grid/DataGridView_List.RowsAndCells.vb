@@ -259,7 +259,6 @@ Partial Public Class DataGridView_List
         iFirstDisplayedRow = oP.FirstDisplayedRow
         iRow = oP.Row
         iCell = oP.Cell
-        oP = Nothing
     End Sub
 
     Private Sub _Execute_CellGet(ByRef oPosition As S_Position)
@@ -425,7 +424,6 @@ Partial Public Class DataGridView_List
         oP.Row = iRow
         oP.Cell = -1
         _Execute_CellSet(oP)
-        oP = Nothing
     End Sub
 
     Public Sub _CellSet(ByVal iFirstDisplayedRow As Integer,
@@ -437,12 +435,9 @@ Partial Public Class DataGridView_List
         oP.Row = iRow
         oP.Cell = iCell
         _Execute_CellSet(oP)
-        oP = Nothing
     End Sub
 
     Private Sub _Execute_CellSet(ByVal oPosition As S_Position)
-        Dim oCallback As Callback_CellSet
-
         ' A row outside 0 through Rows.Count - 1 is ignored without error.
         Try
             ' Considera solo le righe comprese tra 0 e Rows.Count - 1
@@ -486,11 +481,6 @@ Partial Public Class DataGridView_List
             End If
         Catch ex As Exception
         End Try
-        ' -------------------------------------------
-        '#### GarbageCollector
-        ' 01/07/2009
-        ' -------------------------------------------
-        oCallback = Nothing
     End Sub
 
     Private Function _SeekInfoForColumn(ByVal sField As String,
