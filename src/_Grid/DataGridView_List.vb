@@ -329,7 +329,7 @@ Partial Public Class DataGridView_List
         Set(ByVal value As Object)
             ' These are late bound, so the value must expose Table (with Columns) and Count, as a
             ' DataView does; otherwise the name cache and RowCount are left as they are.
-            Dim Grid As Object
+            Dim oTable As Object
             Dim Index As Object
 
             If Not Me.VirtualMode Then
@@ -346,15 +346,15 @@ Partial Public Class DataGridView_List
                 stPrivate.MemoryDS_Column.Clear()
 
                 If value IsNot Nothing Then
-                    Grid = value.Table
-                    With Grid
+                    oTable = value.Table
+                    With oTable
 
                         For Index = 0 To .Columns.Count - 1
                             stPrivate.MemoryDS_Column.Add(.Columns(Index).ColumnName.ToLower)
                         Next
 
                     End With
-                    Grid = Nothing
+                    oTable = Nothing
                 End If
             Catch ex As Exception
 
