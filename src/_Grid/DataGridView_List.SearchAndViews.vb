@@ -172,21 +172,21 @@ Partial Public Class DataGridView_List
                                                 ' and F LIKE '%').
                                                 If (iField > 0) AndAlso (iField < oSeekInfoUserFilter.ValueToFind.Length - 1) Then
                                                     With oSeekInfoUserFilter
-                                                        Dim vType() As String = .ValueToFind.Split("*"c)
+                                                        Dim vPart() As String = .ValueToFind.Split("*"c)
 
                                                         sRowFilter = "("
-                                                        For iField = 0 To vType.Length - 1
+                                                        For iField = 0 To vPart.Length - 1
                                                             Select Case iField
                                                                 Case 0
-                                                                    sRowFilter &= String.Format("{0} LIKE {1}", stPrivate.FieldFilterUser, _CharEnclose(vType(iField) & "%", "'"c))
-                                                                Case vType.Length - 1
-                                                                    sRowFilter &= String.Format(" and {0} LIKE {1}", stPrivate.FieldFilterUser, _CharEnclose("%" & vType(iField), "'"c))
+                                                                    sRowFilter &= String.Format("{0} LIKE {1}", stPrivate.FieldFilterUser, _CharEnclose(vPart(iField) & "%", "'"c))
+                                                                Case vPart.Length - 1
+                                                                    sRowFilter &= String.Format(" and {0} LIKE {1}", stPrivate.FieldFilterUser, _CharEnclose("%" & vPart(iField), "'"c))
                                                                 Case Else
-                                                                    sRowFilter &= String.Format(" and {0} LIKE {1}", stPrivate.FieldFilterUser, _CharEnclose("%" & vType(iField) & "%", "'"c))
+                                                                    sRowFilter &= String.Format(" and {0} LIKE {1}", stPrivate.FieldFilterUser, _CharEnclose("%" & vPart(iField) & "%", "'"c))
                                                             End Select
                                                         Next
                                                         sRowFilter &= ")"
-                                                        vType = Nothing
+                                                        vPart = Nothing
                                                     End With
                                                 Else
                                                     ' Without an inner wildcard the value is used as the
@@ -382,21 +382,21 @@ Partial Public Class DataGridView_List
                                                     ' (Name LIKE 'ab%' and Name LIKE '%cd').
                                                     If (iField > 0) AndAlso (iField < oSeekInfo.ValueToFind.Length - 1) Then
                                                         With oSeekInfo
-                                                            Dim vType() As String = .ValueToFind.Split("*"c)
+                                                            Dim vPart() As String = .ValueToFind.Split("*"c)
 
                                                             sFilterUser = "("
-                                                            For iField = 0 To vType.Length - 1
+                                                            For iField = 0 To vPart.Length - 1
                                                                 Select Case iField
                                                                     Case 0
-                                                                        sFilterUser &= String.Format("{0} LIKE {1}", vGridSortField.Fieldname, _CharEnclose(vType(iField) & "%", "'"c))
-                                                                    Case vType.Length - 1
-                                                                        sFilterUser &= String.Format(" and {0} LIKE {1}", vGridSortField.Fieldname, _CharEnclose("%" & vType(iField), "'"c))
+                                                                        sFilterUser &= String.Format("{0} LIKE {1}", vGridSortField.Fieldname, _CharEnclose(vPart(iField) & "%", "'"c))
+                                                                    Case vPart.Length - 1
+                                                                        sFilterUser &= String.Format(" and {0} LIKE {1}", vGridSortField.Fieldname, _CharEnclose("%" & vPart(iField), "'"c))
                                                                     Case Else
-                                                                        sFilterUser &= String.Format(" and {0} LIKE {1}", vGridSortField.Fieldname, _CharEnclose("%" & vType(iField) & "%", "'"c))
+                                                                        sFilterUser &= String.Format(" and {0} LIKE {1}", vGridSortField.Fieldname, _CharEnclose("%" & vPart(iField) & "%", "'"c))
                                                                 End Select
                                                             Next
                                                             sFilterUser &= ")"
-                                                            vType = Nothing
+                                                            vPart = Nothing
                                                         End With
                                                     Else
                                                         sFilterUser = String.Format("{0} LIKE {1}", vGridSortField.Fieldname, _CharEnclose(oSeekInfo.ValueToFind, "'"c))
@@ -409,21 +409,21 @@ Partial Public Class DataGridView_List
                                                     iField = oSeekInfoUserFilter.ValueToFind.IndexOf("*", 1)
                                                     If (iField > 0) AndAlso (iField < oSeekInfoUserFilter.ValueToFind.Length - 1) Then
                                                         With oSeekInfoUserFilter
-                                                            Dim vType() As String = .ValueToFind.Split("*"c)
+                                                            Dim vPart() As String = .ValueToFind.Split("*"c)
 
                                                             sRowFilter = "("
-                                                            For iField = 0 To vType.Length - 1
+                                                            For iField = 0 To vPart.Length - 1
                                                                 Select Case iField
                                                                     Case 0
-                                                                        sRowFilter &= String.Format("{0} LIKE {1}", stPrivate.FieldFilterUser, _CharEnclose(vType(iField) & "%", "'"c))
-                                                                    Case vType.Length - 1
-                                                                        sRowFilter &= String.Format(" and {0} LIKE {1}", stPrivate.FieldFilterUser, _CharEnclose("%" & vType(iField), "'"c))
+                                                                        sRowFilter &= String.Format("{0} LIKE {1}", stPrivate.FieldFilterUser, _CharEnclose(vPart(iField) & "%", "'"c))
+                                                                    Case vPart.Length - 1
+                                                                        sRowFilter &= String.Format(" and {0} LIKE {1}", stPrivate.FieldFilterUser, _CharEnclose("%" & vPart(iField), "'"c))
                                                                     Case Else
-                                                                        sRowFilter &= String.Format(" and {0} LIKE {1}", stPrivate.FieldFilterUser, _CharEnclose("%" & vType(iField) & "%", "'"c))
+                                                                        sRowFilter &= String.Format(" and {0} LIKE {1}", stPrivate.FieldFilterUser, _CharEnclose("%" & vPart(iField) & "%", "'"c))
                                                                 End Select
                                                             Next
                                                             sRowFilter &= ")"
-                                                            vType = Nothing
+                                                            vPart = Nothing
                                                         End With
                                                     Else
                                                         sRowFilter = String.Format("{0} LIKE {1}", stPrivate.FieldFilterUser, _CharEnclose(oSeekInfoUserFilter.ValueToFind, "'"c))
