@@ -15,10 +15,6 @@ Namespace _Grid
         Private Sub DataGridView_List_CellMouseDown(sender As Object, e As System.Windows.Forms.DataGridViewCellMouseEventArgs) Handles _
             Me.CellMouseDown
 
-            Dim sAux_Name As String = ""
-            Dim sAux_Caption As String = ""
-            Dim sAux_FieldName As String = ""
-            Dim bCompound As Boolean = False
             Dim i As Integer
             Dim bSelect As Boolean = False
 
@@ -94,10 +90,6 @@ Namespace _Grid
                 Case Else
 
             End Select
-
-            sAux_FieldName = Nothing
-            sAux_Name = Nothing
-            sAux_Caption = Nothing
         End Sub
 
         Private Sub DataGridView_List_CellPainting(sender As Object, e As System.Windows.Forms.DataGridViewCellPaintingEventArgs) Handles Me.CellPainting
@@ -492,7 +484,6 @@ Namespace _Grid
             Dim sValue As String
             Dim strVisibleIndex_key As String = ""
             Dim sData As String = ""
-            Dim ofile As String
             Dim sColumn As String
             Dim iPosColum As Integer
             Dim iHeight_Row As Integer
@@ -712,7 +703,6 @@ Namespace _Grid
 
             strVisibleIndex_key = Nothing
 
-            ofile = Nothing
             sData = Nothing
             sColumn = Nothing
 
