@@ -141,8 +141,6 @@ Namespace _Grid
                 ' After disposal, painting is marked as handled so nothing is drawn.
                 e.Handled = True
             End If
-
-            rectSortGlyph = Nothing
         End Sub
 
         Private Sub DataGridView_List_CellValueNeeded(sender As Object, e As DataGridViewCellValueEventArgs) Handles Me.CellValueNeeded
@@ -744,9 +742,6 @@ Namespace _Grid
             Dim cc As Point = Me.PointToClient(sc)
 
             _Execute_DragDrop(sender, cc.X, cc.Y)
-
-            sc = Nothing
-            cc = Nothing
         End Sub
 
         Private Sub _Execute_DragDrop(ByVal sender As Object, ByVal X As Integer, ByVal Y As Integer)
