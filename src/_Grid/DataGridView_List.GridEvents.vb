@@ -221,7 +221,7 @@ Namespace _Grid
         End Sub
 
         Private Sub DataGridView_List_ColumnHeaderMouseClick(sender As Object, e As System.Windows.Forms.DataGridViewCellMouseEventArgs) Handles Me.ColumnHeaderMouseClick
-            Dim shift As Boolean
+            Dim bMouseRight As Boolean
             Dim iCount As Integer
             Dim iTemp As Integer
             Dim strSort As String = ""
@@ -233,14 +233,14 @@ Namespace _Grid
                 Try
                     Select Case e.Button
                         Case Windows.Forms.MouseButtons.Left
-                            shift = False
-                        ' The right button passes shift = True to
+                            bMouseRight = False
+                        ' The right button passes bMouseRight = True to
                         ' _Update_ColumnSortDueToHeaderClick; the left button passes False.
                         Case Windows.Forms.MouseButtons.Right
-                            shift = True
+                            bMouseRight = True
                     End Select
 
-                    _Update_ColumnSortDueToHeaderClick(shift, e.ColumnIndex)
+                    _Update_ColumnSortDueToHeaderClick(bMouseRight, e.ColumnIndex)
 
 
                     If Me.VirtualMode Then
