@@ -487,7 +487,7 @@ Namespace _Grid
             Dim iHeight_Row As Integer
             Dim iHeight_Header As Integer
             Dim cConfig As New WelsaLio_GP._Config.CConfig()
-            Dim ColumnOber As DataGridView_List.ColumnOrderComparer = New ColumnOrderComparer
+            Dim oColumnOrderComparer As DataGridView_List.ColumnOrderComparer = New ColumnOrderComparer
             Dim ColumnOrder As S_ColumnOrder() = New S_ColumnOrder(Me.Columns.Count - 1) {}
             Dim vBackFileFreeze As Boolean = stPrivate.oFalseColumn.bFreeze
             Dim vBackNestedFreeze As Boolean = stPrivate.bFreezeNestedColumn
@@ -633,7 +633,7 @@ Namespace _Grid
 
                 ' end read columns
                 Try
-                    Array.Sort(ColumnOrder, ColumnOber)
+                    Array.Sort(ColumnOrder, oColumnOrderComparer)
                 Catch ex As Exception
 
                 End Try
@@ -697,7 +697,7 @@ Namespace _Grid
 
 
             ColumnOrder = Nothing
-            ColumnOber = Nothing
+            oColumnOrderComparer = Nothing
 
             strVisibleIndex_key = Nothing
 
