@@ -489,8 +489,8 @@ Namespace _Grid
             Dim cConfig As New WelsaLio_GP._Config.CConfig()
             Dim oColumnOrderComparer As DataGridView_List.ColumnOrderComparer = New ColumnOrderComparer
             Dim ColumnOrder As S_ColumnOrder() = New S_ColumnOrder(Me.Columns.Count - 1) {}
-            Dim vBackFileFreeze As Boolean = stPrivate.oFalseColumn.bFreeze
-            Dim vBackNestedFreeze As Boolean = stPrivate.bFreezeNestedColumn
+            Dim bBackFalseColumnFreeze As Boolean = stPrivate.oFalseColumn.bFreeze
+            Dim bBackNestedFreeze As Boolean = stPrivate.bFreezeNestedColumn
 
 
             ' Automatic sizing of the false column and placement of the nested column are
@@ -689,8 +689,8 @@ Namespace _Grid
 
             End Try
 
-            stPrivate.oFalseColumn.bFreeze = vBackFileFreeze
-            stPrivate.bFreezeNestedColumn = vBackNestedFreeze
+            stPrivate.oFalseColumn.bFreeze = bBackFalseColumnFreeze
+            stPrivate.bFreezeNestedColumn = bBackNestedFreeze
 
             _SetWidthFalseColumn()
             _Nested_SetDisplayIndexColumn()
