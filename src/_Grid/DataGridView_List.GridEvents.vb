@@ -745,9 +745,9 @@ Namespace _Grid
         End Sub
 
         Private Sub _Execute_DragDrop(ByVal sender As Object, ByVal X As Integer, ByVal Y As Integer)
-            Dim i As Integer
-            Dim j As Integer
-            Dim b As Boolean
+            Dim iRow As Integer
+            Dim iCol As Integer
+            Dim bFirstRow As Boolean
 
             If _AllowDrop Then
                 Try
@@ -756,11 +756,11 @@ Namespace _Grid
                     ' drag as finished.
                     stPrivate.bDragStarted = False
                     _DropStarted = False
-                    Me._Grid_RowCol_Get(X, Y, i, j, b)
+                    Me._Grid_RowCol_Get(X, Y, iRow, iCol, bFirstRow)
 
                     ' The values filled in by _Grid_RowCol_Get are passed unchanged. _evDropEnd
                     ' always follows _evDragDrop.
-                    RaiseEvent _evDragDrop(sender, i, j, b)
+                    RaiseEvent _evDragDrop(sender, iRow, iCol, bFirstRow)
 
                     RaiseEvent _evDropEnd()
 
