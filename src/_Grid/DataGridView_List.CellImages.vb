@@ -466,7 +466,7 @@ Namespace _Grid
             Dim iImageIndex As Integer
 
             Dim stImageLoaded As S_ImageLoaded
-            stImageLoaded = Nothing : Dim bLoadImage As Boolean = True
+            Dim bLoadImage As Boolean = True
             Try
                 Call modFile._DateTime_Size(Filename, lDateTime, sSize)
                 ' The signature is the size text and the timestamp joined by a space. For example
@@ -522,8 +522,6 @@ Namespace _Grid
             End Try
 
             _ImageLoad = iImageIndex
-
-            stImageLoaded = Nothing
         End Function
 
         ''' <summary>
@@ -542,7 +540,6 @@ Namespace _Grid
 
             Dim oImageKeepList As List(Of String) = New List(Of String)
             Dim stImageLoaded As S_ImageLoaded
-            stImageLoaded = Nothing
 
             ' If the stopwatch was not running, the five-second wait starts now.
             If Not stPrivate.swImageRemove.IsRunning Then stPrivate.swImageRemove.Restart()
