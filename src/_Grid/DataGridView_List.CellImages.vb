@@ -18,11 +18,11 @@ Namespace _Grid
         ''' </summary>
         Private Sub DataGridView_List_CellFormatting(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellFormattingEventArgs) Handles Me.CellFormatting
             Dim bNegative As Boolean
-            Dim lValueTimeNtsc, lValueTime As Long
+            Dim lValueTimeFrame, lValueTime As Long
 
             Dim iArrayIndex, iImageIndex As Integer
 
-            Dim eTimeFormat As modTime.EnumFrame
+            Dim eFrame As modTime.EnumFrame
             Dim sValue As String
 
             sValue = ""
@@ -283,9 +283,9 @@ Namespace _Grid
                                                         If e.Value IsNot Nothing Then
                                                             Select Case oColumns(iArrayIndex).FormatDetail
                                                                 Case EnumFormatDetail.LengthPal
-                                                                    eTimeFormat = modTime.EnumFrame.ePAL
+                                                                    eFrame = modTime.EnumFrame.ePAL
                                                                 Case EnumFormatDetail.LengthNtsc
-                                                                    eTimeFormat = modTime.EnumFrame.eNTSC
+                                                                    eFrame = modTime.EnumFrame.eNTSC
                                                             End Select
 
                                                             ' e.Value itself is negated here. It is replaced by
@@ -301,10 +301,10 @@ Namespace _Grid
                                                             ' 10. The remaining 5000 goes to _ToNumber, and the
                                                             ' two results are added before formatting as clock
                                                             ' text.
-                                                            lValueTimeNtsc = modTime._ToFrame(modTime.EnumTimeObjectType.eLength, e.Value Mod 1000, eTimeFormat) * 10
+                                                            lValueTimeFrame = modTime._ToFrame(modTime.EnumTimeObjectType.eLength, e.Value Mod 1000, eFrame) * 10
                                                             lValueTime = modTime._ToNumber(modTime.EnumTimeObjectType.eLength, e.Value - (e.Value Mod 1000))
 
-                                                            sValue = modTime._ToStr(modTime.EnumTimeObjectType.eClock, lValueTime + lValueTimeNtsc, oColumns(iArrayIndex).TimeFormat)
+                                                            sValue = modTime._ToStr(modTime.EnumTimeObjectType.eClock, lValueTime + lValueTimeFrame, oColumns(iArrayIndex).TimeFormat)
 
                                                             If oColumns(iArrayIndex).DeleteZeroUnnecessary Then
                                                                 sValue = modTime._RemoveZeroUnnecessary(oColumns(iArrayIndex).TimeFormat, sValue, oColumns(iArrayIndex).KeepAtLeastZeroMinute)
