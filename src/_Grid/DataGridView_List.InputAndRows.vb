@@ -271,7 +271,6 @@ Partial Public Class DataGridView_List
 				Dim iNestedRowHeigth As Integer = stNested.dRow.Height
 				If e.RowIndex = stNested.dRow.Index Then
 					iRowHeigth = iNestedRowHeigth
-					Dim bNested As Boolean = True
 				End If
 			End If
 			' Every row is forced to the template height, except the nested row, which keeps its
