@@ -507,8 +507,7 @@ Partial Public Class DataGridView_List
 
 	Public Overloads Function _Column() As S_GridColumn()
 		Try
-			Dim I As S_GridColumn() = oColumns.ToArray
-			Return I
+			Return oColumns.ToArray
 		Catch ex As Exception
 			Return Nothing
 		End Try
