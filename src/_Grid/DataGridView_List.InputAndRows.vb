@@ -546,8 +546,6 @@ Partial Public Class DataGridView_List
 						' Moves the filler column to the last display position by shifting every
 						' column after it back one, e.g. filler at 1 of [0,1,2,3] gives [0,3,1,2].
 						If Columns(indexFalse).DisplayIndex < Columns.Count - 1 Then
-							dispIndex = Nothing
-							dispIndex = Nothing
 							ReDim dispIndex(oColumns.Count - 1)
 							For rep As Integer = 0 To dispIndex.Count - 1
 								dispIndex(rep) = Columns(rep).DisplayIndex
@@ -606,7 +604,6 @@ Partial Public Class DataGridView_List
 			vScroll = Nothing
 			stPrivate.oFalseColumn.bFreeze = False
 		End If
-		dispIndex = Nothing
 		dispIndex = Nothing
 	End Sub
 
