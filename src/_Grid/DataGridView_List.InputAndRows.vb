@@ -715,8 +715,6 @@ Partial Public Class DataGridView_List
 			End If
 		Catch ex As Exception
 		End Try
-		MS = New Point()
-		MV = New Point()
 	End Sub
 End Class
 End Namespace
