@@ -295,12 +295,12 @@ Partial Public Class DataGridView_List
 	Private Sub _Fire_SortCompare()
 		Try
 			If stPrivate.oSort.oColumnIndex.Count > 0 Then
-				Dim sC As ListSortDirection
+				Dim eDirection As ListSortDirection
 				Select Case Columns(stPrivate.oSort.oColumnIndex(0)).HeaderCell.SortGlyphDirection
 					Case SortOrder.Descending
-						sC = ListSortDirection.Descending
+						eDirection = ListSortDirection.Descending
 					Case Else
-						sC = ListSortDirection.Ascending
+						eDirection = ListSortDirection.Ascending
 				End Select
 				If VirtualMode = False Then
 					' The primary sort key's glyph chooses the direction; with no key the grid
@@ -313,7 +313,7 @@ Partial Public Class DataGridView_List
 						Function(i1, i2)
 							Dim e As New DataGridViewSortCompareEventArgs(oCol, Rows(i1).Cells(oCol.Index).Value, Rows(i2).Cells(oCol.Index).Value, i1, i2)
 							OnSortCompare(e)
-							Return If(e.Handled, e.SortResult, Comparer.Default.Compare(e.CellValue1, e.CellValue2)) * If(sC = ListSortDirection.Descending, -1, 1)
+							Return If(e.Handled, e.SortResult, Comparer.Default.Compare(e.CellValue1, e.CellValue2)) * If(eDirection = ListSortDirection.Descending, -1, 1)
 						End Function))
 						vRank(iRow) = iPos : iPos += 1
 					Next
