@@ -426,8 +426,8 @@ Partial Public Class DataGridView_List
 			Dim iOrd As Integer
 			Dim iKey As Integer
 
-			Dim sR As Object
-			Dim sD As Integer
+			Dim oValue1 As Object
+			Dim iDirection As Integer
 			For iOrd = 0 To stPrivate.oSort.oColumnIndex.Count - 1
 				Dim bHandler As Boolean = False
 				iKey = stPrivate.oSort.oColumnIndex(iOrd)
@@ -440,26 +440,26 @@ Partial Public Class DataGridView_List
 							' Sort() already reverses every result for a descending primary key,
 							' so the primary key is compared ascending here.
 							If iOrd = 0 Then
-								sD = 1
+								iDirection = 1
 							Else
-								sD = -1
+								iDirection = -1
 							End If
 						Case Else
-							sD = 1
+							iDirection = 1
 					End Select
 					' That reversal also falls on the later keys, so under a descending primary
 					' key they are compared the other way round to keep their own direction.
-					If iOrd > 0 AndAlso Columns(stPrivate.oSort.oColumnIndex(0)).HeaderCell.SortGlyphDirection = SortOrder.Descending Then sD = -sD
-					sR = Rows(e.RowIndex1).Cells(iKey).Value
+					If iOrd > 0 AndAlso Columns(stPrivate.oSort.oColumnIndex(0)).HeaderCell.SortGlyphDirection = SortOrder.Descending Then iDirection = -iDirection
+					oValue1 = Rows(e.RowIndex1).Cells(iKey).Value
 					' Cell values are compared late-bound, so both cells must hold comparable
 					' types; equal keys leave SortResult at 0 and fall through to the next key.
-					If sR = Rows(e.RowIndex2).Cells(iKey).Value Then
+					If oValue1 = Rows(e.RowIndex2).Cells(iKey).Value Then
 						e.SortResult = 0
-					ElseIf sR < Rows(e.RowIndex2).Cells(iKey).Value Then
-						e.SortResult = -1 * sD
+					ElseIf oValue1 < Rows(e.RowIndex2).Cells(iKey).Value Then
+						e.SortResult = -1 * iDirection
 						Exit For
-					ElseIf sR > Rows(e.RowIndex2).Cells(iKey).Value Then
-						e.SortResult = 1 * sD
+					ElseIf oValue1 > Rows(e.RowIndex2).Cells(iKey).Value Then
+						e.SortResult = 1 * iDirection
 						Exit For
 					End If
 				Else
