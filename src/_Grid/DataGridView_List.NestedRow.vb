@@ -27,8 +27,8 @@ Namespace _Grid
 
             Public Function Compare(ByVal x As Object, ByVal y As Object) As Integer Implements IComparer.Compare
                 Dim result As Integer = Nothing
-                Dim elem1 As ElementShowHideOrder.S_Element = New ElementShowHideOrder.S_Element()
-                Dim elem2 As ElementShowHideOrder.S_Element = New ElementShowHideOrder.S_Element()
+                Dim elem1 As ElementShowHideOrder.S_Element
+                Dim elem2 As ElementShowHideOrder.S_Element
 
                 Try
                     elem1 = x
@@ -41,9 +41,6 @@ Namespace _Grid
                     ' Do nothing!
                 End Try
 
-                elem1 = Nothing
-                elem2 = Nothing
-
                 Return result
             End Function
         End Class
@@ -53,8 +50,8 @@ Namespace _Grid
 
             Public Function Compare(ByVal x As Object, ByVal y As Object) As Integer Implements IComparer.Compare
                 Dim result As Integer = Nothing
-                Dim col1 As S_ColumnOrder = New S_ColumnOrder()
-                Dim col2 As S_ColumnOrder = New S_ColumnOrder()
+                Dim col1 As S_ColumnOrder
+                Dim col2 As S_ColumnOrder
 
                 Try
                     col1 = x
@@ -72,9 +69,6 @@ Namespace _Grid
                     ' Do nothing!
                 End Try
 
-                col1 = Nothing
-                col2 = Nothing
-
                 Return result
             End Function
         End Class
@@ -84,8 +78,8 @@ Namespace _Grid
 
             Public Function Compare(ByVal x As Object, ByVal y As Object) As Integer Implements IComparer.Compare
                 Dim result As Integer = Nothing
-                Dim elem1 As ElementShowHideOrder.S_Element = New ElementShowHideOrder.S_Element()
-                Dim elem2 As ElementShowHideOrder.S_Element = New ElementShowHideOrder.S_Element()
+                Dim elem1 As ElementShowHideOrder.S_Element
+                Dim elem2 As ElementShowHideOrder.S_Element
 
                 Try
                     elem1 = x
@@ -101,9 +95,6 @@ Namespace _Grid
                 Catch ex As Exception
                     ' Do nothing!
                 End Try
-
-                elem1 = Nothing
-                elem2 = Nothing
 
                 Return result
             End Function
