@@ -423,8 +423,6 @@ Namespace _Grid
             End Try
 
             stNested.bFreezeRefresh = bSave
-            oPoint = Nothing
-            oSize = Nothing
         End Sub
 
         ''' <summary>
