@@ -429,7 +429,7 @@ Namespace _Grid
         ''' Hide nested row
         ''' </summary>
         Public Shadows Sub _Nested_Hide()
-            Dim iCol As Integer, iFindCol As Integer, c As Boolean, d As Boolean
+            Dim iCol As Integer, iFindCol As Integer, bGrid As Boolean, bGridContainer As Boolean
 
             ' Does nothing when no nested row is open.
             If stNested.bVisible = True Then
@@ -439,24 +439,24 @@ Namespace _Grid
                     ' closes every level beneath this one.
                     If If(stNested.bGridContainer, _NestedRowControl.oGrid, _NestedRowControl)._NestedRowControl IsNot Nothing Then
                         Try
-                            c = _NestedRowControl.GetType Is GetType(DataGridView_List)
+                            bGrid = _NestedRowControl.GetType Is GetType(DataGridView_List)
                         Catch ex As Exception
                         End Try
 
-                        If c = False Then
+                        If bGrid = False Then
                             Try
-                                d = _NestedRowControl.GetType Is GetType(DataGridView_ListButton)
+                                bGridContainer = _NestedRowControl.GetType Is GetType(DataGridView_ListButton)
                             Catch ex As Exception
                             End Try
                         End If
 
-                        If c = True Then
+                        If bGrid = True Then
                             Try
                                 _NestedRowControl._Nested_Hide()
                             Catch ex As Exception
                             End Try
                         Else
-                            If d = True Then
+                            If bGridContainer = True Then
                                 Try ' grid container
                                     _NestedRowControl.oGrid._Nested_Hide()
                                 Catch ex As Exception
