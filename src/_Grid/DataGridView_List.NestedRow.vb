@@ -158,7 +158,7 @@ Namespace _Grid
         ''' Display the record posistion
         ''' </summary>
         Private Sub _ShowRecordNumber(ByVal bForce As Boolean)
-            Dim iActualRow As Long = 1, lMaxRows As Long = 0, iSubtract As Long
+            Dim iActualRow As Long = 1, lMaxRows As Long = 0
             Dim sRes As String
 
             If _SearchShow = True Then
@@ -203,7 +203,7 @@ Namespace _Grid
 
                                 ' With no visible rows the text is "0 / 0".
                                 If lMaxRows > 0 Then
-                                    sRes = CStr(iActualRow + 1 - iSubtract) & " / " & CStr(lMaxRows)
+                                    sRes = CStr(iActualRow + 1) & " / " & CStr(lMaxRows)
                                 Else
                                     sRes = "0 / 0"
                                 End If
