@@ -15,10 +15,6 @@ Namespace _Grid
         Private Sub DataGridView_List_CellMouseDown(sender As Object, e As System.Windows.Forms.DataGridViewCellMouseEventArgs) Handles _
             Me.CellMouseDown
 
-            Dim sAux_Name As String = ""
-            Dim sAux_Caption As String = ""
-            Dim sAux_FieldName As String = ""
-            Dim bCompound As Boolean = False
             Dim i As Integer
             Dim bSelect As Boolean = False
 
@@ -94,10 +90,6 @@ Namespace _Grid
                 Case Else
 
             End Select
-
-            sAux_FieldName = Nothing
-            sAux_Name = Nothing
-            sAux_Caption = Nothing
         End Sub
 
         Private Sub DataGridView_List_CellPainting(sender As Object, e As System.Windows.Forms.DataGridViewCellPaintingEventArgs) Handles Me.CellPainting
@@ -149,8 +141,6 @@ Namespace _Grid
                 ' After disposal, painting is marked as handled so nothing is drawn.
                 e.Handled = True
             End If
-
-            rectSortGlyph = Nothing
         End Sub
 
         Private Sub DataGridView_List_CellValueNeeded(sender As Object, e As DataGridViewCellValueEventArgs) Handles Me.CellValueNeeded
@@ -231,7 +221,7 @@ Namespace _Grid
         End Sub
 
         Private Sub DataGridView_List_ColumnHeaderMouseClick(sender As Object, e As System.Windows.Forms.DataGridViewCellMouseEventArgs) Handles Me.ColumnHeaderMouseClick
-            Dim shift As Boolean
+            Dim bMouseRight As Boolean
             Dim iCount As Integer
             Dim iTemp As Integer
             Dim strSort As String = ""
@@ -243,14 +233,14 @@ Namespace _Grid
                 Try
                     Select Case e.Button
                         Case Windows.Forms.MouseButtons.Left
-                            shift = False
-                        ' The right button passes shift = True to
+                            bMouseRight = False
+                        ' The right button passes bMouseRight = True to
                         ' _Update_ColumnSortDueToHeaderClick; the left button passes False.
                         Case Windows.Forms.MouseButtons.Right
-                            shift = True
+                            bMouseRight = True
                     End Select
 
-                    _Update_ColumnSortDueToHeaderClick(shift, e.ColumnIndex)
+                    _Update_ColumnSortDueToHeaderClick(bMouseRight, e.ColumnIndex)
 
 
                     If Me.VirtualMode Then
@@ -492,16 +482,15 @@ Namespace _Grid
             Dim sValue As String
             Dim strVisibleIndex_key As String = ""
             Dim sData As String = ""
-            Dim ofile As String
             Dim sColumn As String
             Dim iPosColum As Integer
             Dim iHeight_Row As Integer
             Dim iHeight_Header As Integer
             Dim cConfig As New WelsaLio_GP._Config.CConfig()
-            Dim ColumnOber As DataGridView_List.ColumnOrderComparer = New ColumnOrderComparer
+            Dim oColumnOrderComparer As DataGridView_List.ColumnOrderComparer = New ColumnOrderComparer
             Dim ColumnOrder As S_ColumnOrder() = New S_ColumnOrder(Me.Columns.Count - 1) {}
-            Dim vBackFileFreeze As Boolean = stPrivate.oFalseColumn.bFreeze
-            Dim vBackNestedFreeze As Boolean = stPrivate.bFreezeNestedColumn
+            Dim bBackFalseColumnFreeze As Boolean = stPrivate.oFalseColumn.bFreeze
+            Dim bBackNestedFreeze As Boolean = stPrivate.bFreezeNestedColumn
 
 
             ' Automatic sizing of the false column and placement of the nested column are
@@ -644,7 +633,7 @@ Namespace _Grid
 
                 ' end read columns
                 Try
-                    Array.Sort(ColumnOrder, ColumnOber)
+                    Array.Sort(ColumnOrder, oColumnOrderComparer)
                 Catch ex As Exception
 
                 End Try
@@ -700,19 +689,18 @@ Namespace _Grid
 
             End Try
 
-            stPrivate.oFalseColumn.bFreeze = vBackFileFreeze
-            stPrivate.bFreezeNestedColumn = vBackNestedFreeze
+            stPrivate.oFalseColumn.bFreeze = bBackFalseColumnFreeze
+            stPrivate.bFreezeNestedColumn = bBackNestedFreeze
 
             _SetWidthFalseColumn()
             _Nested_SetDisplayIndexColumn()
 
 
             ColumnOrder = Nothing
-            ColumnOber = Nothing
+            oColumnOrderComparer = Nothing
 
             strVisibleIndex_key = Nothing
 
-            ofile = Nothing
             sData = Nothing
             sColumn = Nothing
 
@@ -754,15 +742,12 @@ Namespace _Grid
             Dim cc As Point = Me.PointToClient(sc)
 
             _Execute_DragDrop(sender, cc.X, cc.Y)
-
-            sc = Nothing
-            cc = Nothing
         End Sub
 
         Private Sub _Execute_DragDrop(ByVal sender As Object, ByVal X As Integer, ByVal Y As Integer)
-            Dim i As Integer
-            Dim j As Integer
-            Dim b As Boolean
+            Dim iRow As Integer
+            Dim iCol As Integer
+            Dim bFirstRow As Boolean
 
             If _AllowDrop Then
                 Try
@@ -771,11 +756,11 @@ Namespace _Grid
                     ' drag as finished.
                     stPrivate.bDragStarted = False
                     _DropStarted = False
-                    Me._Grid_RowCol_Get(X, Y, i, j, b)
+                    Me._Grid_RowCol_Get(X, Y, iRow, iCol, bFirstRow)
 
                     ' The values filled in by _Grid_RowCol_Get are passed unchanged. _evDropEnd
                     ' always follows _evDragDrop.
-                    RaiseEvent _evDragDrop(sender, i, j, b)
+                    RaiseEvent _evDragDrop(sender, iRow, iCol, bFirstRow)
 
                     RaiseEvent _evDropEnd()
 

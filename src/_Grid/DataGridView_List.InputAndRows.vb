@@ -271,7 +271,6 @@ Partial Public Class DataGridView_List
 				Dim iNestedRowHeigth As Integer = stNested.dRow.Height
 				If e.RowIndex = stNested.dRow.Index Then
 					iRowHeigth = iNestedRowHeigth
-					Dim bNested As Boolean = True
 				End If
 			End If
 			' Every row is forced to the template height, except the nested row, which keeps its
@@ -296,12 +295,12 @@ Partial Public Class DataGridView_List
 	Private Sub _Fire_SortCompare()
 		Try
 			If stPrivate.oSort.oColumnIndex.Count > 0 Then
-				Dim sC As ListSortDirection
+				Dim eDirection As ListSortDirection
 				Select Case Columns(stPrivate.oSort.oColumnIndex(0)).HeaderCell.SortGlyphDirection
 					Case SortOrder.Descending
-						sC = ListSortDirection.Descending
+						eDirection = ListSortDirection.Descending
 					Case Else
-						sC = ListSortDirection.Ascending
+						eDirection = ListSortDirection.Ascending
 				End Select
 				If VirtualMode = False Then
 					' The primary sort key's glyph chooses the direction; with no key the grid
@@ -314,7 +313,7 @@ Partial Public Class DataGridView_List
 						Function(i1, i2)
 							Dim e As New DataGridViewSortCompareEventArgs(oCol, Rows(i1).Cells(oCol.Index).Value, Rows(i2).Cells(oCol.Index).Value, i1, i2)
 							OnSortCompare(e)
-							Return If(e.Handled, e.SortResult, Comparer.Default.Compare(e.CellValue1, e.CellValue2)) * If(sC = ListSortDirection.Descending, -1, 1)
+							Return If(e.Handled, e.SortResult, Comparer.Default.Compare(e.CellValue1, e.CellValue2)) * If(eDirection = ListSortDirection.Descending, -1, 1)
 						End Function))
 						vRank(iRow) = iPos : iPos += 1
 					Next
@@ -427,8 +426,8 @@ Partial Public Class DataGridView_List
 			Dim iOrd As Integer
 			Dim iKey As Integer
 
-			Dim sR As Object
-			Dim sD As Integer
+			Dim oValue1 As Object
+			Dim iDirection As Integer
 			For iOrd = 0 To stPrivate.oSort.oColumnIndex.Count - 1
 				Dim bHandler As Boolean = False
 				iKey = stPrivate.oSort.oColumnIndex(iOrd)
@@ -441,26 +440,26 @@ Partial Public Class DataGridView_List
 							' Sort() already reverses every result for a descending primary key,
 							' so the primary key is compared ascending here.
 							If iOrd = 0 Then
-								sD = 1
+								iDirection = 1
 							Else
-								sD = -1
+								iDirection = -1
 							End If
 						Case Else
-							sD = 1
+							iDirection = 1
 					End Select
 					' That reversal also falls on the later keys, so under a descending primary
 					' key they are compared the other way round to keep their own direction.
-					If iOrd > 0 AndAlso Columns(stPrivate.oSort.oColumnIndex(0)).HeaderCell.SortGlyphDirection = SortOrder.Descending Then sD = -sD
-					sR = Rows(e.RowIndex1).Cells(iKey).Value
+					If iOrd > 0 AndAlso Columns(stPrivate.oSort.oColumnIndex(0)).HeaderCell.SortGlyphDirection = SortOrder.Descending Then iDirection = -iDirection
+					oValue1 = Rows(e.RowIndex1).Cells(iKey).Value
 					' Cell values are compared late-bound, so both cells must hold comparable
 					' types; equal keys leave SortResult at 0 and fall through to the next key.
-					If sR = Rows(e.RowIndex2).Cells(iKey).Value Then
+					If oValue1 = Rows(e.RowIndex2).Cells(iKey).Value Then
 						e.SortResult = 0
-					ElseIf sR < Rows(e.RowIndex2).Cells(iKey).Value Then
-						e.SortResult = -1 * sD
+					ElseIf oValue1 < Rows(e.RowIndex2).Cells(iKey).Value Then
+						e.SortResult = -1 * iDirection
 						Exit For
-					ElseIf sR > Rows(e.RowIndex2).Cells(iKey).Value Then
-						e.SortResult = 1 * sD
+					ElseIf oValue1 > Rows(e.RowIndex2).Cells(iKey).Value Then
+						e.SortResult = 1 * iDirection
 						Exit For
 					End If
 				Else
@@ -508,8 +507,7 @@ Partial Public Class DataGridView_List
 
 	Public Overloads Function _Column() As S_GridColumn()
 		Try
-			Dim I As S_GridColumn() = oColumns.ToArray
-			Return I
+			Return oColumns.ToArray
 		Catch ex As Exception
 			Return Nothing
 		End Try
@@ -548,8 +546,6 @@ Partial Public Class DataGridView_List
 						' Moves the filler column to the last display position by shifting every
 						' column after it back one, e.g. filler at 1 of [0,1,2,3] gives [0,3,1,2].
 						If Columns(indexFalse).DisplayIndex < Columns.Count - 1 Then
-							dispIndex = Nothing
-							dispIndex = Nothing
 							ReDim dispIndex(oColumns.Count - 1)
 							For rep As Integer = 0 To dispIndex.Count - 1
 								dispIndex(rep) = Columns(rep).DisplayIndex
@@ -608,7 +604,6 @@ Partial Public Class DataGridView_List
 			vScroll = Nothing
 			stPrivate.oFalseColumn.bFreeze = False
 		End If
-		dispIndex = Nothing
 		dispIndex = Nothing
 	End Sub
 
@@ -720,8 +715,6 @@ Partial Public Class DataGridView_List
 			End If
 		Catch ex As Exception
 		End Try
-		MS = New Point()
-		MV = New Point()
 	End Sub
 End Class
 End Namespace

@@ -27,8 +27,8 @@ Namespace _Grid
 
             Public Function Compare(ByVal x As Object, ByVal y As Object) As Integer Implements IComparer.Compare
                 Dim result As Integer = Nothing
-                Dim elem1 As ElementShowHideOrder.S_Element = New ElementShowHideOrder.S_Element()
-                Dim elem2 As ElementShowHideOrder.S_Element = New ElementShowHideOrder.S_Element()
+                Dim elem1 As ElementShowHideOrder.S_Element
+                Dim elem2 As ElementShowHideOrder.S_Element
 
                 Try
                     elem1 = x
@@ -41,9 +41,6 @@ Namespace _Grid
                     ' Do nothing!
                 End Try
 
-                elem1 = Nothing
-                elem2 = Nothing
-
                 Return result
             End Function
         End Class
@@ -53,8 +50,8 @@ Namespace _Grid
 
             Public Function Compare(ByVal x As Object, ByVal y As Object) As Integer Implements IComparer.Compare
                 Dim result As Integer = Nothing
-                Dim col1 As S_ColumnOrder = New S_ColumnOrder()
-                Dim col2 As S_ColumnOrder = New S_ColumnOrder()
+                Dim col1 As S_ColumnOrder
+                Dim col2 As S_ColumnOrder
 
                 Try
                     col1 = x
@@ -72,9 +69,6 @@ Namespace _Grid
                     ' Do nothing!
                 End Try
 
-                col1 = Nothing
-                col2 = Nothing
-
                 Return result
             End Function
         End Class
@@ -84,8 +78,8 @@ Namespace _Grid
 
             Public Function Compare(ByVal x As Object, ByVal y As Object) As Integer Implements IComparer.Compare
                 Dim result As Integer = Nothing
-                Dim elem1 As ElementShowHideOrder.S_Element = New ElementShowHideOrder.S_Element()
-                Dim elem2 As ElementShowHideOrder.S_Element = New ElementShowHideOrder.S_Element()
+                Dim elem1 As ElementShowHideOrder.S_Element
+                Dim elem2 As ElementShowHideOrder.S_Element
 
                 Try
                     elem1 = x
@@ -101,9 +95,6 @@ Namespace _Grid
                 Catch ex As Exception
                     ' Do nothing!
                 End Try
-
-                elem1 = Nothing
-                elem2 = Nothing
 
                 Return result
             End Function
@@ -167,7 +158,7 @@ Namespace _Grid
         ''' Display the record posistion
         ''' </summary>
         Private Sub _ShowRecordNumber(ByVal bForce As Boolean)
-            Dim iActualRow As Long = 1, lMaxRows As Long = 0, iSubtract As Long
+            Dim iActualRow As Long = 1, lMaxRows As Long = 0
             Dim sRes As String
 
             If _SearchShow = True Then
@@ -212,7 +203,7 @@ Namespace _Grid
 
                                 ' With no visible rows the text is "0 / 0".
                                 If lMaxRows > 0 Then
-                                    sRes = CStr(iActualRow + 1 - iSubtract) & " / " & CStr(lMaxRows)
+                                    sRes = CStr(iActualRow + 1) & " / " & CStr(lMaxRows)
                                 Else
                                     sRes = "0 / 0"
                                 End If
@@ -432,15 +423,13 @@ Namespace _Grid
             End Try
 
             stNested.bFreezeRefresh = bSave
-            oPoint = Nothing
-            oSize = Nothing
         End Sub
 
         ''' <summary>
         ''' Hide nested row
         ''' </summary>
         Public Shadows Sub _Nested_Hide()
-            Dim iCol As Integer, iFindCol As Integer, c As Boolean, d As Boolean
+            Dim iCol As Integer, iFindCol As Integer, bGrid As Boolean, bGridContainer As Boolean
 
             ' Does nothing when no nested row is open.
             If stNested.bVisible = True Then
@@ -450,24 +439,24 @@ Namespace _Grid
                     ' closes every level beneath this one.
                     If If(stNested.bGridContainer, _NestedRowControl.oGrid, _NestedRowControl)._NestedRowControl IsNot Nothing Then
                         Try
-                            c = _NestedRowControl.GetType Is GetType(DataGridView_List)
+                            bGrid = _NestedRowControl.GetType Is GetType(DataGridView_List)
                         Catch ex As Exception
                         End Try
 
-                        If c = False Then
+                        If bGrid = False Then
                             Try
-                                d = _NestedRowControl.GetType Is GetType(DataGridView_ListButton)
+                                bGridContainer = _NestedRowControl.GetType Is GetType(DataGridView_ListButton)
                             Catch ex As Exception
                             End Try
                         End If
 
-                        If c = True Then
+                        If bGrid = True Then
                             Try
                                 _NestedRowControl._Nested_Hide()
                             Catch ex As Exception
                             End Try
                         Else
-                            If d = True Then
+                            If bGridContainer = True Then
                                 Try ' grid container
                                     _NestedRowControl.oGrid._Nested_Hide()
                                 Catch ex As Exception
