@@ -345,10 +345,6 @@ Public Class CBars_Check
             pnlButton.Location = PntItem
             pnlButton.Size = szItem
         End If
-        '
-        PntItem = Nothing
-        szItem = Nothing
-        szTmp = Nothing
 
     End Sub
     '
@@ -563,9 +559,6 @@ Public Class CBars_Check
         Me.btnDown.Size = Size
 
         Call ResumeLayout()
-
-        Pnt = Nothing
-        Size = Nothing
 
     End Sub
 
