@@ -600,7 +600,6 @@ Public Class DataGridView_ListBase
     oPosition = Nothing
   End Sub
   Private Sub _Execute_CellSet(ByVal oPosition As S_Position)
-    Dim oCallback As Callback_CellSet
     Dim iCell As Integer
 
     '--- Imposta elemento iniziale visualizzato
@@ -646,9 +645,6 @@ Public Class DataGridView_ListBase
       End If
     Catch ex As Exception
     End Try
-
-    '--- Object release
-    oCallback = Nothing
   End Sub
 
 
@@ -656,9 +652,6 @@ Public Class DataGridView_ListBase
   Private Sub DataGridView_List_CellMouseDown(ByVal sender As Object, ByVal e As DataGridViewCellMouseEventArgs) Handles Me.CellMouseDown
     Dim iIndex As Integer
     Dim bValue As Boolean = False
-    Dim sBeginEdit As String = ""
-    Dim sTag As String = ""
-    Dim sText As String = ""
 
     Select Case e.Button
       Case Windows.Forms.MouseButtons.Right
@@ -710,11 +703,6 @@ Public Class DataGridView_ListBase
         Catch ex As Exception
         End Try
     End Select
-
-    '--- Object release
-    sTag = Nothing
-    sText = Nothing
-    sBeginEdit = Nothing
   End Sub
   Private Sub DataGridView_List_DataError(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewDataErrorEventArgs) Handles Me.DataError
     ' Cancelling and not throwing keeps the grid's default data-error dialog from appearing.
