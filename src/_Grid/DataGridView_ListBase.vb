@@ -526,9 +526,6 @@ Public Class DataGridView_ListBase
     iFirstDisplayedRow = oPosition.FirstDisplayedRow
     iRow = oPosition.Row
     iCell = oPosition.Cell
-
-    '--- Object release
-    oPosition = Nothing
   End Sub
   Private Sub _Execute_CellGet(ByRef oPosition As S_Position)
     Dim iBottom As Long
@@ -582,9 +579,6 @@ Public Class DataGridView_ListBase
     oPosition.Cell = -1
 
     Call _Execute_CellSet(oPosition)
-
-    '--- Object release
-    oPosition = Nothing
   End Sub
   Public Sub _CellSet(ByVal iFirstDisplayedRow As Integer, ByVal iRow As Integer, ByVal iCell As Integer)
     Dim oPosition As S_Position
@@ -595,9 +589,6 @@ Public Class DataGridView_ListBase
     oPosition.Cell = iCell
 
     Call _Execute_CellSet(oPosition)
-
-    '--- Object release
-    oPosition = Nothing
   End Sub
   Private Sub _Execute_CellSet(ByVal oPosition As S_Position)
     Dim iCell As Integer
@@ -716,9 +707,6 @@ Public Class DataGridView_ListBase
     Dim pRel As Point = Me.PointToClient(pAbs)
 
     Call _Execute_DragDrop(sender, pRel.X, pRel.Y)
-
-    pAbs = Nothing
-    pRel = Nothing
   End Sub
   Private Sub _Execute_DragDrop(ByVal sender As Object, ByVal X As Integer, ByVal Y As Integer)
     Dim iCol As Integer, iRow As Integer
@@ -1346,10 +1334,6 @@ Public Class DataGridView_ListBase
       End If
     Catch ex As Exception
     End Try
-
-    '--- Object release
-    pRel = Nothing
-    pAbs = Nothing
   End Sub
 
   Private Sub _Grid_RowCol_Get(ByVal x As Integer, ByVal y As Integer, ByRef iRow As Integer, ByRef iCol As Integer, ByRef bFirstRow As Boolean)
@@ -1426,10 +1410,6 @@ Public Class DataGridView_ListBase
         End Select
       Catch ex As Exception
       End Try
-
-      '--- Object release
-      cX = Nothing
-      cY = Nothing
 
       Return iRet
     End Function
