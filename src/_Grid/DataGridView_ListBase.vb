@@ -122,14 +122,11 @@ Public Class DataGridView_ListBase
   <Browsable(False), Description("Altezza totale controllo")> _
   Public Property _TotalHeight As Integer
     Get
-      Dim iHeight As Integer = Me.Height
-      Return iHeight
+      Return Me.Height
     End Get
     Set(ByVal Value As Integer)
-      Dim iValue As Integer = Me.Height
-      If iValue <> Value Then
-        iValue = Value
-        Me.Height = iValue
+      If Me.Height <> Value Then
+        Me.Height = Value
       End If
     End Set
   End Property
@@ -286,8 +283,6 @@ Public Class DataGridView_ListBase
   ''' SuspendLayout is paired with one ResumeLayout and one _evRefreshDone.
   ''' </summary>
   Private Sub _Execute_RefreshLayout(ByVal bParent As Boolean)
-    Dim oCtrl As Control
-
     '--- Sistemazione layout
     Try
       Me.SuspendLayout()
@@ -297,8 +292,7 @@ Public Class DataGridView_ListBase
     '--- Aggiornamento parent
     Try
       If bParent Then
-        oCtrl = Me.Parent
-        Call _Thread_Object_Set(Me, EnumThreadOperation.Parent, oCtrl)
+        Call _Thread_Object_Set(Me, EnumThreadOperation.Parent, Me.Parent)
       Else
         Me.Invalidate()
         Me.Refresh()
@@ -317,9 +311,6 @@ Public Class DataGridView_ListBase
       End If
     Catch ex As Exception
     End Try
-
-    '--- Object release
-    oCtrl = Nothing
   End Sub
 
   '--- Aggiunge una riga vuota alla tabella associata al datasource
@@ -1029,10 +1020,8 @@ Public Class DataGridView_ListBase
   ''' This always returns False, so the equal-height rules apply to every row.
   ''' </summary>
   Private Function _IsNestedRow(ByVal RowIndex As Integer) As Boolean
-    Dim bValue As Boolean = False
-
     '--- exit point
-    Return bValue
+    Return False
   End Function
   Private Sub DataGridView_List_RowPrePaint(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewRowPrePaintEventArgs) Handles Me.RowPrePaint
     Dim iHeight As Integer
