@@ -1280,8 +1280,8 @@ Public Class DataGridView_ListBase
   Private Sub _Execute_TimerDrop()
     Dim x As Integer, y As Integer
     Dim iRow As Integer = -1, iCol As Integer = -1, bFirstRow As Boolean = False
-    Dim pAbs As Point = New Point
-    Dim pRel As Point = New Point
+    Dim pAbs As Point
+    Dim pRel As Point
 
     Try
       ' MousePosition is in screen coordinates. If the conversion fails, x and y stay 0, which
@@ -1382,8 +1382,8 @@ Public Class DataGridView_ListBase
 
     Public Function Compare(ByVal x As System.Object, ByVal y As System.Object) As Integer Implements System.Collections.IComparer.Compare
       Dim iRet As Integer
-      Dim cX As S_ColumnOrder = Nothing
-      Dim cY As S_ColumnOrder = Nothing
+      Dim cX As S_ColumnOrder
+      Dim cY As S_ColumnOrder
 
       Try
         ' An entry that is not an S_ColumnOrder leaves the result at 0, as if equal.
