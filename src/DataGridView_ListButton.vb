@@ -464,7 +464,6 @@ Public Class DataGridView_ListButton
         Me.oGrid._btnSearch_Click(sender, Me.txtSearch.Text)
     End Sub
     Private Sub btnFilter_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnFilter.Click
-        Dim Filter As String = ""
         Dim bStartup As Boolean
 
         ' bStartup is True for a real button click and for Enter in txtFilter, which passes
@@ -472,8 +471,7 @@ Public Class DataGridView_ListButton
         ' passes Nothing.
         If (sender IsNot Nothing) Then bStartup = True
 
-        Filter = txtFilter.Text
-        Me.oGrid._btnFilter_Click(Filter, bStartup)
+        Me.oGrid._btnFilter_Click(txtFilter.Text, bStartup)
     End Sub
     Private Sub btnViewSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnViewSave.Click
         Me.oGrid._btnViewSave_Click(sender)
