@@ -738,7 +738,7 @@ Public Class DataGridView_ListButton
             End Select
         End If
     End Sub
-    Private Sub DataGridView_List_KeyPress(sender As Object, e As KeyPressEventArgs) Handles oGrid.KeyPress
+    Private Sub oGrid_KeyPress(sender As Object, e As KeyPressEventArgs) Handles oGrid.KeyPress
         ' Characters typed into the grid build up a type-ahead search in txtSearch. If more than
         ' 2000 ms have passed since the last key, the text is cleared so a new word starts.
         ' Control characters such as Enter are not appended, but they still reset the timer and
