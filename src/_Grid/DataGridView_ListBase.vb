@@ -122,14 +122,11 @@ Public Class DataGridView_ListBase
   <Browsable(False), Description("Altezza totale controllo")> _
   Public Property _TotalHeight As Integer
     Get
-      Dim iHeight As Integer = Me.Height
-      Return iHeight
+      Return Me.Height
     End Get
     Set(ByVal Value As Integer)
-      Dim iValue As Integer = Me.Height
-      If iValue <> Value Then
-        iValue = Value
-        Me.Height = iValue
+      If Me.Height <> Value Then
+        Me.Height = Value
       End If
     End Set
   End Property
@@ -286,8 +283,6 @@ Public Class DataGridView_ListBase
   ''' SuspendLayout is paired with one ResumeLayout and one _evRefreshDone.
   ''' </summary>
   Private Sub _Execute_RefreshLayout(ByVal bParent As Boolean)
-    Dim oCtrl As Control
-
     '--- Sistemazione layout
     Try
       Me.SuspendLayout()
@@ -297,8 +292,7 @@ Public Class DataGridView_ListBase
     '--- Aggiornamento parent
     Try
       If bParent Then
-        oCtrl = Me.Parent
-        Call _Thread_Object_Set(Me, EnumThreadOperation.Parent, oCtrl)
+        Call _Thread_Object_Set(Me, EnumThreadOperation.Parent, Me.Parent)
       Else
         Me.Invalidate()
         Me.Refresh()
@@ -317,9 +311,6 @@ Public Class DataGridView_ListBase
       End If
     Catch ex As Exception
     End Try
-
-    '--- Object release
-    oCtrl = Nothing
   End Sub
 
   '--- Aggiunge una riga vuota alla tabella associata al datasource
@@ -526,9 +517,6 @@ Public Class DataGridView_ListBase
     iFirstDisplayedRow = oPosition.FirstDisplayedRow
     iRow = oPosition.Row
     iCell = oPosition.Cell
-
-    '--- Object release
-    oPosition = Nothing
   End Sub
   Private Sub _Execute_CellGet(ByRef oPosition As S_Position)
     Dim iBottom As Long
@@ -582,9 +570,6 @@ Public Class DataGridView_ListBase
     oPosition.Cell = -1
 
     Call _Execute_CellSet(oPosition)
-
-    '--- Object release
-    oPosition = Nothing
   End Sub
   Public Sub _CellSet(ByVal iFirstDisplayedRow As Integer, ByVal iRow As Integer, ByVal iCell As Integer)
     Dim oPosition As S_Position
@@ -595,12 +580,8 @@ Public Class DataGridView_ListBase
     oPosition.Cell = iCell
 
     Call _Execute_CellSet(oPosition)
-
-    '--- Object release
-    oPosition = Nothing
   End Sub
   Private Sub _Execute_CellSet(ByVal oPosition As S_Position)
-    Dim oCallback As Callback_CellSet
     Dim iCell As Integer
 
     '--- Imposta elemento iniziale visualizzato
@@ -646,9 +627,6 @@ Public Class DataGridView_ListBase
       End If
     Catch ex As Exception
     End Try
-
-    '--- Object release
-    oCallback = Nothing
   End Sub
 
 
@@ -656,9 +634,6 @@ Public Class DataGridView_ListBase
   Private Sub DataGridView_List_CellMouseDown(ByVal sender As Object, ByVal e As DataGridViewCellMouseEventArgs) Handles Me.CellMouseDown
     Dim iIndex As Integer
     Dim bValue As Boolean = False
-    Dim sBeginEdit As String = ""
-    Dim sTag As String = ""
-    Dim sText As String = ""
 
     Select Case e.Button
       Case Windows.Forms.MouseButtons.Right
@@ -710,11 +685,6 @@ Public Class DataGridView_ListBase
         Catch ex As Exception
         End Try
     End Select
-
-    '--- Object release
-    sTag = Nothing
-    sText = Nothing
-    sBeginEdit = Nothing
   End Sub
   Private Sub DataGridView_List_DataError(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewDataErrorEventArgs) Handles Me.DataError
     ' Cancelling and not throwing keeps the grid's default data-error dialog from appearing.
@@ -728,9 +698,6 @@ Public Class DataGridView_ListBase
     Dim pRel As Point = Me.PointToClient(pAbs)
 
     Call _Execute_DragDrop(sender, pRel.X, pRel.Y)
-
-    pAbs = Nothing
-    pRel = Nothing
   End Sub
   Private Sub _Execute_DragDrop(ByVal sender As Object, ByVal X As Integer, ByVal Y As Integer)
     Dim iCol As Integer, iRow As Integer
@@ -1053,10 +1020,8 @@ Public Class DataGridView_ListBase
   ''' This always returns False, so the equal-height rules apply to every row.
   ''' </summary>
   Private Function _IsNestedRow(ByVal RowIndex As Integer) As Boolean
-    Dim bValue As Boolean = False
-
     '--- exit point
-    Return bValue
+    Return False
   End Function
   Private Sub DataGridView_List_RowPrePaint(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewRowPrePaintEventArgs) Handles Me.RowPrePaint
     Dim iHeight As Integer
@@ -1315,8 +1280,8 @@ Public Class DataGridView_ListBase
   Private Sub _Execute_TimerDrop()
     Dim x As Integer, y As Integer
     Dim iRow As Integer = -1, iCol As Integer = -1, bFirstRow As Boolean = False
-    Dim pAbs As Point = New Point
-    Dim pRel As Point = New Point
+    Dim pAbs As Point
+    Dim pRel As Point
 
     Try
       ' MousePosition is in screen coordinates. If the conversion fails, x and y stay 0, which
@@ -1358,10 +1323,6 @@ Public Class DataGridView_ListBase
       End If
     Catch ex As Exception
     End Try
-
-    '--- Object release
-    pRel = Nothing
-    pAbs = Nothing
   End Sub
 
   Private Sub _Grid_RowCol_Get(ByVal x As Integer, ByVal y As Integer, ByRef iRow As Integer, ByRef iCol As Integer, ByRef bFirstRow As Boolean)
@@ -1421,8 +1382,8 @@ Public Class DataGridView_ListBase
 
     Public Function Compare(ByVal x As System.Object, ByVal y As System.Object) As Integer Implements System.Collections.IComparer.Compare
       Dim iRet As Integer
-      Dim cX As S_ColumnOrder = Nothing
-      Dim cY As S_ColumnOrder = Nothing
+      Dim cX As S_ColumnOrder
+      Dim cY As S_ColumnOrder
 
       Try
         ' An entry that is not an S_ColumnOrder leaves the result at 0, as if equal.
@@ -1438,10 +1399,6 @@ Public Class DataGridView_ListBase
         End Select
       Catch ex As Exception
       End Try
-
-      '--- Object release
-      cX = Nothing
-      cY = Nothing
 
       Return iRet
     End Function
