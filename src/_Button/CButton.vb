@@ -1233,7 +1233,7 @@ Public Class CButton
                 Dim iHeight As Integer
                 Select Case iImg
                     Case EnumImages.GotFocusDownNormal, EnumImages.GotFocusDownNormalOver, EnumImages.GotFocusNormal, EnumImages.GotFocusNormalOver
-                        iBorderSizeFocus += CInt(_BorderSizeGotFocus)
+                        iBorderSizeFocus += _BorderSizeGotFocus
                 End Select
                 x = iBorderSizeFocus
                 y = iBorderSizeFocus
