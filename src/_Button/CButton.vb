@@ -330,7 +330,6 @@ Public Class CButton
                     stPrivate.oImageGray = CType(bmpDest.Clone, Image)
                 Catch ex As Exception
                 End Try
-                rect = Nothing
                 ia.Dispose()
                 ia = Nothing
                 bmMatrix = Nothing
@@ -801,7 +800,6 @@ Public Class CButton
         iTo = CInt(_Enum_GetMax(GetType(EnumImages)))
         For a = 0 To iTo
             bValid = False
-            cr = New Rectangle
             cr = New Rectangle(0, 0, Me.Width, Me.Height)
             'PULISCE LO SFONDO
             g.Clear(Color.Transparent)
@@ -1074,7 +1072,6 @@ Public Class CButton
 
                 If String.IsNullOrEmpty(Me.Text) = False Then
                     Try
-                        cr = New Rectangle
                         cr = New Rectangle(_BorderSize + Me.Margin.Left, _BorderSize + Me.Margin.Top, _
                                             Me.Width - (_BorderSize * 2) - Me.Margin.Left - Me.Margin.Right, _
                                             Me.Height - (_BorderSize * 2) - Me.Margin.Top - Me.Margin.Bottom - (iRightSize))
@@ -1145,13 +1142,6 @@ Public Class CButton
         r = Nothing
         gp = Nothing
         g = Nothing
-
-        cr = Nothing
-
-        c1Fill = Nothing
-        c2Fill = Nothing
-        c1FillOver = Nothing
-        c2FillOver = Nothing
     End Sub
 
     ''' <summary>
