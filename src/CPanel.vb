@@ -284,7 +284,7 @@ Public Class CPanel
     End Sub
 
     Private Sub CPanel_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
-        Dim vImage As EnumImages = _Image_Show()
+        Dim iImg As EnumImages = _Image_Show()
 
         ' Setters and Resize only raise this flag; the cached bitmaps, border and region are
         ' rebuilt here on the next paint. The flag is cleared first, so a failed rebuild is not
@@ -311,18 +311,18 @@ Public Class CPanel
             ' The window region is replaced only when there is none yet or the Enabled state has
             ' changed the image kind. The old region is disposed before its replacement is
             ' assigned.
-            If Region Is Nothing OrElse stPrivate.lastImg <> vImage Then
-                stPrivate.lastImg = vImage
+            If Region Is Nothing OrElse stPrivate.lastImg <> iImg Then
+                stPrivate.lastImg = iImg
                 If Region IsNot Nothing Then
                     Region.Dispose()
                 End If
                 ' Each stored region is cloned because the control takes the region it is given
                 ' and it is disposed on the next swap. With rounded corners, this region clips the
                 ' control itself, not only the painted area.
-                Region = vRegion(vImage).Clone()
+                Region = vRegion(iImg).Clone()
             End If
-            If Me.vImage(vImage) IsNot Nothing Then
-                e.Graphics.DrawImage(Me.vImage(vImage), 0, 0)
+            If Me.vImage(iImg) IsNot Nothing Then
+                e.Graphics.DrawImage(Me.vImage(iImg), 0, 0)
             End If
         Catch ex As Exception
 
