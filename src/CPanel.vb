@@ -190,7 +190,6 @@ Public Class CPanel
                     stPrivate.oImageGray = DirectCast(vBmp.Clone, Image)
                 Catch ex As Exception
                 End Try
-                vRect = Nothing
                 vImgAtt.Dispose()
                 vImgAtt = Nothing
                 vColorMatrix = Nothing
@@ -330,7 +329,7 @@ Public Class CPanel
     End Sub
 
     Private Function _Image_Show() As EnumImages
-        Dim iImg As EnumImages = EnumImages.Normal
+        Dim iImg As EnumImages
         If Enabled Then
             iImg = EnumImages.Normal
         Else
@@ -379,7 +378,6 @@ Public Class CPanel
         oG.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
 
         iImg = _Enum_GetMax(GetType(EnumImages))
-        vRect = New Rectangle
         vRect = New Rectangle(0, 0, Width, Height)
 
         oGp.Dispose()
@@ -482,10 +480,6 @@ Public Class CPanel
         oGp2 = Nothing
         oGp = Nothing
         oG = Nothing
-        vRect = Nothing
-
-        c1 = Nothing
-        c2 = Nothing
     End Sub
     Private Sub _DrawImage(ByRef g As Graphics, ByVal iImg As EnumImages)
         Try
