@@ -477,7 +477,6 @@ Public Class CCheckBoxImage
         Catch ex As Exception
         End Try
 
-        oRect = Nothing
         imgAttributes.Dispose()
         imgAttributes = Nothing
         matrixItems = Nothing
