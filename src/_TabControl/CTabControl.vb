@@ -391,8 +391,6 @@ Public Class CTabControl
         Dim image As System.Drawing.Image = Nothing 'immagine del tabPage
         Dim bgBrush As LinearGradientBrush = Nothing 'sfondo del controllo
         Dim borderPoints(4) As Point 'Rettangolo che delimita l'area del tab
-        Dim backC = New Color
-        Dim backC_To = New Color
 
         Try
             ' Selected and hovered is drawn the same as selected; the hover colour is not used.
@@ -519,8 +517,6 @@ Public Class CTabControl
         rectBounds = Nothing
         tabTextArea = Nothing
         rectImage = Nothing
-        backC = Nothing
-        backC_To = Nothing
     End Sub
     ''' <summary>
     ''' Builds a closed five-point outline whose last point repeats the first. pt must hold at least
