@@ -290,13 +290,8 @@ Public Class CTabControl
         Catch ex As Exception
         End Try
 
-        RectAll = Nothing
-        Rect4 = Nothing
-        Rect5 = Nothing
         Reg = Nothing
         BC = Nothing
-        BackC = Nothing
-        BackC_To = Nothing
     End Sub
     ''' <summary>
     ''' Gives each tab page a stretched vertical-gradient bitmap as its background, once per page
@@ -367,7 +362,6 @@ Public Class CTabControl
             tmp.Dispose()
         End If
         br = Nothing : bmp = Nothing : tmp = Nothing
-        Color1 = Nothing : Color2 = Nothing
     End Sub
     ''' <summary>
     ''' Paints one tab in one of four states: selected and hovered, hovered only, unselected, or
@@ -514,9 +508,6 @@ Public Class CTabControl
         End If
         image = Nothing
         brushText = Nothing
-        rectBounds = Nothing
-        tabTextArea = Nothing
-        rectImage = Nothing
     End Sub
     ''' <summary>
     ''' Builds a closed five-point outline whose last point repeats the first. pt must hold at least
