@@ -190,7 +190,6 @@ Public Class CPanel
                     stPrivate.oImageGray = DirectCast(vBmp.Clone, Image)
                 Catch ex As Exception
                 End Try
-                vRect = Nothing
                 vImgAtt.Dispose()
                 vImgAtt = Nothing
                 vColorMatrix = Nothing
@@ -284,7 +283,7 @@ Public Class CPanel
     End Sub
 
     Private Sub CPanel_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
-        Dim vImage As EnumImages = _Image_Show()
+        Dim iImg As EnumImages = _Image_Show()
 
         ' Setters and Resize only raise this flag; the cached bitmaps, border and region are
         ' rebuilt here on the next paint. The flag is cleared first, so a failed rebuild is not
@@ -311,18 +310,18 @@ Public Class CPanel
             ' The window region is replaced only when there is none yet or the Enabled state has
             ' changed the image kind. The old region is disposed before its replacement is
             ' assigned.
-            If Region Is Nothing OrElse stPrivate.lastImg <> vImage Then
-                stPrivate.lastImg = vImage
+            If Region Is Nothing OrElse stPrivate.lastImg <> iImg Then
+                stPrivate.lastImg = iImg
                 If Region IsNot Nothing Then
                     Region.Dispose()
                 End If
                 ' Each stored region is cloned because the control takes the region it is given
                 ' and it is disposed on the next swap. With rounded corners, this region clips the
                 ' control itself, not only the painted area.
-                Region = vRegion(vImage).Clone()
+                Region = vRegion(iImg).Clone()
             End If
-            If Me.vImage(vImage) IsNot Nothing Then
-                e.Graphics.DrawImage(Me.vImage(vImage), 0, 0)
+            If Me.vImage(iImg) IsNot Nothing Then
+                e.Graphics.DrawImage(Me.vImage(iImg), 0, 0)
             End If
         Catch ex As Exception
 
@@ -330,7 +329,7 @@ Public Class CPanel
     End Sub
 
     Private Function _Image_Show() As EnumImages
-        Dim iImg As EnumImages = EnumImages.Normal
+        Dim iImg As EnumImages
         If Enabled Then
             iImg = EnumImages.Normal
         Else
@@ -379,7 +378,6 @@ Public Class CPanel
         oG.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
 
         iImg = _Enum_GetMax(GetType(EnumImages))
-        vRect = New Rectangle
         vRect = New Rectangle(0, 0, Width, Height)
 
         oGp.Dispose()
@@ -482,10 +480,6 @@ Public Class CPanel
         oGp2 = Nothing
         oGp = Nothing
         oG = Nothing
-        vRect = Nothing
-
-        c1 = Nothing
-        c2 = Nothing
     End Sub
     Private Sub _DrawImage(ByRef g As Graphics, ByVal iImg As EnumImages)
         Try
