@@ -504,9 +504,9 @@ Namespace _AudioMeter
         ''' ARGB when the name is unknown.
         ''' </summary>
         Private Function _ColorFromString(sColor As String) As System.Drawing.Color
-            Dim _colorString As String() = sColor.Split(";")
-            If _colorString.Length > 1 Then
-                Return System.Drawing.Color.FromArgb(Convert.ToInt32(_colorString(0).Trim), Convert.ToInt32(_colorString(1).Trim), Convert.ToInt32(_colorString(2).Trim), Convert.ToInt32(_colorString(3).Trim))
+            Dim vArgb As String() = sColor.Split(";")
+            If vArgb.Length > 1 Then
+                Return System.Drawing.Color.FromArgb(Convert.ToInt32(vArgb(0).Trim), Convert.ToInt32(vArgb(1).Trim), Convert.ToInt32(vArgb(2).Trim), Convert.ToInt32(vArgb(3).Trim))
             Else
                 If String.IsNullOrEmpty(sColor.Trim) Then
                     Return System.Drawing.Color.Empty
