@@ -131,12 +131,12 @@ Partial Public Class ExAudioMeter
         If m_Style.ShowLabels <> ExAudioMeterStyle.EnumLabels.None AndAlso vLabels.Count > 0 Then
             ' Taller than wide means vertical bars that fill upward; otherwise the bars fill left
             ' to right.
-            Dim cond As Boolean = (Me.Height > Me.Width), N As Integer, X As Integer, Y As Integer, L As Integer, R As Integer, T As Integer, TextPadding As Integer = 0, B As Integer
+            Dim bVertical As Boolean = (Me.Height > Me.Width), N As Integer, X As Integer, Y As Integer, L As Integer, R As Integer, T As Integer, TextPadding As Integer = 0, B As Integer
             Using SB As New SolidBrush(Me.ForeColor), P As New Pen(Me.ForeColor)
                 For N = 0 To vLabels.Count - 1
                     Select Case m_Style.ShowLabels
                         Case ExAudioMeterStyle.EnumLabels.Left
-                            If cond Then
+                            If bVertical Then
                                 X = m_Style.Border
                                 ' The scale runs upward from the bottom border. Example: Height
                                 ' 179, Border 2 and a level at 50 px give Y 127, and the text is
@@ -161,7 +161,7 @@ Partial Public Class ExAudioMeter
                             ' Right labels start at the right edge of the last channel, so with no
                             ' channel they have no place and are not drawn.
                             If vChannels.Count = 0 Then Exit For
-                            If cond Then
+                            If bVertical Then
                                 X = vChannels(vChannels.Count - 1).Left + vChannels(vChannels.Count - 1).Width
                                 Y = Me.Height - m_Style.Border - _VolumeToPixel(vLabels(N).Value)
                                 L = X
@@ -211,7 +211,7 @@ Partial Public Class ExAudioMeter
         stPrivate.showLabels = m_Style.ShowLabels
         ' Guards the integer divisions by the channel count below.
         If m_Style.Channels <= 0 Then Return
-        Dim N As Integer, Cond As Boolean, Size As New Size, Point As New Point, SizeText As Size
+        Dim N As Integer, bVertical As Boolean, Size As New Size, Point As New Point, SizeText As Size
         stPrivate.labelWidth = 0
         stPrivate.labelHeight = 0
         If m_Style.ShowLabels <> ExAudioMeterStyle.EnumLabels.None Then
@@ -227,8 +227,8 @@ Partial Public Class ExAudioMeter
                 End With
             Next
         End If
-        Cond = (Me.Height > Me.Width)
-        If Cond Then
+        bVertical = (Me.Height > Me.Width)
+        If bVertical Then
             ' The width left after the labels is split evenly, and the remainder stays empty.
             ' Example: Width 31, no labels and 2 channels give 15 px each, with 1 px unused.
             Size.Width = (Me.Width - stPrivate.labelWidth) \ m_Style.Channels
@@ -252,7 +252,7 @@ Partial Public Class ExAudioMeter
                 .Size = Size
                 .Location = Point
             End With
-            If Cond Then
+            If bVertical Then
                 Point.X += Size.Width
             Else
                 Point.Y += Size.Height
