@@ -74,7 +74,7 @@ Partial Public Class ExAudioMeterChannel
         MyBase.OnResize(e)
     End Sub
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
-        Dim vColorBlend As New List(Of Color), Phase As Integer, Cond As Boolean = (Me.Height > Me.Width), Areas As Boolean, rArea As Rectangle, N As Integer
+        Dim vColorBlend As New List(Of Color), Phase As Integer, bVertical As Boolean = (Me.Height > Me.Width), Areas As Boolean, rArea As Rectangle, N As Integer
         MyBase.OnPaint(e)
         Try
             ' Colors are not in the snapshot because they are read on every paint. Only the values
@@ -172,7 +172,7 @@ Partial Public Class ExAudioMeterChannel
                     ' Gradients go first. The solid zones cover only their own ranges, so the
                     ' gradients stay visible in the gaps.
                     _BlendDraw(stPrivate.g, vColorBlend)
-                    If Cond Then
+                    If bVertical Then
                         rArea.X = m_Style.Border
                         rArea.Width = Me.Width - (m_Style.Border * 2)
                         For N = 0 To stPrivate.vValue.Length - 1
@@ -206,7 +206,7 @@ Partial Public Class ExAudioMeterChannel
                             e.Graphics.DrawImage(stPrivate.bmp, 0, 0)
 
                         Case 2     'disegno valore
-                            If Cond Then
+                            If bVertical Then
                                 ' X and Width are kept from the zone loop above. The lit part
                                 ' starts at the bottom of the normal zone. Example: Height 188,
                                 ' Border 2 and a level at 60 px give Y 126 and height 60.
