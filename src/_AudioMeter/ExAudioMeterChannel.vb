@@ -241,26 +241,26 @@ Partial Public Class ExAudioMeterChannel
     ''' at the top, so the indexes are swapped to keep the higher zone's color above.
     ''' </summary>
     Private Sub _BlendDraw(g As Graphics, vColor As List(Of Color))
-        Dim lgC As LinearGradientMode, X1 As Integer, X2 As Integer
+        Dim lgC As LinearGradientMode, iColorStart As Integer, iColorEnd As Integer
         ' With both blends at zero the zones meet, and there is no gap to fill.
         If m_Style.BlendLimit > 0 OrElse m_Style.BlendPeak > 0 Then
             If Me.Height > Me.Width Then
                 lgC = LinearGradientMode.Vertical
-                X1 = 1
-                X2 = 0
+                iColorStart = 1
+                iColorEnd = 0
             Else
                 lgC = LinearGradientMode.Horizontal
-                X1 = 0
-                X2 = 1
+                iColorStart = 0
+                iColorEnd = 1
             End If
 
             If m_Style.BlendLimit > 0 Then
-                Using LGB As New LinearGradientBrush(stPrivate.vBlendRect(0), vColor(X1), vColor(X2), lgC)
+                Using LGB As New LinearGradientBrush(stPrivate.vBlendRect(0), vColor(iColorStart), vColor(iColorEnd), lgC)
                     g.FillRectangle(LGB, stPrivate.vBlendRect(0))
                 End Using
             End If
             If m_Style.BlendPeak > 0 Then
-                Using LGB As New LinearGradientBrush(stPrivate.vBlendRect(1), vColor(X1 + 1), vColor(X2 + 1), lgC)
+                Using LGB As New LinearGradientBrush(stPrivate.vBlendRect(1), vColor(iColorStart + 1), vColor(iColorEnd + 1), lgC)
                     g.FillRectangle(LGB, stPrivate.vBlendRect(1))
                 End Using
             End If
