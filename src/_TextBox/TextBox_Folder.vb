@@ -34,7 +34,7 @@ Public Class TextBox_Folder
     End Sub
 
     Public Sub New()
-        Dim iTmp As Integer
+        Dim iTabIndex As Integer
 
         stPrivate.Style = EnumStyleTextBox.Open
         ' Setting the button size and visibility here must not trigger a redraw before the
@@ -62,13 +62,13 @@ Public Class TextBox_Folder
         Try
 
             ' The button follows the box in tab order, even though its TabStop is off.
-            iTmp = Me.TabIndex + 1
-            If btnPath.TabIndex <> iTmp Then
-                btnPath.TabIndex = iTmp
+            iTabIndex = Me.TabIndex + 1
+            If btnPath.TabIndex <> iTabIndex Then
+                btnPath.TabIndex = iTabIndex
 
-                Dim Ctl_P As Control = Me.Parent
-                Call _Control_ModifyTabIndexValue(Ctl_P, btnPath)
-                Me.Parent = Ctl_P
+                Dim oParent As Control = Me.Parent
+                Call _Control_ModifyTabIndexValue(oParent, btnPath)
+                Me.Parent = oParent
             End If
 
         Catch ex As Exception
