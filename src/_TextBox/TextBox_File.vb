@@ -109,12 +109,12 @@ Partial Public Class TextBox_File
         stPrivate.Original.Height = Me.Height
         stPrivate.FreezeRedraw = False
 
-        Dim fTabIndex As Integer
+        Dim iTabIndex As Integer
         Try
             ' The button follows the box in tab order, although its TabStop is off.
-            fTabIndex = Me.TabIndex + 1
-            If btnPath.TabIndex <> fTabIndex Then
-                btnPath.TabIndex = fTabIndex
+            iTabIndex = Me.TabIndex + 1
+            If btnPath.TabIndex <> iTabIndex Then
+                btnPath.TabIndex = iTabIndex
                 main._Control_ModifyTabIndexValue(Me.Parent, btnPath)
             End If
         Catch
