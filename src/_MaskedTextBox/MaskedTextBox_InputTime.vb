@@ -243,7 +243,7 @@ Public Class MaskedTextBox_InputTime
         stPrivate.AlreadyFocused = False
     End Sub
     Private Sub MaskedTextBox_InputTime_MaskChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.MaskChanged
-        Dim sTmpName As String
+        Dim sChar As String
         Dim n As Integer
 
         ' Only a mask set from outside, not one of the two forms this class builds, becomes the
@@ -259,15 +259,15 @@ Public Class MaskedTextBox_InputTime
                 stPrivate.sMaskHourShort = stPrivate.sMaskHour
                 For n = stPrivate.sMaskHourShort.Length - 1 To 0 Step -1
                     If stPrivate.sMaskHourShort.Substring(n, 1) <> "0" Then
-                        sTmpName = stPrivate.sMaskHourShort.Substring(n, 1)
-                        stPrivate.sMaskHourShort = stPrivate.sMaskHourShort.Replace(sTmpName, "")
+                        sChar = stPrivate.sMaskHourShort.Substring(n, 1)
+                        stPrivate.sMaskHourShort = stPrivate.sMaskHourShort.Replace(sChar, "")
                     End If
                 Next
             Else
                 stPrivate.sMaskHourShort = stPrivate.sMaskHour
             End If
         End If
-        sTmpName = Nothing
+        sChar = Nothing
     End Sub
     Private Sub oTmr_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles oTmr.Tick
         Dim nStart As Integer
