@@ -74,7 +74,7 @@ Partial Public Class ExAudioMeterChannel
         MyBase.OnResize(e)
     End Sub
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
-        Dim vColorBlend As New List(Of Color), Phase As Integer, Cond As Boolean = (Me.Height > Me.Width), Areas As Boolean, rArea As Rectangle, N As Integer
+        Dim vColorBlend As New List(Of Color), Phase As Integer, bVertical As Boolean = (Me.Height > Me.Width), Areas As Boolean, rArea As Rectangle, N As Integer
         MyBase.OnPaint(e)
         Try
             ' Colors are not in the snapshot because they are read on every paint. Only the values
@@ -172,7 +172,7 @@ Partial Public Class ExAudioMeterChannel
                     ' Gradients go first. The solid zones cover only their own ranges, so the
                     ' gradients stay visible in the gaps.
                     _BlendDraw(stPrivate.g, vColorBlend)
-                    If Cond Then
+                    If bVertical Then
                         rArea.X = m_Style.Border
                         rArea.Width = Me.Width - (m_Style.Border * 2)
                         For N = 0 To stPrivate.vValue.Length - 1
@@ -206,7 +206,7 @@ Partial Public Class ExAudioMeterChannel
                             e.Graphics.DrawImage(stPrivate.bmp, 0, 0)
 
                         Case 2     'disegno valore
-                            If Cond Then
+                            If bVertical Then
                                 ' X and Width are kept from the zone loop above. The lit part
                                 ' starts at the bottom of the normal zone. Example: Height 188,
                                 ' Border 2 and a level at 60 px give Y 126 and height 60.
@@ -241,26 +241,26 @@ Partial Public Class ExAudioMeterChannel
     ''' at the top, so the indexes are swapped to keep the higher zone's color above.
     ''' </summary>
     Private Sub _BlendDraw(g As Graphics, vColor As List(Of Color))
-        Dim lgC As LinearGradientMode, X1 As Integer, X2 As Integer
+        Dim lgC As LinearGradientMode, iColorStart As Integer, iColorEnd As Integer
         ' With both blends at zero the zones meet, and there is no gap to fill.
         If m_Style.BlendLimit > 0 OrElse m_Style.BlendPeak > 0 Then
             If Me.Height > Me.Width Then
                 lgC = LinearGradientMode.Vertical
-                X1 = 1
-                X2 = 0
+                iColorStart = 1
+                iColorEnd = 0
             Else
                 lgC = LinearGradientMode.Horizontal
-                X1 = 0
-                X2 = 1
+                iColorStart = 0
+                iColorEnd = 1
             End If
 
             If m_Style.BlendLimit > 0 Then
-                Using LGB As New LinearGradientBrush(stPrivate.vBlendRect(0), vColor(X1), vColor(X2), lgC)
+                Using LGB As New LinearGradientBrush(stPrivate.vBlendRect(0), vColor(iColorStart), vColor(iColorEnd), lgC)
                     g.FillRectangle(LGB, stPrivate.vBlendRect(0))
                 End Using
             End If
             If m_Style.BlendPeak > 0 Then
-                Using LGB As New LinearGradientBrush(stPrivate.vBlendRect(1), vColor(X1 + 1), vColor(X2 + 1), lgC)
+                Using LGB As New LinearGradientBrush(stPrivate.vBlendRect(1), vColor(iColorStart + 1), vColor(iColorEnd + 1), lgC)
                     g.FillRectangle(LGB, stPrivate.vBlendRect(1))
                 End Using
             End If
