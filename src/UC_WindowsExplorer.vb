@@ -467,7 +467,7 @@ Public Class UC_WindowsExplorer
     Private Sub _Execute_ListFile(ByVal DirItems As Integer, ByVal combList As ArrayList)
         Dim i As Integer
         Dim ilv As Integer = -1
-        Dim bHidden As Boolean
+        Dim bVisible As Boolean
 
         Threading.Monitor.Enter(oListArrayLock)
         Try
@@ -480,12 +480,12 @@ Public Class UC_WindowsExplorer
                     ' below. tmrMain_Tick clears vListArray before the next run.
                     If bThreadListFileAbort Then Exit Try
                     Try
-                        bHidden = False
+                        bVisible = False
                         ' Attributes is read late-bound and works for both FileInfo and CShItem
-                        ' entries. bHidden is True for an entry that is not hidden, meaning it is
+                        ' entries. bVisible is True for an entry that is not hidden, meaning it is
                         ' kept.
-                        If Not CBool(combList.Item(i).Attributes And System.IO.FileAttributes.Hidden) Then bHidden = True
-                        If bHidden Then
+                        If Not CBool(combList.Item(i).Attributes And System.IO.FileAttributes.Hidden) Then bVisible = True
+                        If bVisible Then
                             ' ilv counts kept rows only. The array was sized for every entry and
                             ' is trimmed after the loop.
                             ilv += 1
