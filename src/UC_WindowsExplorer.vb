@@ -623,7 +623,7 @@ Public Class UC_WindowsExplorer
         Dim i, il, t As Integer
         Dim stitles(3) As String
         Dim lv As ListViewItem
-        Dim bFisInfo As S_InfoExtension
+        Dim stInfoExt As S_InfoExtension
 
         Try
             If e.ItemIndex < vListArray.Length Then
@@ -670,15 +670,15 @@ Public Class UC_WindowsExplorer
 
                     If vListArray(e.ItemIndex).bFileInfoStruct Then
                         With vListArray(e.ItemIndex).itemFileInfo
-                            bFisInfo.Extension = .Extension.ToLower
-                            i = vInfoExt.FindIndex(Function(x) x.Extension = bFisInfo.Extension)
+                            stInfoExt.Extension = .Extension.ToLower
+                            i = vInfoExt.FindIndex(Function(x) x.Extension = stInfoExt.Extension)
 
                             If i < 0 Then
-                                bFisInfo.Extension = .Extension.ToLower
-                                bFisInfo.Typename = ""
-                                bFisInfo.IconIndex = -1
+                                stInfoExt.Extension = .Extension.ToLower
+                                stInfoExt.Typename = ""
+                                stInfoExt.IconIndex = -1
 
-                                vInfoExt.Add(bFisInfo)
+                                vInfoExt.Add(stInfoExt)
                                 i = vInfoExt.Count - 1
 
                                 If vInfoExt.Count > 15000 Then
@@ -690,10 +690,10 @@ Public Class UC_WindowsExplorer
                             ' The icon is looked up once per extension, so every file with that
                             ' extension shows the icon found for the first one rendered.
                             If vInfoExt(i).IconIndex < 0 Then
-                                bFisInfo = vInfoExt(i)
+                                stInfoExt = vInfoExt(i)
                                 csiA = New CShItem(.FullName)
-                                bFisInfo.IconIndex = SystemImageListManager.GetIconIndex(csiA, False, False)
-                                vInfoExt(i) = bFisInfo
+                                stInfoExt.IconIndex = SystemImageListManager.GetIconIndex(csiA, False, False)
+                                vInfoExt(i) = stInfoExt
 
                                 csiA.Dispose()
                                 csiA = Nothing
@@ -712,7 +712,7 @@ Public Class UC_WindowsExplorer
         End Try
         stitles = Nothing
         csiA = Nothing
-        bFisInfo = Nothing
+        stInfoExt = Nothing
         lv = Nothing
     End Sub
 #End Region
