@@ -221,10 +221,9 @@ Public Class UC_WindowsExplorer
     Private Sub lv1_ItemDrag(ByVal sender As Object, ByVal e As System.Windows.Forms.ItemDragEventArgs) Handles lv1.ItemDrag
         Dim bCancel As Boolean
         Dim iA As Integer
-        Dim dde As DragDropEffects
         Dim drde As DragDropEffects
         Dim lv As ListViewItem
-        Dim DataObject As New DataObject
+        Dim DataObject As DataObject
         Dim vFilesArray() As String
 
         vFilesArray = {} 'initalise le tableau
@@ -250,7 +249,7 @@ Public Class UC_WindowsExplorer
                     Else
                         drde = DragDropEffects.Copy Or DragDropEffects.Move
                     End If
-                    dde = .DoDragDrop(DataObject, drde)
+                    .DoDragDrop(DataObject, drde)
                 End If
             End With
         End If
@@ -258,8 +257,6 @@ Public Class UC_WindowsExplorer
         vFilesArray = Nothing
         DataObject = Nothing
         lv = Nothing
-        dde = DragDropEffects.None
-        drde = DragDropEffects.None
     End Sub
 
     Public Event _evCursor(ByVal sender As Object)
@@ -339,8 +336,6 @@ Public Class UC_WindowsExplorer
                 End Select
             End If
 
-            vListTemp1 = Nothing
-            vListTemp2 = Nothing
             Return iIntergerCompare
 
         End Function
@@ -374,8 +369,7 @@ Public Class UC_WindowsExplorer
     End Sub
 
     Private Sub SortByColumn(ByVal iColumn As Integer)
-        Dim ColComparer As ListViewComparer = Nothing
-        ColComparer = New ListViewComparer
+        Dim ColComparer As New ListViewComparer
         ColComparer.SortOrder = lv1.Sorting
         ColComparer.SortColumn = iColumn
 
@@ -712,7 +706,6 @@ Public Class UC_WindowsExplorer
         End Try
         stitles = Nothing
         csiA = Nothing
-        stInfoExt = Nothing
         lv = Nothing
     End Sub
 #End Region
