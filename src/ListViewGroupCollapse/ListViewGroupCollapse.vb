@@ -198,7 +198,7 @@ Namespace ListViewGroupCollapse
 
             Dim hitInfo As ListViewHitTestInfo
             ' The limit is the width minus 22 pixels, so a width of 300 gives 278.
-            Dim lRightScrollBarWidth As Integer = Me.Width - 22
+            Dim iRightLimit As Integer = Me.Width - 22
             hitInfo = Me.HitTest(e.X, e.Y)
             Dim selItem As Rectangle
             Dim selIndex As Integer = 0
@@ -240,7 +240,7 @@ Namespace ListViewGroupCollapse
 
                 If selItem.Left < 0 Then
 
-                    If selItem.Left + Me.Columns(selIndex).Width > lRightScrollBarWidth Then
+                    If selItem.Left + Me.Columns(selIndex).Width > iRightLimit Then
                         selItem.Width = Me.Width
                         selItem.X = 0
 
@@ -253,8 +253,8 @@ Namespace ListViewGroupCollapse
 
                     ' Width is clipped so the cell ends at the limit. Left 250, column 100 and
                     ' limit 278 give width 28.
-                    If selItem.Left + Me.Columns(selIndex).Width > lRightScrollBarWidth Then
-                        selItem.Width = lRightScrollBarWidth - selItem.Left
+                    If selItem.Left + Me.Columns(selIndex).Width > iRightLimit Then
+                        selItem.Width = iRightLimit - selItem.Left
 
                     Else
                         ' The width never exceeds the column's width.
