@@ -305,7 +305,7 @@ Namespace ListViewGroupCollapse
             Dim iPos As Integer
             iLeft = 0
 
-            Dim ltcuNewList As New List(Of Integer)
+            Dim ltciRightEdge As New List(Of Integer)
             Dim ltciwidth As New List(Of Integer)
 
             For Each col As ColumnHeader In MyBase.Columns
@@ -317,12 +317,12 @@ Namespace ListViewGroupCollapse
                     iWidth += ltciwidth(a)
                 Next
 
-                ltcuNewList.Add(iWidth)
+                ltciRightEdge.Add(iWidth)
             Next
 
             Dim iCount As Integer = 0
 
-            For Each iItem As Integer In ltcuNewList
+            For Each iItem As Integer In ltciRightEdge
                 ' A click exactly on a boundary picks the left-hand column.
                 If pMouseX <= iItem Then
 
@@ -334,7 +334,7 @@ Namespace ListViewGroupCollapse
                 iCount += 1
             Next
 
-            ltcuNewList.Clear()
+            ltciRightEdge.Clear()
             ltciwidth.Clear()
 
             Return iCol
