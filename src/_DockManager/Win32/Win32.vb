@@ -18,9 +18,8 @@ Namespace _DockManager.Win32
         <MarshalAs(UnmanagedType.ByValArray, SizeConst:=32)> _
         Public rgbReserved() As Byte
         Public Overrides Function ToString() As String
-            Dim result As String = String.Format("hdc = {0} , fErase = {1}, rcPaint = {2}, fRestore = {3}, fIncUpdate = {4}", _
+            Return String.Format("hdc = {0} , fErase = {1}, rcPaint = {2}, fRestore = {3}, fIncUpdate = {4}", _
                                                  hDC, iErase, rcPaint.ToString, iRestore, IncUpdate)
-            Return result
         End Function
 
     End Structure
@@ -30,13 +29,11 @@ Namespace _DockManager.Win32
         ''' 50, and &amp;H1FFFF gives x = -1, y = 1. ToInt32 throws OverflowException when the pointer value does not fit 32 bits.
         ''' </summary>
         Public Shared Function GetPointFromLParam(ByVal LParam As IntPtr) As Point
-            Dim result As Point
             Dim x As Integer
             Dim y As Integer
             x = (LParam.ToInt32 << 16) >> 16
             y = LParam.ToInt32 >> 16
-            result = New Point(x, y)
-            Return result
+            Return New Point(x, y)
         End Function
     End Class
     ''' <summary>
@@ -91,8 +88,7 @@ Namespace _DockManager.Win32
         ''' </summary>
         Public Shared ReadOnly Property DesktopWindow() As IntPtr
             Get
-                Dim Result As New IntPtr(GetDesktopWindow)
-                Return Result
+                Return New IntPtr(GetDesktopWindow)
             End Get
         End Property
 
@@ -126,8 +122,7 @@ Namespace _DockManager.Win32
         ''' Right &lt; Left gives a negative width.
         ''' </summary>
         Public Shared Function ConvertRECTtoRectangle(ByVal Rect As RECT) As System.Drawing.Rectangle
-            Dim Result As System.Drawing.Rectangle = New System.Drawing.Rectangle(Rect.Left, Rect.Top, Rect.Right - Rect.Left, Rect.Bottom - Rect.Top)
-            Return Result
+            Return New System.Drawing.Rectangle(Rect.Left, Rect.Top, Rect.Right - Rect.Left, Rect.Bottom - Rect.Top)
         End Function
 
         ''' <summary>
