@@ -131,7 +131,6 @@ Namespace _DockManager.Win32
         ''' </summary>
         Public Shared Function GetClientRectangle(ByVal Handle As IntPtr) As System.Drawing.Rectangle
             Dim win32Rect As RECT
-            win32Rect = New Win32.RECT
             GetClientRect(Handle, win32Rect)
             Return ConvertRECTtoRectangle(win32Rect)
         End Function
@@ -146,7 +145,6 @@ Namespace _DockManager.Win32
             ' CInt(True) is -1 in VB, and Abs turns it into the 1 the native call expects. False
             ' stays 0. The Rect argument is not modified.
             InvalidateRect(Handle, Win32Rect, System.Math.Abs(CInt([Erase])))
-            Win32Rect = New Win32.RECT
         End Sub
 
         Public Shared Sub InvalidateRectangle(ByVal Handle As IntPtr, ByRef Rect As IntPtr, ByVal [Erase] As Boolean)
@@ -175,7 +173,7 @@ Namespace _DockManager.Win32
         ''' RgnUpdate is 0, so the rectangle alone selects the area to redraw.
         ''' </summary>
         Public Shared Sub ReDraw(ByVal Handle As IntPtr, ByVal DrawRect As System.Drawing.Rectangle, ByVal RedrawMode As RedrawWindowMessages)
-            Dim win32Rect As New RECT
+            Dim win32Rect As RECT
             win32Rect = ConvertRectangleToRECT(DrawRect)
             RedrawWindow(Handle, win32Rect, 0, RedrawMode)
         End Sub
