@@ -417,7 +417,7 @@ Friend Class frmElementShowHideOrder
 
                     ' A press off the items (start index -1) began no drag, so nothing moves.
                     If iListBoxIndexTarget >= 0 AndAlso vListBox(stPrivate.iListBox).SelectedIndex >= 0 Then
-                        Select Case CType(stPrivate.iListBox, EnumListBox)
+                        Select Case stPrivate.iListBox
                             Case EnumListBox.Show
                                 If sender.SelectedItems.Count > 1 Then
                                     vListBox(stPrivate.iListBox).bSelectionKeep = True
