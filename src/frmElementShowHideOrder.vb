@@ -441,7 +441,7 @@ Friend Class frmElementShowHideOrder
 
         iListboxCount = Me.lstToShow.Items.Count
         ' Index 0 is the Show list's state.
-        iSelectedIndex = vListBox(0).SelectedIndex
+        iSelectedIndex = vListBox(EnumListBox.Show).SelectedIndex
         If iSelectedIndex >= 0 AndAlso iSelectedIndex < iListboxCount Then
             'If we reach the start of the listbox, the loop restarts at the end of the listbox
             If (iSelectedIndex - 1) < 0 Then
@@ -449,7 +449,7 @@ Friend Class frmElementShowHideOrder
             Else
                 iIndex = iSelectedIndex - 1
             End If
-            Call Me._ItemShift(lstToShow, vListBox(0).SelectedIndex, iIndex)
+            Call Me._ItemShift(lstToShow, vListBox(EnumListBox.Show).SelectedIndex, iIndex)
         End If
     End Sub
 
@@ -459,7 +459,7 @@ Friend Class frmElementShowHideOrder
         Dim iSelectedIndex As Int32
 
         iListboxCount = Me.lstToShow.Items.Count
-        iSelectedIndex = vListBox(0).SelectedIndex
+        iSelectedIndex = vListBox(EnumListBox.Show).SelectedIndex
         If iSelectedIndex >= 0 AndAlso iSelectedIndex < iListboxCount Then
             'If we reach the end of the listbox, the loop restarts at the start of the listbox
             If (iSelectedIndex + 1) < iListboxCount Then
@@ -467,7 +467,7 @@ Friend Class frmElementShowHideOrder
             Else
                 iIndex = 0
             End If
-            Call Me._ItemShift(lstToShow, vListBox(0).SelectedIndex, iIndex)
+            Call Me._ItemShift(lstToShow, vListBox(EnumListBox.Show).SelectedIndex, iIndex)
         End If
     End Sub
 
