@@ -105,7 +105,6 @@ Friend Class frmElementShowHideOrder
             Me.lstToHide.Items.Clear()
             Me.lstToShow.Items.Clear()
             vListBox = Nothing
-            vListBox = Nothing
         Catch ex As Exception
 
         End Try
