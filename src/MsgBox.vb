@@ -63,7 +63,6 @@ Public Class MsgBox
         vButton.Clear()
         vButton = Nothing
         vCaptionButton = Nothing
-        vCaptionButton = Nothing
         Return bRet
     End Function
 
@@ -145,7 +144,6 @@ Public Class MsgBox
         Catch ex As Exception
 
         End Try
-        ' The result is fixed here, so resetting bRet below does not change what is returned.
         _Show = bRet
         Try
             FrmMsgBox._Dispose()
@@ -155,7 +153,6 @@ Public Class MsgBox
 
         End Try
         FrmMsgBox = Nothing
-        bRet = DialogResult.None
     End Function
 End Class
 End Namespace
