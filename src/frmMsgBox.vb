@@ -29,7 +29,7 @@ Friend Class frmMsgBox
     ''' milliseconds, where 0 or less turns the timeout off.
     ''' </summary>
     Public Sub New(ByVal FormType As _Forms.MsgBox.EnumMsgBox, ByVal Title As String, ByVal Message As String, ByVal DefaultButton As Integer, ByVal Exit_Timeout As Long, ByVal vCaptionButton() As String)
-        Dim oSize As New System.Drawing.Size
+        Dim oSize As System.Drawing.Size
         'Crea l'InitializeComponent()
         Me.InitializeComponent()
 
@@ -93,7 +93,6 @@ Friend Class frmMsgBox
             Me.stPrivate.TextSizeFont = System.Windows.Forms.TextRenderer.MeasureText("Ap", txtMsgBox.Font, oSize, System.Windows.Forms.TextFormatFlags.TextBoxControl)
 
             'Reset the oSize annd the measure text and set size
-            oSize = New Drawing.Size
             oSize = New Drawing.Size(txtMsgBox.Width, Integer.MaxValue)
             'misura i caratteri del testo e imposta la grandezza.
             Me.stPrivate.TextSize = System.Windows.Forms.TextRenderer.MeasureText(txtMsgBox.Text, txtMsgBox.Font, oSize, TextFormatFlags.TextBoxControl Or System.Windows.Forms.TextFormatFlags.WordBreak)
@@ -130,8 +129,6 @@ Friend Class frmMsgBox
         'regola la posizione del pulsante
         Me._PositionButton()
 
-        oSize = Nothing
-
     End Sub
 
     Private Sub _PositionButton()
@@ -160,7 +157,6 @@ Friend Class frmMsgBox
             End Try
         Next
 
-        Location = Nothing
     End Sub
     Private Sub _ResizeForm()
         'Regolo la dimensione del form, la grandezza del testo e dell'immagine
@@ -218,8 +214,6 @@ Friend Class frmMsgBox
 
         End Try
 
-        oSize1 = Nothing
-        oSize2 = Nothing
     End Sub
 
     ''' <summary>
