@@ -221,10 +221,9 @@ Public Class UC_WindowsExplorer
     Private Sub lv1_ItemDrag(ByVal sender As Object, ByVal e As System.Windows.Forms.ItemDragEventArgs) Handles lv1.ItemDrag
         Dim bCancel As Boolean
         Dim iA As Integer
-        Dim dde As DragDropEffects
         Dim drde As DragDropEffects
         Dim lv As ListViewItem
-        Dim DataObject As New DataObject
+        Dim DataObject As DataObject
         Dim vFilesArray() As String
 
         vFilesArray = {} 'initalise le tableau
@@ -250,7 +249,7 @@ Public Class UC_WindowsExplorer
                     Else
                         drde = DragDropEffects.Copy Or DragDropEffects.Move
                     End If
-                    dde = .DoDragDrop(DataObject, drde)
+                    .DoDragDrop(DataObject, drde)
                 End If
             End With
         End If
@@ -258,8 +257,6 @@ Public Class UC_WindowsExplorer
         vFilesArray = Nothing
         DataObject = Nothing
         lv = Nothing
-        dde = DragDropEffects.None
-        drde = DragDropEffects.None
     End Sub
 
     Public Event _evCursor(ByVal sender As Object)
@@ -339,8 +336,6 @@ Public Class UC_WindowsExplorer
                 End Select
             End If
 
-            vListTemp1 = Nothing
-            vListTemp2 = Nothing
             Return iIntergerCompare
 
         End Function
@@ -374,8 +369,7 @@ Public Class UC_WindowsExplorer
     End Sub
 
     Private Sub SortByColumn(ByVal iColumn As Integer)
-        Dim ColComparer As ListViewComparer = Nothing
-        ColComparer = New ListViewComparer
+        Dim ColComparer As New ListViewComparer
         ColComparer.SortOrder = lv1.Sorting
         ColComparer.SortColumn = iColumn
 
@@ -467,7 +461,7 @@ Public Class UC_WindowsExplorer
     Private Sub _Execute_ListFile(ByVal DirItems As Integer, ByVal combList As ArrayList)
         Dim i As Integer
         Dim ilv As Integer = -1
-        Dim bHidden As Boolean
+        Dim bVisible As Boolean
 
         Threading.Monitor.Enter(oListArrayLock)
         Try
@@ -480,12 +474,12 @@ Public Class UC_WindowsExplorer
                     ' below. tmrMain_Tick clears vListArray before the next run.
                     If bThreadListFileAbort Then Exit Try
                     Try
-                        bHidden = False
+                        bVisible = False
                         ' Attributes is read late-bound and works for both FileInfo and CShItem
-                        ' entries. bHidden is True for an entry that is not hidden, meaning it is
+                        ' entries. bVisible is True for an entry that is not hidden, meaning it is
                         ' kept.
-                        If Not CBool(combList.Item(i).Attributes And System.IO.FileAttributes.Hidden) Then bHidden = True
-                        If bHidden Then
+                        If Not CBool(combList.Item(i).Attributes And System.IO.FileAttributes.Hidden) Then bVisible = True
+                        If bVisible Then
                             ' ilv counts kept rows only. The array was sized for every entry and
                             ' is trimmed after the loop.
                             ilv += 1
@@ -623,7 +617,7 @@ Public Class UC_WindowsExplorer
         Dim i, il, t As Integer
         Dim stitles(3) As String
         Dim lv As ListViewItem
-        Dim bFisInfo As S_InfoExtension
+        Dim stInfoExt As S_InfoExtension
 
         Try
             If e.ItemIndex < vListArray.Length Then
@@ -670,15 +664,15 @@ Public Class UC_WindowsExplorer
 
                     If vListArray(e.ItemIndex).bFileInfoStruct Then
                         With vListArray(e.ItemIndex).itemFileInfo
-                            bFisInfo.Extension = .Extension.ToLower
-                            i = vInfoExt.FindIndex(Function(x) x.Extension = bFisInfo.Extension)
+                            stInfoExt.Extension = .Extension.ToLower
+                            i = vInfoExt.FindIndex(Function(x) x.Extension = stInfoExt.Extension)
 
                             If i < 0 Then
-                                bFisInfo.Extension = .Extension.ToLower
-                                bFisInfo.Typename = ""
-                                bFisInfo.IconIndex = -1
+                                stInfoExt.Extension = .Extension.ToLower
+                                stInfoExt.Typename = ""
+                                stInfoExt.IconIndex = -1
 
-                                vInfoExt.Add(bFisInfo)
+                                vInfoExt.Add(stInfoExt)
                                 i = vInfoExt.Count - 1
 
                                 If vInfoExt.Count > 15000 Then
@@ -690,10 +684,10 @@ Public Class UC_WindowsExplorer
                             ' The icon is looked up once per extension, so every file with that
                             ' extension shows the icon found for the first one rendered.
                             If vInfoExt(i).IconIndex < 0 Then
-                                bFisInfo = vInfoExt(i)
+                                stInfoExt = vInfoExt(i)
                                 csiA = New CShItem(.FullName)
-                                bFisInfo.IconIndex = SystemImageListManager.GetIconIndex(csiA, False, False)
-                                vInfoExt(i) = bFisInfo
+                                stInfoExt.IconIndex = SystemImageListManager.GetIconIndex(csiA, False, False)
+                                vInfoExt(i) = stInfoExt
 
                                 csiA.Dispose()
                                 csiA = Nothing
@@ -712,7 +706,6 @@ Public Class UC_WindowsExplorer
         End Try
         stitles = Nothing
         csiA = Nothing
-        bFisInfo = Nothing
         lv = Nothing
     End Sub
 #End Region

@@ -105,7 +105,6 @@ Friend Class frmElementShowHideOrder
             Me.lstToHide.Items.Clear()
             Me.lstToShow.Items.Clear()
             vListBox = Nothing
-            vListBox = Nothing
         Catch ex As Exception
 
         End Try
@@ -417,7 +416,7 @@ Friend Class frmElementShowHideOrder
 
                     ' A press off the items (start index -1) began no drag, so nothing moves.
                     If iListBoxIndexTarget >= 0 AndAlso vListBox(stPrivate.iListBox).SelectedIndex >= 0 Then
-                        Select Case CType(stPrivate.iListBox, EnumListBox)
+                        Select Case stPrivate.iListBox
                             Case EnumListBox.Show
                                 If sender.SelectedItems.Count > 1 Then
                                     vListBox(stPrivate.iListBox).bSelectionKeep = True
@@ -441,7 +440,7 @@ Friend Class frmElementShowHideOrder
 
         iListboxCount = Me.lstToShow.Items.Count
         ' Index 0 is the Show list's state.
-        iSelectedIndex = vListBox(0).SelectedIndex
+        iSelectedIndex = vListBox(EnumListBox.Show).SelectedIndex
         If iSelectedIndex >= 0 AndAlso iSelectedIndex < iListboxCount Then
             'If we reach the start of the listbox, the loop restarts at the end of the listbox
             If (iSelectedIndex - 1) < 0 Then
@@ -449,7 +448,7 @@ Friend Class frmElementShowHideOrder
             Else
                 iIndex = iSelectedIndex - 1
             End If
-            Call Me._ItemShift(lstToShow, vListBox(0).SelectedIndex, iIndex)
+            Call Me._ItemShift(lstToShow, vListBox(EnumListBox.Show).SelectedIndex, iIndex)
         End If
     End Sub
 
@@ -459,7 +458,7 @@ Friend Class frmElementShowHideOrder
         Dim iSelectedIndex As Int32
 
         iListboxCount = Me.lstToShow.Items.Count
-        iSelectedIndex = vListBox(0).SelectedIndex
+        iSelectedIndex = vListBox(EnumListBox.Show).SelectedIndex
         If iSelectedIndex >= 0 AndAlso iSelectedIndex < iListboxCount Then
             'If we reach the end of the listbox, the loop restarts at the start of the listbox
             If (iSelectedIndex + 1) < iListboxCount Then
@@ -467,7 +466,7 @@ Friend Class frmElementShowHideOrder
             Else
                 iIndex = 0
             End If
-            Call Me._ItemShift(lstToShow, vListBox(0).SelectedIndex, iIndex)
+            Call Me._ItemShift(lstToShow, vListBox(EnumListBox.Show).SelectedIndex, iIndex)
         End If
     End Sub
 

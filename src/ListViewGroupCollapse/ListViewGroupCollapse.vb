@@ -198,7 +198,7 @@ Namespace ListViewGroupCollapse
 
             Dim hitInfo As ListViewHitTestInfo
             ' The limit is the width minus 22 pixels, so a width of 300 gives 278.
-            Dim lRightScrollBarWidth As Integer = Me.Width - 22
+            Dim iRightLimit As Integer = Me.Width - 22
             hitInfo = Me.HitTest(e.X, e.Y)
             Dim selItem As Rectangle
             Dim selIndex As Integer = 0
@@ -240,7 +240,7 @@ Namespace ListViewGroupCollapse
 
                 If selItem.Left < 0 Then
 
-                    If selItem.Left + Me.Columns(selIndex).Width > lRightScrollBarWidth Then
+                    If selItem.Left + Me.Columns(selIndex).Width > iRightLimit Then
                         selItem.Width = Me.Width
                         selItem.X = 0
 
@@ -253,8 +253,8 @@ Namespace ListViewGroupCollapse
 
                     ' Width is clipped so the cell ends at the limit. Left 250, column 100 and
                     ' limit 278 give width 28.
-                    If selItem.Left + Me.Columns(selIndex).Width > lRightScrollBarWidth Then
-                        selItem.Width = lRightScrollBarWidth - selItem.Left
+                    If selItem.Left + Me.Columns(selIndex).Width > iRightLimit Then
+                        selItem.Width = iRightLimit - selItem.Left
 
                     Else
                         ' The width never exceeds the column's width.
@@ -305,7 +305,7 @@ Namespace ListViewGroupCollapse
             Dim iPos As Integer
             iLeft = 0
 
-            Dim ltcuNewList As New List(Of Integer)
+            Dim ltciRightEdge As New List(Of Integer)
             Dim ltciwidth As New List(Of Integer)
 
             For Each col As ColumnHeader In MyBase.Columns
@@ -317,12 +317,12 @@ Namespace ListViewGroupCollapse
                     iWidth += ltciwidth(a)
                 Next
 
-                ltcuNewList.Add(iWidth)
+                ltciRightEdge.Add(iWidth)
             Next
 
             Dim iCount As Integer = 0
 
-            For Each iItem As Integer In ltcuNewList
+            For Each iItem As Integer In ltciRightEdge
                 ' A click exactly on a boundary picks the left-hand column.
                 If pMouseX <= iItem Then
 
@@ -334,7 +334,7 @@ Namespace ListViewGroupCollapse
                 iCount += 1
             Next
 
-            ltcuNewList.Clear()
+            ltciRightEdge.Clear()
             ltciwidth.Clear()
 
             Return iCol

@@ -18,9 +18,8 @@ Namespace _DockManager.Win32
         <MarshalAs(UnmanagedType.ByValArray, SizeConst:=32)> _
         Public rgbReserved() As Byte
         Public Overrides Function ToString() As String
-            Dim result As String = String.Format("hdc = {0} , fErase = {1}, rcPaint = {2}, fRestore = {3}, fIncUpdate = {4}", _
+            Return String.Format("hdc = {0} , fErase = {1}, rcPaint = {2}, fRestore = {3}, fIncUpdate = {4}", _
                                                  hDC, iErase, rcPaint.ToString, iRestore, IncUpdate)
-            Return result
         End Function
 
     End Structure
@@ -30,13 +29,11 @@ Namespace _DockManager.Win32
         ''' 50, and &amp;H1FFFF gives x = -1, y = 1. ToInt32 throws OverflowException when the pointer value does not fit 32 bits.
         ''' </summary>
         Public Shared Function GetPointFromLParam(ByVal LParam As IntPtr) As Point
-            Dim result As Point
             Dim x As Integer
             Dim y As Integer
             x = (LParam.ToInt32 << 16) >> 16
             y = LParam.ToInt32 >> 16
-            result = New Point(x, y)
-            Return result
+            Return New Point(x, y)
         End Function
     End Class
     ''' <summary>
@@ -91,8 +88,7 @@ Namespace _DockManager.Win32
         ''' </summary>
         Public Shared ReadOnly Property DesktopWindow() As IntPtr
             Get
-                Dim Result As New IntPtr(GetDesktopWindow)
-                Return Result
+                Return New IntPtr(GetDesktopWindow)
             End Get
         End Property
 
@@ -126,8 +122,7 @@ Namespace _DockManager.Win32
         ''' Right &lt; Left gives a negative width.
         ''' </summary>
         Public Shared Function ConvertRECTtoRectangle(ByVal Rect As RECT) As System.Drawing.Rectangle
-            Dim Result As System.Drawing.Rectangle = New System.Drawing.Rectangle(Rect.Left, Rect.Top, Rect.Right - Rect.Left, Rect.Bottom - Rect.Top)
-            Return Result
+            Return New System.Drawing.Rectangle(Rect.Left, Rect.Top, Rect.Right - Rect.Left, Rect.Bottom - Rect.Top)
         End Function
 
         ''' <summary>
@@ -136,7 +131,6 @@ Namespace _DockManager.Win32
         ''' </summary>
         Public Shared Function GetClientRectangle(ByVal Handle As IntPtr) As System.Drawing.Rectangle
             Dim win32Rect As RECT
-            win32Rect = New Win32.RECT
             GetClientRect(Handle, win32Rect)
             Return ConvertRECTtoRectangle(win32Rect)
         End Function
@@ -151,7 +145,6 @@ Namespace _DockManager.Win32
             ' CInt(True) is -1 in VB, and Abs turns it into the 1 the native call expects. False
             ' stays 0. The Rect argument is not modified.
             InvalidateRect(Handle, Win32Rect, System.Math.Abs(CInt([Erase])))
-            Win32Rect = New Win32.RECT
         End Sub
 
         Public Shared Sub InvalidateRectangle(ByVal Handle As IntPtr, ByRef Rect As IntPtr, ByVal [Erase] As Boolean)
@@ -180,7 +173,7 @@ Namespace _DockManager.Win32
         ''' RgnUpdate is 0, so the rectangle alone selects the area to redraw.
         ''' </summary>
         Public Shared Sub ReDraw(ByVal Handle As IntPtr, ByVal DrawRect As System.Drawing.Rectangle, ByVal RedrawMode As RedrawWindowMessages)
-            Dim win32Rect As New RECT
+            Dim win32Rect As RECT
             win32Rect = ConvertRectangleToRECT(DrawRect)
             RedrawWindow(Handle, win32Rect, 0, RedrawMode)
         End Sub
