@@ -167,9 +167,9 @@ Namespace _Grid
 
                                 ' Each event is raised only when the visibility changes, not on
                                 ' every check.
-                                If .bButtonViewLayoutVisible <> bButtonColumnLayout Then
+                                If .bButtonColumnLayoutVisible <> bButtonColumnLayout Then
                                     RaiseEvent _evButtonColumnLayoutVisible(bButtonColumnLayout)
-                                    .bButtonViewLayoutVisible = bButtonColumnLayout
+                                    .bButtonColumnLayoutVisible = bButtonColumnLayout
                                 End If
                                 bButtonView = _ViewEnable
                                 If .bButtonViewVisible <> bButtonView Then

@@ -221,7 +221,7 @@ Partial Public Class DataGridView_List
   Private Structure S_Private
     Public SortEnable As Boolean
     Public bButtonVisible As Boolean
-    Public bButtonViewLayoutVisible As Boolean
+    Public bButtonColumnLayoutVisible As Boolean
     Public bButtonSearchVisible As Boolean
     Public bButtonViewVisible As Boolean
     Public bExit As Boolean
