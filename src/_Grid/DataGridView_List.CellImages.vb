@@ -698,7 +698,7 @@ Namespace _Grid
         ''' <summary>
         ''' Enabling is idempotent, so repeated calls keep a single running timer.
         ''' </summary>
-        Private Sub _ThreadStart_DropInternal()
+        Private Sub _TimerStart_DropInternal()
             Try
                 If Not tmrMain.Enabled Then
                     tmrMain.Enabled = True
@@ -707,7 +707,7 @@ Namespace _Grid
             End Try
         End Sub
 
-        Private Sub _ThreadStop_DropInternal()
+        Private Sub _TimerStop_DropInternal()
             Try
                 If tmrMain.Enabled Then
                     tmrMain.Enabled = False

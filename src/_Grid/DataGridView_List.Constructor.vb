@@ -155,7 +155,7 @@ Namespace _Grid
             '
             ' Thread Drop Interno
             '
-            Call _ThreadStop_DropInternal()
+            Call _TimerStop_DropInternal()
             Call _ThreadStop_Search()
 
             Try

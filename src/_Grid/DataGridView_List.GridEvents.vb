@@ -779,7 +779,7 @@ Namespace _Grid
                 e.Effect = DragDropEffects.Copy
                 _DropStarted = True
 
-                _ThreadStart_DropInternal()
+                _TimerStart_DropInternal()
 
                 Me.Cursor = Cursors.Hand
                 RaiseEvent _evCursor(Me)
@@ -794,7 +794,7 @@ Namespace _Grid
 
                     ' This repeats on every move, so the flags and the hand cursor persist during
                     ' the drag.
-                    _ThreadStart_DropInternal()
+                    _TimerStart_DropInternal()
 
                     Me.Cursor = Cursors.Hand
                     RaiseEvent _evCursor(Me)

@@ -135,7 +135,7 @@ Partial Public Class DataGridView_List
 							RaiseEvent _evDrag(Me, stPrivate.MouseDown.e, stPrivate.MouseDown.iRow, stPrivate.MouseDown.iCol, stPrivate.bDragStarted)
 							If stPrivate.bDragStarted AndAlso _AllowDrop Then
 								_DropStarted = True
-								_ThreadStart_DropInternal()
+								_TimerStart_DropInternal()
 								Me.Cursor = Cursors.Hand
 								RaiseEvent _evCursor(Me)
 							End If

@@ -201,7 +201,7 @@ Public Class DataGridView_ListBase
     stPrivate.bDragStarted = False
     _DropStarted = False
     '--- Ferma il Gestore gestione Lost Focus sistemazione
-    _ThreadStop_DropInternal()
+    _TimerStop_DropInternal()
 
     '--- Disabilita il timer principale
     Try
@@ -729,7 +729,7 @@ Public Class DataGridView_ListBase
       e.Effect = DragDropEffects.Copy
 
       _DropStarted = True
-      _ThreadStart_DropInternal()
+      _TimerStart_DropInternal()
 
       '--- Change cursor
       Me.Cursor = Cursors.Hand
@@ -745,7 +745,7 @@ Public Class DataGridView_ListBase
         e.Effect = DragDropEffects.Copy
 
         _DropStarted = True
-        _ThreadStart_DropInternal()
+        _TimerStart_DropInternal()
 
         '--- Change cursor
         Me.Cursor = Cursors.Hand
@@ -926,7 +926,7 @@ Public Class DataGridView_ListBase
               If stPrivate.bDragStarted Then
                 If _AllowDrop Then
                   _DropStarted = True
-                  _ThreadStart_DropInternal()
+                  _TimerStart_DropInternal()
 
                   '--- Change cursor
                   Me.Cursor = Cursors.Hand
@@ -1055,14 +1055,14 @@ Public Class DataGridView_ListBase
       tmrMain.Enabled = False
     End If
   End Sub
-  Private Sub _ThreadStart_DropInternal()
+  Private Sub _TimerStart_DropInternal()
     '--- Controlla timer esterno
     Try
       If Not tmrMain.Enabled Then tmrMain.Enabled = True
     Catch ex As Exception
     End Try
   End Sub
-  Private Sub _ThreadStop_DropInternal()
+  Private Sub _TimerStop_DropInternal()
 
     '--- Controlla timer esterno
     Try
