@@ -20,8 +20,6 @@ Namespace _Grid
 
 #Region "Private Structures"
 
-        Private Delegate Sub Callback_CellSet(ByVal oPosition As S_Position)
-
         Private Class ElementComparer
             Implements IComparer
 

@@ -556,8 +556,6 @@ Public Class DataGridView_ListBase
     End Try
   End Sub
 
-  Private Delegate Sub Callback_CellSet(ByVal oPosition As S_Position)
-
   Public Sub _CellSet()
     _Execute_CellSet(stPrivate.oPosition)
   End Sub
