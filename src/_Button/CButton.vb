@@ -726,7 +726,7 @@ Public Class CButton
         Dim sbFSShadow As New SolidBrush(_ForeColorShadow)
         Dim sbFS As New SolidBrush(Me.ForeColor)
         Dim sf As New StringFormat
-        Dim iRightSize As Integer
+        Dim iBottomSize As Integer
         Dim ptIcon(2) As Point
         Try
             g = Graphics.FromImage(stPrivate.oBmp)
@@ -1025,11 +1025,11 @@ Public Class CButton
                 End Select
 
                 'Disegnare il contextmenu
-                iRightSize = 0
+                iBottomSize = 0
                 If Me.ContextMenuStrip IsNot Nothing Then
                     ' Reserves the marker height plus 1, and 2 more after drawing, from the bottom
                     ' of the text rectangle. With the default 8×4 marker the text area loses 7 px.
-                    iRightSize = stPrivate.MenuContextIconSize.Height + 1
+                    iBottomSize = stPrivate.MenuContextIconSize.Height + 1
                     Try
 
                         With ptIcon(0)
@@ -1037,7 +1037,7 @@ Public Class CButton
                             ' For example, Width 100, border 1, Margin.Right 3 and marker width 8
                             ' give (100 − 1 − 3 − 10) / 2 = 43.
                             .X = CInt(Math.Round((Me.Width - _BorderSize - Me.Margin.Right - (stPrivate.MenuContextIconSize.Width + 2)) / 2))
-                            .Y = Me.Height - _BorderSize - Me.Margin.Bottom - (iRightSize)
+                            .Y = Me.Height - _BorderSize - Me.Margin.Bottom - (iBottomSize)
                             ' Pressed states move the marker by (2, 1), in step with the 2 px
                             ' shift of the text and image.
                             Select Case CType(a, EnumImages)
@@ -1067,14 +1067,14 @@ Public Class CButton
 
                     Catch ex As Exception
                     End Try
-                    iRightSize += 2 ' margine + 2
+                    iBottomSize += 2 ' margine + 2
                 End If
 
                 If String.IsNullOrEmpty(Me.Text) = False Then
                     Try
                         cr = New Rectangle(_BorderSize + Me.Margin.Left, _BorderSize + Me.Margin.Top, _
                                             Me.Width - (_BorderSize * 2) - Me.Margin.Left - Me.Margin.Right, _
-                                            Me.Height - (_BorderSize * 2) - Me.Margin.Top - Me.Margin.Bottom - (iRightSize))
+                                            Me.Height - (_BorderSize * 2) - Me.Margin.Top - Me.Margin.Bottom - (iBottomSize))
                         Select Case CType(a, EnumImages)
                             Case EnumImages.DownNormal, EnumImages.DownNormalOver, _
                             EnumImages.GotFocusDownNormal, EnumImages.GotFocusDownNormalOver, _
