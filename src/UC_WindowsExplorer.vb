@@ -439,7 +439,6 @@ Public Class UC_WindowsExplorer
                 lv1.ResumeLayout()
             End If
         Catch ex As Exception
-            ex = ex
         End Try
 
         Try
@@ -521,7 +520,6 @@ Public Class UC_WindowsExplorer
                             End If
                         End If
                     Catch ex As Exception
-                        ex = ex
                     End Try
                 Next i
 
@@ -542,7 +540,6 @@ Public Class UC_WindowsExplorer
 
             SortByColumn(_previouslySortedColumn)
         Catch ex As Exception
-            ex = ex
         Finally
             Threading.Monitor.Exit(oListArrayLock)
         End Try
@@ -777,7 +774,6 @@ Public Class UC_WindowsExplorer
                         thr_ListFile.IsBackground = True
                         thr_ListFile.Start()
                     Catch ex As Exception
-                        ex = ex
                     End Try
                 End If
         End Select

@@ -1102,7 +1102,6 @@ Public Class CButton
                                 g.DrawString(Me.Text, Me.Font, sbFS, cr, sf)
                         End Select
                     Catch ex As Exception
-                        ex = ex
                     End Try
                 End If
 
